@@ -1,0 +1,23 @@
+Public Module Validation
+
+    Public Sub ValidateText(ByVal value As String, ByVal description As String, ByVal minLength As Integer, ByVal maxLength As Integer)
+    End Sub
+
+    ''' <summary>
+    ''' Compares element by element over item1's length, and Nothing sorts before any array.
+    ''' </summary>
+    Public Function CompareByteArray(item1 As Byte(), item2 As Byte()) As Integer
+        ' negative if item1 is less, 0 if the same and positive if item1 is more than item2
+        If item1 Is Nothing And item2 Is Nothing Then Return 0
+        If item1 IsNot Nothing And item2 Is Nothing Then Return 1
+        If item1 Is Nothing And item2 IsNot Nothing Then Return -1
+        For i As Integer = 0 To item1.Length - 1
+            ' The first differing byte decides the result, so {1,5} against {1,7} gives a negative
+            ' value.
+            Dim result As Integer = item1(i).CompareTo(item2(i))
+            If result <> 0 Then Return result
+        Next
+        Return 0
+    End Function
+
+End Module

@@ -1,0 +1,39 @@
+Imports System.Windows
+Imports System.Windows.Controls
+Imports mivoNor
+
+''' <summary>
+''' Interaction logic for SetupUI.xaml
+''' </summary>
+Public Class SetupUI
+    Inherits UserControl
+
+
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
+    ''' <summary>
+    ''' One filter is shared by every lookup CollectionViewSource in this control. A null item
+    ''' is kept, and so is an item with no ID property.
+    ''' </summary>
+    Private Sub CollectionViewSource_Filter(sender As System.Object, e As System.Windows.Data.FilterEventArgs)
+        If e.Item Is Nothing Then
+            e.Accepted = True
+        Else
+            ' Here you could use anything from the item in order to decide if it accepted.
+            Dim [property] As System.Reflection.PropertyInfo = e.Item.GetType.GetProperty("ID")
+
+            ' CInt of Nothing gives 0, so an item whose ID is null is kept. Only an ID
+            ' converting to 1 is hidden.
+            If Not ([property] Is Nothing) AndAlso CInt([property].GetValue(e.Item)) = 1 Then
+                ' Note: if we haven't found the property we don't filter as the property
+                ' might be in an other collection.
+                e.Accepted = False
+            Else
+                e.Accepted = True
+            End If
+        End If
+    End Sub
+
+End Class

@@ -1,0 +1,5 @@
+Partial Public Class TreeInputTemplateUI
+
+
+
+End Class

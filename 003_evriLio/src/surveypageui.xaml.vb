@@ -1,0 +1,6 @@
+''' <summary>
+''' The code-behind holds no logic; the layout is declared in the XAML.
+''' </summary>
+Public Class SurveyPageUI
+
+End Class
