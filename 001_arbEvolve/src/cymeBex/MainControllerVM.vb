@@ -5,7 +5,7 @@ Imports mivoNor
 Imports mivoNor.DBClasses
 Imports mivoNor.aEStatic
 
-Namespace Global.cymeBex
+Namespace Global.arbEvolve
 Partial Public Class MainControllerVM
     Inherits BaseVM
     Implements mivoNor.IViewModel

@@ -7,7 +7,7 @@ Imports System.Threading
 Imports mivoNor
 Imports mivoNor.DBClasses
 
-Namespace Global.cymeBex
+Namespace Global.arbEvolve
 Partial Public Class WebApiVM
     Inherits BaseVM
 
