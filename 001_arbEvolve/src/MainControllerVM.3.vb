@@ -311,17 +311,17 @@ Partial Public Class MainControllerVM
 				Catch xa As Xaml.XamlParseException
 					EH.DebugLog(xa.Message & vbCrLf & xa.StackTrace)
 					EH.Log(xa)
-					EH.Log(xa, EH.eErrorLogging.LogAndShow)
+					EH.Log(xa, EH.eErrorLogging.DisplayAndFile)
 				Catch ex As IO.FileNotFoundException
 					EH.DebugLog(ex.Message & vbCrLf & ex.StackTrace)
 					EH.Log(ex)
-					EH.Log(ex, EH.eErrorLogging.LogAndShow)
+					EH.Log(ex, EH.eErrorLogging.DisplayAndFile)
 				Catch ex As Exception
 					EH.DebugLog(ex.Message & vbCrLf & ex.StackTrace)
 					EH.Log(ex)
 					If ex.InnerException IsNot Nothing AndAlso TypeOf ex.InnerException Is IO.FileNotFoundException Then
 					End If
-					EH.Log(ex, EH.eErrorLogging.LogAndShow)
+					EH.Log(ex, EH.eErrorLogging.DisplayAndFile)
 				End Try
 			End If
 			Return _MainInput

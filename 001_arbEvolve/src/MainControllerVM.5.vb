@@ -208,7 +208,7 @@ Partial Public Class MainControllerVM
                 My.Settings.LicenseResponse = CheckLicenseResponse
                 My.Settings.Save()
             Catch ex2 As Exception
-                EH.Log(ex2, EH.eErrorLogging.NotSpecified Or EH.eErrorLogging.SuppressMessageBox)
+                EH.Log(ex2, EH.eErrorLogging.NotSpecified Or EH.eErrorLogging.LogAccord)
             End Try
         Catch ex As Exception
             CheckLicenseResponse = My.Settings.LicenseResponse

@@ -352,7 +352,7 @@ Public Class MainWindow
                     End If
             End Select
         Catch ex As Exception
-            EH.Log(ex, EH.eErrorLogging.ShowOnlyDev)
+            EH.Log(ex, EH.eErrorLogging.DebugMsgBox)
         End Try
     End Sub
 End Class

@@ -73,9 +73,9 @@ Partial Public Class MainControllerVM
                 My.Settings.PrivateSettingsNeedUpdating = False
                 Dim prev = My.Settings.GetPreviousVersion("SettingVersion")
                 If prev IsNot Nothing Then
-                    EH.Log(New ApplicationException("Upgraded settings from " & prev.ToString & " to " & EH.AppVersion & vbCrLf & VersionList), EH.eErrorLogging.Background)
+                    EH.Log(New ApplicationException("Upgraded settings from " & prev.ToString & " to " & EH.AppVersion & vbCrLf & VersionList), EH.eErrorLogging.LogAccord)
                 Else
-                    EH.Log(New ApplicationException("Upgraded settings from 'unknown' to " & EH.AppVersion & vbCrLf & VersionList), EH.eErrorLogging.Background)
+                    EH.Log(New ApplicationException("Upgraded settings from 'unknown' to " & EH.AppVersion & vbCrLf & VersionList), EH.eErrorLogging.LogAccord)
                 End If
 
                 My.Settings.SettingVersion = EH.AppVersion
@@ -129,7 +129,7 @@ Partial Public Class MainControllerVM
                 config.Save()
             End If
         Catch ex As Exception
-            EH.Log(ex, EH.eErrorLogging.Background)
+            EH.Log(ex, EH.eErrorLogging.LogAccord)
         End Try
         EH.DebugLog("==========================================================================================")
         SetSynchStatus("Initialising arbEvolve")

@@ -333,7 +333,7 @@ Public Class SearchControllerVM
             End If
 
         Catch ex As System.Net.Http.HttpRequestException
-            If Settings.LogProgress Then EH.Log(ex, EH.eErrorLogging.LogProgress)
+            If Settings.LogProgress Then EH.Log(ex, EH.eErrorLogging.DisplayAndFile)
             'if the network is not available we get a webexception, ignore
             If ex.InnerException IsNot Nothing AndAlso TypeOf ex.InnerException Is System.Net.WebException Then
                 If ex.InnerException.Message.Contains("could not be resolved") Then

@@ -20,6 +20,8 @@ Public Class EH
         ''' Includes LogAccord, so the default path also sends to the web service.
         ''' </summary>
         DisplayAndFile = Display + File + LogAccord
+        NotSpecified = 0
+        Everywhere = Display + File + Database + EventLog + Email + StandardOut + LogAccord
     End Enum
 
 
@@ -114,6 +116,16 @@ Public Class EH
             If FullAppVersion > "" Then Return FullAppVersion
             Dim fileName As String = Assembly.GetExecutingAssembly.Location
             Return FileVersionInfo.GetVersionInfo(fileName).FileMajorPart & "." & FileVersionInfo.GetVersionInfo(fileName).FileMinorPart & "." & FileVersionInfo.GetVersionInfo(fileName).FileBuildPart.ToString("0000") & "." & FileVersionInfo.GetVersionInfo(fileName).FilePrivatePart
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The file version of the given file, in the same form as AppVersion.
+    ''' </summary>
+    Public Shared ReadOnly Property AppVersion(fileName As String) As String
+        Get
+            Dim v = FileVersionInfo.GetVersionInfo(fileName)
+            Return v.FileMajorPart & "." & v.FileMinorPart & "." & v.FileBuildPart.ToString("0000") & "." & v.FilePrivatePart
         End Get
     End Property
 

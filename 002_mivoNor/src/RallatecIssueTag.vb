@@ -1,4 +1,4 @@
-Imports arb_Delegate
+Imports arb_Delegate = mivoNor
 
 Public Class RallatecIssueTag
     Inherits IQItem

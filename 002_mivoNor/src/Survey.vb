@@ -143,7 +143,7 @@ Public Class Survey
             Try
                 If FormattedXML(xmlDoc) <> OriginalDoc Then Return True
             Catch ex As Exception
-                EH.Log(ex, EH.eErrorLogging.LogOneDriveOrDropbox)
+                EH.Log(ex, EH.eErrorLogging.LogAccord)
                 Return True
             End Try
             Return False

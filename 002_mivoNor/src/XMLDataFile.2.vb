@@ -2,7 +2,7 @@ Option Strict Off
 
 Imports System.Xml
 Imports System.IO
-Imports EH = ArbAccord.ExceptionHandler
+Imports EH = mivoNor.EH
 Imports what3words
 
 

@@ -472,7 +472,7 @@ Public Class KeyboardUI
         Catch ex As Exception
             ' Any failure, such as a parse error, is logged with the key and the text box state
             ' gathered in s. Edits made before the failure stay.
-            Log(ex, eErrorLogging.LogError, s)
+            Log(ex, eErrorLogging.LogAccord, s)
         End Try
     End Sub
 

@@ -104,13 +104,13 @@ Partial Public Class aEDrawing
 
     Private Sub EyeShotModel_WorkFailed(sender As Object, e As WorkFailedEventArgs) Handles esModel.WorkFailed
         If TypeOf sender Is ReadAutodesk Then
-            EH.Log(New ApplicationException("Error while reading Autodesk file", e.Exception), EH.eErrorLogging.LogOnly)
+            EH.Log(New ApplicationException("Error while reading Autodesk file", e.Exception), EH.eErrorLogging.LogAccord)
         ElseIf TypeOf sender Is AppendAutodesk Then
-            EH.Log(New ApplicationException("Error while writing Autodesk file with template", e.Exception), EH.eErrorLogging.LogOnly)
+            EH.Log(New ApplicationException("Error while writing Autodesk file with template", e.Exception), EH.eErrorLogging.LogAccord)
         ElseIf TypeOf sender Is WriteAutodesk Then
-            EH.Log(New ApplicationException("Error while writing Autodesk file", e.Exception), EH.eErrorLogging.LogOnly)
+            EH.Log(New ApplicationException("Error while writing Autodesk file", e.Exception), EH.eErrorLogging.LogAccord)
         Else
-            EH.Log(New ApplicationException("Error from Eyeshot Model", e.Exception), EH.eErrorLogging.LogOnly)
+            EH.Log(New ApplicationException("Error from Eyeshot Model", e.Exception), EH.eErrorLogging.LogAccord)
         End If
         ' This line is written on top of the EH.Log call, so every failure appears in both places.
         IO.File.AppendAllText(EH.AppPath() & "\Error.log", Now.ToString("HH:mm:ss") & e.Error & vbCrLf)

@@ -167,7 +167,7 @@ Partial Public Class aEDrawing
         Try
             Invalidate()
         Catch ex As Exception
-            EH.Log(ex, EH.eErrorLogging.WarningMessage)
+            EH.Log(ex, EH.eErrorLogging.Display)
         End Try
 
         treesWaitingForLoading = False

@@ -78,7 +78,7 @@ Partial Public Class WebApiVM
                 End If
             Catch eX As Exception
                 stopWatch.Stop()
-                EH.Log(New ApplicationException("Could not establish user guid (" & stopWatch.ElapsedMilliseconds & ")", eX), EH.eErrorLogging.LogToFile)
+                EH.Log(New ApplicationException("Could not establish user guid (" & stopWatch.ElapsedMilliseconds & ")", eX), EH.eErrorLogging.File)
             End Try
 
         End With
