@@ -201,14 +201,14 @@ Partial Public Class WebApiVM
                   End If
                 Next
               Next
-              If result.response IsNot Nothing Then
+              If result.respone IsNot Nothing Then
                 ' A positive success value is treated as a server-side error.
-                If result.response.success > 0 Then
+                If result.respone.success > 0 Then
                   bError = True
                   ' In VB a Nothing string compares equal to "", so the first message gets no
                   ' leading newline.
                   If msg > "" Then msg &= vbNewLine
-                  msg &= result.response.errorMessage
+                  msg &= result.respone.errorMessage
                 End If
               End If
             Else
@@ -232,11 +232,11 @@ Partial Public Class WebApiVM
             End If
           Next
         Next
-        If result.response IsNot Nothing Then
-          If result.response.success > 0 Then
+        If result.respone IsNot Nothing Then
+          If result.respone.success > 0 Then
             bError = True
             If msg > "" Then msg += vbNewLine
-            msg &= result.response.errorMessage
+            msg &= result.respone.errorMessage
           End If
         End If
       Else

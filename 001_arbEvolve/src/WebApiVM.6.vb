@@ -390,8 +390,8 @@ Partial Public Class WebApiVM
 
         ' Any value of success above zero is treated as a server-side failure, and the server's
         ' errorMessage is raised. Zero or below counts as success and leads to the merge.
-        If postData.response.success > 0 Then
-            Throw New ReferenceDataSynchronisationException(postData.response.errorMessage)
+        If postData.respone.success > 0 Then
+            Throw New ReferenceDataSynchronisationException(postData.respone.errorMessage)
         Else
             MergeReferenceData(postData.full, True)
             Return dbStatic

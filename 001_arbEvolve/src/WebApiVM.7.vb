@@ -80,7 +80,7 @@ Partial Public Class WebApiVM
         Return Await ApiRequest("/api/inspection/", api, "upload survey", True)
     End Function
 
-    Private Async Function ApiRunReport(report As Report) As Task(Of DataSet)
+    Private Async Function ApiRunReport(report As mivoNor.Report) As Task(Of DataSet)
         Dim r = Await ApiRequest("/api/report/", New ReportRun With {.reportID = report.ID}, "run report")
         Return r.data
     End Function

@@ -7,7 +7,7 @@ Namespace webApi
     ''' by the calling code.
     ''' </summary>
     Public Class TreeWork
-        Implements IQItem
+        Inherits IQItem
         Public Sub New()
 
             ' The comments list starts empty, so a new record can have comments added without a
@@ -447,10 +447,10 @@ Namespace webApi
         Private _modifiedByUserID As Integer
 
         ''' <summary>
-        ''' Implements IQItem.isSaved. Changing any other property does not reset this flag, so it
-        ''' has to be cleared by whoever edits the record.
+        ''' Changing any other property does not reset this flag, so it has to be cleared by whoever
+        ''' edits the record.
         ''' </summary>
-        Public Property isSaved() As Boolean Implements IQItem.isSaved
+        Public Property isSaved() As Boolean
             Get
                 Return _isSaved
             End Get

@@ -1,14 +1,14 @@
 Namespace webApi
     Public Class Work
-        Implements IQItem
+        Inherits IQItem
 
-        Public Property workShortName As String Implements IQItem.workShortName
-        Public Property workDescription As String Implements IQItem.workDescription
-        Public Property workInput As String Implements IQItem.workInput
-        Public Property workKey As String Implements IQItem.workKey
-        Public Property noFurtherAction As Boolean Implements IQItem.noFurtherAction
-        Public Property isDefault As Boolean Implements IQItem.isDefault
-        Public Property isDeleted As Boolean Implements IQItem.isDeleted
+        Public Property workShortName As String
+        Public Property workDescription As String
+        Public Property workInput As String
+        Public Property workKey As String
+        Public Property noFurtherAction As Boolean
+        Public Property isDefault As Boolean
+        Public Property isDeleted As Boolean
         ''' <summary>
         ''' Each Work starts with its own empty options collection, so options is never Nothing
         ''' unless a caller assigns Nothing through the setter.

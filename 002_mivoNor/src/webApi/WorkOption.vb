@@ -1,15 +1,12 @@
 Namespace webApi
 
     Public Class WorkOption
-        Implements IQItem
+        Inherits IQItem
 
 
-        ''' <summary>
-        ''' These three also serve as the IQItem Id, ShortName and Description members.
-        ''' </summary>
-        Public Property workID As Integer Implements IQItem.Id
-        Public Property workOptionShortName As String Implements IQItem.ShortName
-        Public Property workOptionDescription As String Implements IQItem.Description
+        Public Property workID As Integer
+        Public Property workOptionShortName As String
+        Public Property workOptionDescription As String
 
 
         Public Property workOptionInput As String
