@@ -812,10 +812,10 @@ Partial Public Class Tree
                 Dim countX As Double
                 Dim sumY As Double
                 Dim countY As Double
-                For Each location In LocationPoints
-                    sumX += location.Point.X
+                For Each location1 In LocationPoints
+                    sumX += location1.Point.X
                     countX += 1
-                    sumY += location.Point.Y
+                    sumY += location1.Point.Y
                     countY += 1
                 Next
                 Dim offset As New Windows.Point(sumX / countX, sumY / countY)

@@ -326,9 +326,9 @@ Partial Public Class Tree
         ' Must be set before nTree.TreeWorks is used below, because that collection takes
         ' CurrentTreeSurvey when it is first created.
         nTree.CurrentTreeSurvey = nTS
-        For Each TS In Species
+        For Each TS1 In Species
             Dim nTS2 As New TreeSpecies(nTree)
-            nTS2.Species = TS.Species
+            nTS2.Species = TS1.Species
             nTree.Species.Add(nTS2)
         Next
         nTree.IsToPlot = IsToPlot

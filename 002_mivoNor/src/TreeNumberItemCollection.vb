@@ -10,9 +10,9 @@ Public MustInherit Class TreeNumberItemCollection(Of T As TreeSurveyNumberValueI
 
             ' Only positive TreeNo values mark individual trees; 0, -1 and -2 hold the group's
             ' average, minimum and maximum.
-            For Each item In Me
+            For Each item1 In Me
 
-                If item.TreeNo > 0 Then
+                If item1.TreeNo > 0 Then
                     Return True
                 End If
             Next
@@ -25,9 +25,9 @@ Public MustInherit Class TreeNumberItemCollection(Of T As TreeSurveyNumberValueI
             If TreeSurvey.Tree.IsGroupOfTrees = False Then Return False
 
 
-            For Each item In Me
+            For Each item1 In Me
 
-                If item.TreeNo = 0 Then
+                If item1.TreeNo = 0 Then
                     Return True
                 End If
             Next
@@ -39,9 +39,9 @@ Public MustInherit Class TreeNumberItemCollection(Of T As TreeSurveyNumberValueI
         Get
             If TreeSurvey.Tree.IsGroupOfTrees = False Then Return Nothing
 
-            For Each item In Me
-                If item.TreeNo = 0 Then
-                    Return item
+            For Each item1 In Me
+                If item1.TreeNo = 0 Then
+                    Return item1
                 End If
             Next
             Return Nothing
@@ -55,9 +55,9 @@ Public MustInherit Class TreeNumberItemCollection(Of T As TreeSurveyNumberValueI
         Get
             If TreeSurvey.Tree.IsGroupOfTrees = False Then Return Nothing
 
-            For Each item In Me
-                If item.TreeNo = 0 Then
-                    Return item.Value
+            For Each item1 In Me
+                If item1.TreeNo = 0 Then
+                    Return item1.Value
                 End If
             Next
             Return Nothing

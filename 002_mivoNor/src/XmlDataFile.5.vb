@@ -238,7 +238,7 @@ Partial Public Class XmlDataFile
         Return itmNODE
     End Function
 
-    Private Shared Function LoadLayerTranslation(ref As miderexDBStatic, node As XmlNode) As LayerTranslation
+    Private Shared Function LoadLayerTranslation(ref As arbDBStatic, node As XmlNode) As LayerTranslation
         Dim itm As New LayerTranslation
         itm.Key = GetAttribute(node, itm.XMLKey)
         ' The description is stored under the attribute name "Translate", and SaveLayerTranslation
@@ -258,7 +258,7 @@ Partial Public Class XmlDataFile
         SetAttribute(node, "LineType", itm.LineType)
     End Sub
 
-    Private Shared Function LoadRPAStep(ref As miderexDBStatic, node As XmlNode) As RPAStep
+    Private Shared Function LoadRPAStep(ref As arbDBStatic, node As XmlNode) As RPAStep
         Dim itm As New RPAStep
         itm.RangeFrom = GetAttributeDouble(node, "RangeFrom")
         itm.RangeTo = GetAttributeDouble(node, "RangeTo")
@@ -272,17 +272,17 @@ Partial Public Class XmlDataFile
         SetAttribute(node, "RangeOutput", itm.RangeOutput)
     End Sub
 
-    Private Shared Function LoadCommentSummary(ref As miderexDBStatic, node As XmlNode) As CommentSummary
+    Private Shared Function LoadCommentSummary(ref As arbDBStatic, node As XmlNode) As CommentSummary
         Dim itm As New CommentSummary
         Dim errors As New List(Of String)
         ' These lookups gather errors in a local list that is not returned, so a code that fails
         ' to resolve is not reported to the caller.
-        itm.Quality = GetAttribute(Of Quality)(node, "Quality", ref.Qualities, aEStatic.MiderexStaticData.Qualities, errors, False)
-        itm.Potential = GetAttribute(Of Potential)(node, "Potential", ref.Potentials, aEStatic.MiderexStaticData.Potentials, errors, False)
+        itm.Quality = GetAttribute(Of Quality)(node, "Quality", ref.Qualities, aEStatic.ArbStaticData.Qualities, errors, False)
+        itm.Potential = GetAttribute(Of Potential)(node, "Potential", ref.Potentials, aEStatic.ArbStaticData.Potentials, errors, False)
         ' LandscapeValue and CulturalValue are stored as "Value" and "Cultural", the same names
         ' used by the QVC and QVP checks.
-        itm.LandscapeValue = GetAttribute(Of LandscapeValue)(node, "Value", ref.LandscapeValues, aEStatic.MiderexStaticData.LandscapeValues, errors, False)
-        itm.CulturalValue = GetAttribute(Of CulturalValue)(node, "Cultural", ref.CulturalValues, aEStatic.MiderexStaticData.CulturalValues, errors, False)
+        itm.LandscapeValue = GetAttribute(Of LandscapeValue)(node, "Value", ref.LandscapeValues, aEStatic.ArbStaticData.LandscapeValues, errors, False)
+        itm.CulturalValue = GetAttribute(Of CulturalValue)(node, "Cultural", ref.CulturalValues, aEStatic.ArbStaticData.CulturalValues, errors, False)
         itm.CommentSummary = GetAttribute(node, "Comment")
         Return itm
     End Function
@@ -295,13 +295,13 @@ Partial Public Class XmlDataFile
         SetAttribute(xml, "Comment", itm.CommentSummary)
     End Sub
 
-    Private Shared Function LoadPSVCheck(ref As miderexDBStatic, node As XmlNode) As PSVCheck
+    Private Shared Function LoadPSVCheck(ref As arbDBStatic, node As XmlNode) As PSVCheck
         Dim itm As New PSVCheck
         Dim errors As New List(Of String)
-        itm.Quality = GetAttribute(Of Quality)(node, "Quality", ref.Qualities, aEStatic.MiderexStaticData.Qualities, errors, False)
-        itm.Physiology = GetAttribute(Of Physiology)(node, "Physiology", ref.Physiologies, aEStatic.MiderexStaticData.Physiologies, errors, False)
+        itm.Quality = GetAttribute(Of Quality)(node, "Quality", ref.Qualities, aEStatic.ArbStaticData.Qualities, errors, False)
+        itm.Physiology = GetAttribute(Of Physiology)(node, "Physiology", ref.Physiologies, aEStatic.ArbStaticData.Physiologies, errors, False)
         ' Structural is stored under the attribute name "Structure", matching SavePSVCheck.
-        itm.Structural = GetAttribute(Of Structural)(node, "Structure", ref.Structurals, aEStatic.MiderexStaticData.Structurals, errors, False)
+        itm.Structural = GetAttribute(Of Structural)(node, "Structure", ref.Structurals, aEStatic.ArbStaticData.Structurals, errors, False)
         Return itm
     End Function
 
@@ -312,13 +312,13 @@ Partial Public Class XmlDataFile
         SetAttribute(xml, "Structure", DirectCast(itm.Structural, IQStaticItem))
     End Sub
 
-    Private Shared Function LoadQVCCheck(ref As miderexDBStatic, node As XmlNode) As QVCCheck
+    Private Shared Function LoadQVCCheck(ref As arbDBStatic, node As XmlNode) As QVCCheck
         Dim itm As New QVCCheck
         Dim errors As New List(Of String)
-        itm.Quality = GetAttribute(Of Quality)(node, "Quality", ref.Qualities, aEStatic.MiderexStaticData.Qualities, errors, False)
-        itm.LandscapeValue = GetAttribute(Of LandscapeValue)(node, "Value", ref.LandscapeValues, aEStatic.MiderexStaticData.LandscapeValues, errors, False)
-        itm.CulturalValue = GetAttribute(Of CulturalValue)(node, "Cultural", ref.CulturalValues, aEStatic.MiderexStaticData.CulturalValues, errors, False)
-        itm.SubCategory = GetAttribute(Of SubCategory)(node, "SubCategory", ref.SubCategories, aEStatic.MiderexStaticData.SubCategories, errors, False)
+        itm.Quality = GetAttribute(Of Quality)(node, "Quality", ref.Qualities, aEStatic.ArbStaticData.Qualities, errors, False)
+        itm.LandscapeValue = GetAttribute(Of LandscapeValue)(node, "Value", ref.LandscapeValues, aEStatic.ArbStaticData.LandscapeValues, errors, False)
+        itm.CulturalValue = GetAttribute(Of CulturalValue)(node, "Cultural", ref.CulturalValues, aEStatic.ArbStaticData.CulturalValues, errors, False)
+        itm.SubCategory = GetAttribute(Of SubCategory)(node, "SubCategory", ref.SubCategories, aEStatic.ArbStaticData.SubCategories, errors, False)
         Return itm
     End Function
 
@@ -329,7 +329,7 @@ Partial Public Class XmlDataFile
         SetAttribute(xml, "SubCategory", DirectCast(itm.SubCategory, IQStaticItem))
     End Sub
 
-    Private Shared Function LoadSite(ref As miderexDBStatic, itm As Site, node As XmlNode, errors As List(Of String)) As Site
+    Private Shared Function LoadSite(ref As arbDBStatic, itm As Site, node As XmlNode, errors As List(Of String)) As Site
         itm.xmlNode = node
         LoadIDs(node, itm.ID, itm.TS, itm.SiteGUID)
         itm.SiteName = GetAttribute(node, "SiteName")
@@ -342,10 +342,10 @@ Partial Public Class XmlDataFile
         itm.MapFileName = GetAttribute(node, "MapFileName")
         itm.ImageFileName = GetAttribute(node, "ImageFileName")
         itm.LocationNotes = GetAttribute(node, "LocationNotes")
-        itm.SoilType = LoadIfData(Of SoilType)(itm.SoilType, GetAttribute(Of SoilType)(node, "SoilType", ref.SoilTypes, aEStatic.MiderexStaticData.SoilTypes, errors, False))
-        itm.ResponsibleTeam = LoadIfData(Of ResponsibleTeam)(itm.ResponsibleTeam, GetAttribute(Of ResponsibleTeam)(node, "ResponsibleTeam", ref.ResponsibleTeams, aEStatic.MiderexStaticData.ResponsibleTeams, errors, False))
-        itm.Organisation = LoadIfData(Of Organisation)(itm.Organisation, GetAttribute(Of Organisation)(node, "Organisation", ref.Organisations, aEStatic.MiderexStaticData.Organisations, errors, False))
-        itm.RiskRating = LoadIfData(Of RiskRating)(itm.RiskRating, GetAttribute(Of RiskRating)(node, "RiskRating", ref.RiskRatings, aEStatic.MiderexStaticData.RiskRatings, errors, False))
+        itm.SoilType = LoadIfData(Of SoilType)(itm.SoilType, GetAttribute(Of SoilType)(node, "SoilType", ref.SoilTypes, aEStatic.ArbStaticData.SoilTypes, errors, False))
+        itm.ResponsibleTeam = LoadIfData(Of ResponsibleTeam)(itm.ResponsibleTeam, GetAttribute(Of ResponsibleTeam)(node, "ResponsibleTeam", ref.ResponsibleTeams, aEStatic.ArbStaticData.ResponsibleTeams, errors, False))
+        itm.Organisation = LoadIfData(Of Organisation)(itm.Organisation, GetAttribute(Of Organisation)(node, "Organisation", ref.Organisations, aEStatic.ArbStaticData.Organisations, errors, False))
+        itm.RiskRating = LoadIfData(Of RiskRating)(itm.RiskRating, GetAttribute(Of RiskRating)(node, "RiskRating", ref.RiskRatings, aEStatic.ArbStaticData.RiskRatings, errors, False))
 
         itm.IsConservationArea = GetAttributeBoolean(node, "IsConservationArea")
 
@@ -385,7 +385,7 @@ Partial Public Class XmlDataFile
         SetAttribute(node, "IsConservationArea", itm.IsConservationArea)
     End Sub
 
-    Private Shared Function LoadSiteStatic(ref As miderexDBStatic, siteNode As XmlNode) As Site
+    Private Shared Function LoadSiteStatic(ref As arbDBStatic, siteNode As XmlNode) As Site
         Return LoadSiteStatic(ref, siteNode, New List(Of String))
     End Function
 
@@ -393,7 +393,7 @@ Partial Public Class XmlDataFile
     ''' Reads the reference-list form of a site. This form carries CTI, MapLocation, GridRef and
     ''' IsDeleted, which LoadSite does not read, and it stores no map or image file names.
     ''' </summary>
-    Private Shared Function LoadSiteStatic(ref As miderexDBStatic, node As XmlNode, errors As List(Of String)) As Site
+    Private Shared Function LoadSiteStatic(ref As arbDBStatic, node As XmlNode, errors As List(Of String)) As Site
         Dim itm As New Site
         itm.ID = GetAttributeInteger(node, "ID")
         itm.SiteName = GetAttribute(node, "SiteName")
@@ -404,10 +404,10 @@ Partial Public Class XmlDataFile
         itm.Address4 = GetAttribute(node, "Address4")
         itm.PostCode = GetAttribute(node, "PostCode")
         itm.LocationNotes = GetAttribute(node, "LocationNotes")
-        itm.RiskRating = GetAttribute(Of RiskRating)(node, "RiskRating", ref.RiskRatings, aEStatic.MiderexStaticData.RiskRatings, errors, True)
-        itm.ResponsibleTeam = GetAttribute(Of ResponsibleTeam)(node, "ResponsibleTeam", ref.ResponsibleTeams, aEStatic.MiderexStaticData.ResponsibleTeams, errors, True)
-        itm.Organisation = GetAttribute(Of Organisation)(node, "Organisation", ref.Organisations, aEStatic.MiderexStaticData.Organisations, errors, True)
-        itm.SoilType = GetAttribute(Of SoilType)(node, "SoilType", ref.SoilTypes, aEStatic.MiderexStaticData.SoilTypes, errors, True)
+        itm.RiskRating = GetAttribute(Of RiskRating)(node, "RiskRating", ref.RiskRatings, aEStatic.ArbStaticData.RiskRatings, errors, True)
+        itm.ResponsibleTeam = GetAttribute(Of ResponsibleTeam)(node, "ResponsibleTeam", ref.ResponsibleTeams, aEStatic.ArbStaticData.ResponsibleTeams, errors, True)
+        itm.Organisation = GetAttribute(Of Organisation)(node, "Organisation", ref.Organisations, aEStatic.ArbStaticData.Organisations, errors, True)
+        itm.SoilType = GetAttribute(Of SoilType)(node, "SoilType", ref.SoilTypes, aEStatic.ArbStaticData.SoilTypes, errors, True)
         itm.IsConservationArea = GetAttributeBoolean(node, "IsConservationArea")
         itm.CTIRating = GetAttributeDouble(node, "CTI")
         itm.SiteMapLocation = GetAttribute(node, "MapLocation")
@@ -443,18 +443,18 @@ Partial Public Class XmlDataFile
         SetAttribute(node, "IsDeleted", itm.IsDeleted)
     End Sub
 
-    Private Shared Function LoadAreaStatic(ref As miderexDBStatic, node As XmlNode) As Area
+    Private Shared Function LoadAreaStatic(ref As arbDBStatic, node As XmlNode) As Area
         Return LoadAreaStatic(ref, node, New List(Of String))
     End Function
 
-    Private Shared Function LoadAreaStatic(ref As miderexDBStatic, node As XmlNode, errors As List(Of String)) As Area
+    Private Shared Function LoadAreaStatic(ref As arbDBStatic, node As XmlNode, errors As List(Of String)) As Area
         Dim itm As New Area
         LoadIDs(node, itm.ID, itm.TS, itm.AreaGUID)
         itm.AreaName = GetAttribute(node, "AreaName")
         ' The site link is read from the "Site" attribute and not from a node of its own.
         itm.SiteID = GetAttributeInteger(node, XML_SURVEY_DESCRIPTIONS)
         itm.RiskRatingID = GetAttributeInteger(node, "RiskRating")
-        itm.SoilType = GetAttribute(Of SoilType)(node, "SoilType", ref.SoilTypes, aEStatic.MiderexStaticData.SoilTypes, errors, False)
+        itm.SoilType = GetAttribute(Of SoilType)(node, "SoilType", ref.SoilTypes, aEStatic.ArbStaticData.SoilTypes, errors, False)
         ' Uses the nullable reader, so an area can leave conservation status unset and take no
         ' value of its own.
         itm.IsConservationArea = GetAttributeBooleanNull(node, "IsConservationArea")
@@ -526,13 +526,13 @@ Partial Public Class XmlDataFile
     End Sub
 
 
-    Private Shared Function LoadQVPCheck(ref As miderexDBStatic, node As XmlNode) As QVPCheck
+    Private Shared Function LoadQVPCheck(ref As arbDBStatic, node As XmlNode) As QVPCheck
         Dim itm As New QVPCheck
         Dim errors As New List(Of String)
-        itm.Quality = GetAttribute(Of Quality)(node, "Quality", ref.Qualities, aEStatic.MiderexStaticData.Qualities, errors, False)
-        itm.LandscapeValue = GetAttribute(Of LandscapeValue)(node, "Value", ref.LandscapeValues, aEStatic.MiderexStaticData.LandscapeValues, errors, False)
-        itm.Potential = GetAttribute(Of Potential)(node, "Potential", ref.Potentials, aEStatic.MiderexStaticData.Potentials, errors, False)
-        itm.Category = GetAttribute(Of Category)(node, "Category", ref.Categories, aEStatic.MiderexStaticData.Categories, errors, False)
+        itm.Quality = GetAttribute(Of Quality)(node, "Quality", ref.Qualities, aEStatic.ArbStaticData.Qualities, errors, False)
+        itm.LandscapeValue = GetAttribute(Of LandscapeValue)(node, "Value", ref.LandscapeValues, aEStatic.ArbStaticData.LandscapeValues, errors, False)
+        itm.Potential = GetAttribute(Of Potential)(node, "Potential", ref.Potentials, aEStatic.ArbStaticData.Potentials, errors, False)
+        itm.Category = GetAttribute(Of Category)(node, "Category", ref.Categories, aEStatic.ArbStaticData.Categories, errors, False)
         ' "L" and "S" are short forms for sizes 150 and 0. Any other value is read as a plain
         ' number, and the save below writes back the same short forms.
         If GetAttribute(node, "Size") = "L" Then
