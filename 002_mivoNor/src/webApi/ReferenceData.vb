@@ -287,15 +287,51 @@ Public Class LandscapeValue : Inherits IQItem
     Public Class Collection : Inherits IQItem.Collection(Of LandscapeValue) : End Class
 End Class
 Public Class LeafType : Inherits IQItem
+    Public Property leafTypeDescription As String
+    Public Property leafTypeKey As String
+    Public Property isDefault As Boolean
+    Public Property isDeleted As Boolean
+    Public Property tS As Byte()
+    Public Property createdDate As Date
+    Public Property createdByUserID As Integer
+    Public Property modifiedDate As Date
+    Public Property modifiedByUserID As Integer
     Public Class Collection : Inherits IQItem.Collection(Of LeafType) : End Class
 End Class
 Public Class Location : Inherits IQItem
+    Public Property locationDescription As String
+    Public Property locationKey As String
+    Public Property isDefault As Boolean
+    Public Property isDeleted As Boolean
+    Public Property tS As Byte()
+    Public Property createdDate As Date
+    Public Property createdByUserID As Integer
+    Public Property modifiedDate As Date
+    Public Property modifiedByUserID As Integer
     Public Class Collection : Inherits IQItem.Collection(Of Location) : End Class
 End Class
 Public Class LocationReferencePoint : Inherits IQItem
+    Public Property locationReferencePointDescription As String
+    Public Property locationReferencePointKey As String
+    Public Property isDefault As Boolean
+    Public Property isDeleted As Boolean
+    Public Property tS As Byte()
+    Public Property createdDate As Date
+    Public Property createdByUserID As Integer
+    Public Property modifiedDate As Date
+    Public Property modifiedByUserID As Integer
     Public Class Collection : Inherits IQItem.Collection(Of LocationReferencePoint) : End Class
 End Class
 Public Class Obstacle : Inherits IQItem
+    Public Property obstacleDescription As String
+    Public Property obstacleKey As String
+    Public Property isDefault As Boolean
+    Public Property isDeleted As Boolean
+    Public Property tS As Byte()
+    Public Property createdDate As Date
+    Public Property createdByUserID As Integer
+    Public Property modifiedDate As Date
+    Public Property modifiedByUserID As Integer
     Public Class Collection : Inherits IQItem.Collection(Of Obstacle) : End Class
 End Class
 Public Class Ownership : Inherits IQItem
@@ -645,12 +681,40 @@ Public Class TreeType : Inherits IQItem
     Public Class Collection : Inherits IQItem.Collection(Of TreeType) : End Class
 End Class
 Public Class Visibility : Inherits IQItem
+    Public Property visibilityDescription As String
+    Public Property visibilityKey As String
+    Public Property isDefault As Boolean
+    Public Property isDeleted As Boolean
+    Public Property tS As Byte()
+    Public Property createdDate As Date
+    Public Property createdByUserID As Integer
+    Public Property modifiedDate As Date
+    Public Property modifiedByUserID As Integer
     Public Class Collection : Inherits IQItem.Collection(Of Visibility) : End Class
 End Class
 Public Class WaterDemand : Inherits IQItem
+    Public Property waterDemandDescription As String
+    Public Property waterDemandKey As String
+    Public Property isDefault As Boolean
+    Public Property isDeleted As Boolean
+    Public Property tS As Byte()
+    Public Property createdDate As Date
+    Public Property createdByUserID As Integer
+    Public Property modifiedDate As Date
+    Public Property modifiedByUserID As Integer
     Public Class Collection : Inherits IQItem.Collection(Of WaterDemand) : End Class
 End Class
 Public Class Weather : Inherits IQItem
+    Public Property weatherShortName As String
+    Public Property weatherDescription As String
+    Public Property weatherKey As String
+    Public Property isDefault As Boolean
+    Public Property isDeleted As Boolean
+    Public Property tS As Byte()
+    Public Property createdDate As Date
+    Public Property createdByUserID As Integer
+    Public Property modifiedDate As Date
+    Public Property modifiedByUserID As Integer
     Public Class Collection : Inherits IQItem.Collection(Of Weather) : End Class
 End Class
 End Namespace

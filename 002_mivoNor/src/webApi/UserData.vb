@@ -1,6 +1,17 @@
 ' Users, organisations, security and reports.
 Namespace webApi
 Public Class User : Inherits IQItem
+    Public Property firstName As String
+    Public Property lastName As String
+    Public Property userInitials As String
+    Public Property userLogin As String
+    Public Property isDefault As Boolean
+    Public Property isDeleted As Boolean
+    Public Property tS As Byte()
+    Public Property createdDate As Date
+    Public Property createdByUserID As Integer
+    Public Property modifiedDate As Date
+    Public Property modifiedByUserID As Integer
     Public Class Collection : Inherits IQItem.Collection(Of User) : End Class
 End Class
 Public Class UserProfile : Inherits IQItem
@@ -9,6 +20,15 @@ Public Class UserProfile : Inherits IQItem
     Public Property isDeleted As Boolean
 End Class
 Public Class Organisation : Inherits IQItem
+    Public Property organisationName As String
+    Public Property organisationTypeFlag As Integer
+    Public Property isDefault As Boolean
+    Public Property isDeleted As Boolean
+    Public Property tS As Byte()
+    Public Property createdDate As Date
+    Public Property createdByUserID As Integer
+    Public Property modifiedDate As Date
+    Public Property modifiedByUserID As Integer
     Public Class Collection : Inherits IQItem.Collection(Of Organisation) : End Class
 End Class
 Public Class OrganisationTypeFlag : Inherits IQItem
