@@ -238,22 +238,6 @@ Partial Public Class ArbExcel
                 Public Delegate Function GetValue() As Object
             End Class
         End Class
-        Partial Class NamedRange
-            Inherits BaseItem
-
-            Public Property wkst
-            Public Property Range
-            Public OriginalColour As Nullable(Of Double)
-            Public ReadOnly Property NamedRangeName As String
-            Public ReadOnly Property RefersToName As String
-            Public ReadOnly Property ColumnLetter As String
-            Public ReadOnly Property Row As Integer
-            Public ReadOnly Property ExcelAddress As String
-            Public ReadOnly Property ParentName As String
-            Public ReadOnly Property WorksheetName As String
-            Public ReadOnly Property IsWorkbookScope As Boolean
-
-        End Class
     End Class
 
 End Class

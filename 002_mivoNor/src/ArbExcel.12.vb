@@ -53,6 +53,7 @@ Partial Public Class ArbExcel
 
             Public Property wkst As Object
             Public Property Range As Object
+            Public OriginalColour As Nullable(Of Double)
             Private Property NamedRangeName As String
             Private Property RefersToName As String
             Public Property ColumnLetter As String

@@ -8,66 +8,62 @@ Partial Public Class ArbExcel
   Partial Public Class ArbEvolveExcelOutput
     Partial Public Class wsColumns
 
-      Public Property TreeRiskZone As OutputColumn
-      Public Property RiskComments As OutputColumn
-      Public Property TreeRiskRating As OutputColumn
-      Public Property ISARisk As OutputColumn
-      Public Property ISAFailure As OutputColumn
-      Public Property ISAImpact As OutputColumn
-      Public Property ISAConsequence As OutputColumn
-      Public Property ISACategory As OutputColumn
       Public ReadOnly Property THREATSFailureScore As OutputColumn
+        Get
+          Return _THREATSFailureScore
+        End Get
+      End Property
       Public ReadOnly Property THREATSTargetScore As OutputColumn
+        Get
+          Return _THREATSTargetScore
+        End Get
+      End Property
       Public ReadOnly Property THREATSImpactScore As OutputColumn
+        Get
+          Return _THREATSImpactScore
+        End Get
+      End Property
       Public ReadOnly Property THREATSTotalScore As OutputColumn
+        Get
+          Return _THREATSTotalScore
+        End Get
+      End Property
       Public ReadOnly Property THREATSCategory As OutputColumn
+        Get
+          Return _THREATSCategory
+        End Get
+      End Property
       Public ReadOnly Property THREATSCode As OutputColumn
+        Get
+          Return _THREATSCode
+        End Get
+      End Property
 
-      Public Property WorksReqd As OutputColumn
-      Public Property Works As OutputColumn
-      Public Property WorksOnly As OutputColumn
-      Public Property WorksDetails As OutputColumn
-      Public Property WorksPriority As OutputColumn
-      Public Property WorksCompleted As OutputColumn
-      Public Property WorksPurpose As OutputColumn
-      Public Property WorksRepeatOptions As OutputColumn
-      Public Property WorksRequiredByDate As OutputColumn
-      Public Property WorksComments As OutputColumn
-      Public Property WorksCost As OutputColumn
-      Public Property WorksTime As OutputColumn
-      Public Property ReInspectionDate As OutputColumn
-      Public Property ReInspectionComments As OutputColumn
       Public ReadOnly Property InspectionDueDate As OutputColumn
+        Get
+          Return _InspectionDueDate
+        End Get
+      End Property
       Public ReadOnly Property WorksDueDate As OutputColumn
+        Get
+          Return _WorksDueDate
+        End Get
+      End Property
       Public ReadOnly Property InspectionStatus As OutputColumn
+        Get
+          Return _InspectionStatus
+        End Get
+      End Property
       Public ReadOnly Property WorksStatus As OutputColumn
+        Get
+          Return _WorksStatus
+        End Get
+      End Property
       Public ReadOnly Property WorksInspectionStatus As OutputColumn
-      Public Property CountBroadleaves As OutputColumn
-      Public Property CountConifers As OutputColumn
-      Public Property Surveyor As OutputColumn
-      Public Property SurveyorInitials As OutputColumn
-      Public Property SurveyDate As OutputColumn
-      Public Property SurveyType As OutputColumn
-      Public Property Weather As OutputColumn
-      Public Property Leaf As OutputColumn
-      Public Property SoilType As OutputColumn
-      Public Property SiteRiskRating As OutputColumn
-      Public Property Organisation As OutputColumn
-      Public Property Client As OutputColumn
-      Public Property JobNo As OutputColumn
-      Public Property SiteName As OutputColumn
-      Public Property Address As OutputColumn
-      Public Property Address1 As OutputColumn
-      Public Property Address2 As OutputColumn
-      Public Property Address3 As OutputColumn
-      Public Property Address4 As OutputColumn
-      Public Property PostCode As OutputColumn
-      Public Property Responsible As OutputColumn
-      Public Property SiteLocation As OutputColumn
-      Public Property SiteLocationNotes As OutputColumn
-      Public Property TPOReferences As OutputColumn
-      Public Property TPOTitles As OutputColumn
-      Public Property TPOs As OutputColumn
+        Get
+          Return _WorksInspectionStatus
+        End Get
+      End Property
 
       Public Sub InitialiseOutputs(wkbk As Object)
 
@@ -194,11 +190,6 @@ Partial Public Class ArbExcel
         Public setFirstRow As Boolean
         Public Property HeadingsAdjustment As Integer = 0
         Public Property Worksheet As Object
-        Public Property LastColumn As String
-        Public Property FirstRow As Integer = 1
-        Public Property LastRow As Integer = 1
-        Public Property FirstRowInitialised As Boolean = False
-        Public Property LastRowInitialised As Boolean = False
       End Class
 
     End Class

@@ -5,13 +5,9 @@ Imports Arb.ArbSecurity
 Partial Public Class XmlDataFile
 
 #Region " Translation Constants"
-    Private Const XML_TREE_NO As String = "No"
     Private Const XML_TREE_COMMENTS As String = "Com"
 
     Private Const XML_TAG_REQUIRED_FIELDS As String = "RequiredFields"
-    Private Const XML_TAG_COMMENT As String = "CustomComments"
-    Private Const XML_TAG_TARGETAREA As String = "CustomTargetAreas"
-    Private Const XML_TAG_RECOMMENDATION As String = "CustomRecommendations"
 #End Region
     Private Shared Sub LoadHeights(ByVal ref As arbDBStatic, ByVal treeSurvey As TreeSurvey, ByVal items As TreeHeight.Collection, ByVal xmlData As String)
 
