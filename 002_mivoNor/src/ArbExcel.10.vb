@@ -199,7 +199,7 @@ Partial Public Class ArbExcel
                If col IsNot Nothing Then col.Add(Me)
             End Sub
 
-            Public Sub New(ByVal fieldKey As FieldKeys, ByVal namedRange As String, ByVal col As Collection, ByVal isSingle As Boolean, ByVal description As String)
+            Public Sub New(ByVal fieldKey As FieldKeys, ByVal namedRange As String, Optional ByVal col As Collection = Nothing, Optional ByVal isSingle As Boolean = False, Optional ByVal description As String = Nothing)
                Me.FieldKey = fieldKey
                Me.NamedRange = namedRange
                If col IsNot Nothing Then col.Add(Me)

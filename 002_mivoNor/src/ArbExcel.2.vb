@@ -478,7 +478,7 @@ Partial Public Class ArbExcel
                         If tree.CurrentTreeSurvey.SubCategory IsNot Nothing AndAlso tree.CurrentTreeSurvey.SubCategory.Description() > "" Then
                             CatText &= vbLf & "(" & tree.CurrentTreeSurvey.SubCategory.Description & ")"
                             Columns.Category.SetValue(row, Function() CatText)
-                            For Each loc In Columns.Category.RangeOutputs
+                            For Each loc As wsColumns.OutputColumn.RangeOutput In Columns.Category.RangeOutputs
                                 ' The sub-category starts at character 3 only when CatText is one
                                 ' character long, because the cell text is CatText, a line feed,
                                 ' "(", the description and ")". For example, "B" with sub-category

@@ -1,4 +1,4 @@
-Imports arbDBStatic
+Imports mivoNor.arbDBStatic
 Partial Public Class ArbExcel
 
     Partial Public Class ArbEvolveExcelOutput

@@ -17,7 +17,7 @@ Partial Public Class ArbExcel
 
         ' The "[Dropbox]" token becomes the local folder before the existence check.
         templateFilename = Replace(templateFilename, "[Dropbox]", XmlDataFile.DropboxFolder())
-        If Not File.Exists(templateFilename) Then Throw New ValidationException("Could not find template '" & templateFilename & "'")
+        If Not IO.File.Exists(templateFilename) Then Throw New ValidationException("Could not find template '" & templateFilename & "'")
 
         Dim app
         Try
