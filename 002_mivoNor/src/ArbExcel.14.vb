@@ -73,10 +73,3 @@ Partial Public Class ArbExcel
 
 End Class
 
-''' <summary>
-''' A cell value written as text with a hyperlink to Address.
-''' </summary>
-Public Class ExcelHyperlink
-    Public Property Text As String
-    Public Property Address As String
-End Class
