@@ -93,7 +93,7 @@ Public Class MainWindow
     Public Sub New()
         Try
             InitializeComponent()
-            For Each s As String In Environment.GetCommandLineArgs()
+            For Each s As String In System.Environment.GetCommandLineArgs()
                 Select Case s
                     Case "/updated"
                         InitialiseDisplayMessage = "arbEvolve has been updated"

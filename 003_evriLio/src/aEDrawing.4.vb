@@ -302,7 +302,7 @@ Partial Public Class aEDrawing
         esModel.ScreenToPlane(RenderContextUtility.ConvertPoint(esModel.GetMousePosition(e)), Plane.XY, current)
         ' The view model gets the cursor position minus OriginOffset, so coordinates are shown
         ' relative to the site origin and not in raw drawing units.
-        If piCurrentMousePoint IsNot Nothing Then piCurrentMousePoint.SetValue(ViewModel, New Point(current.X - CDbl(OriginOffset.X), current.Y - CDbl(OriginOffset.Y)))
+        If piCurrentMousePoint IsNot Nothing Then piCurrentMousePoint.SetValue(ViewModel, New System.Windows.Point(current.X - CDbl(OriginOffset.X), current.Y - CDbl(OriginOffset.Y)))
 
         If e.LeftButton = Input.MouseButtonState.Pressed AndAlso esModel.ActionMode = actionType.None Then
             If esModel.ActiveViewport.ToolBar.Contains(RenderContextUtility.ConvertPoint(esModel.GetMousePosition(e))) Then Exit Sub
