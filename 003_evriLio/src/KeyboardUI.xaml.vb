@@ -110,7 +110,7 @@ Public Class KeyboardUI
         ' call skips the call while the field is Nothing.
         control = Nothing
         ' Collapsed, so the hidden keyboard takes no layout space.
-        keyboardGrid.Visibility = Windows.Visibility.Collapsed
+        keyboardGrid.Visibility = System.Windows.Visibility.Collapsed
     End Sub
 
 
@@ -130,7 +130,7 @@ Public Class KeyboardUI
 
         '-----check if we have to adjust them
 
-        keyboardGrid.Visibility = Windows.Visibility.Visible
+        keyboardGrid.Visibility = System.Windows.Visibility.Visible
 
         Try
             ' These labels are sent as key text, so they set the amount. With centimetres this
@@ -192,7 +192,7 @@ Public Class KeyboardUI
     ''' The key value is the button text, or its ToolTip when the content is an Image. Buttons with
     ''' text content send that text, not the ToolTip.
     ''' </summary>
-    Public Sub KeyPressEvent(sender As Object, e As Windows.RoutedEventArgs)
+    Public Sub KeyPressEvent(sender As Object, e As System.Windows.RoutedEventArgs)
         Dim button As Button = TryCast(sender, Button)
         If TypeOf button.Content Is Image AndAlso button.ToolTip IsNot Nothing Then
             KeyPressEvent(button.ToolTip.ToString)
@@ -208,7 +208,7 @@ Public Class KeyboardUI
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Public Sub KeyDoublePressEvent(sender As Object, e As Windows.RoutedEventArgs)
+    Public Sub KeyDoublePressEvent(sender As Object, e As System.Windows.RoutedEventArgs)
         Dim button As Button = TryCast(sender, Button)
         ' A double click toggles caps lock whichever letter key was pressed.
         KeyPressEvent("cap")

@@ -51,8 +51,8 @@ Partial Public Class aEDrawing
     ''' <summary>
     ''' The comparer returns 0 only when both width and height match, and 1 otherwise.
     ''' </summary>
-    Dim piArea As New ViewModelHelper(Of Windows.Size)(NameOf(Area), Me, Function(x, y) If(x.Width = y.Width And x.Height = y.Height, 0, 1))
-    Public Property Area As Windows.Size
+    Dim piArea As New ViewModelHelper(Of System.Windows.Size)(NameOf(Area), Me, Function(x, y) If(x.Width = y.Width And x.Height = y.Height, 0, 1))
+    Public Property Area As System.Windows.Size
         Get
             Return piArea.GetValue()
         End Get
