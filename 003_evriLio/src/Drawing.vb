@@ -298,12 +298,11 @@ Partial Public Class aEDrawing
     Public Structure XYPoint
         Public X As Double
         Public Y As Double
+        Public Sub New(x As Double, y As Double)
+            Me.X = x
+            Me.Y = y
+        End Sub
     End Structure
-
-    Private Enum Schemes
-        BS5837
-        THREATS
-    End Enum
 
 End Class
 Public Class ICircle

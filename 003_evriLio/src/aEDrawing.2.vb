@@ -182,7 +182,7 @@ Partial Public Class aEDrawing
             ed.Color = EntityLayers(ed)
         Next
 
-        Dim entLayers As New List(Of Layer)
+        Dim entLayers As New List(Of devDept.Eyeshot.Layer)
 
         ' Store new list of points to save
         If lstDisplayPoints IsNot Nothing Then
@@ -217,7 +217,7 @@ Partial Public Class aEDrawing
             ' reference-circle layer, or if it is the Points layer. The removed layers are kept in
             ' entLayers so they can be re-added.
             If Not (cLayer.Entities <> 0 AndAlso cLayer.LayerName <> Layer_ReferenceCircles) OrElse cLayer.LayerName = Layer_Points Then
-                Dim removedLayer As Layer = esModel.Layers(cLayer.LayerName)
+                Dim removedLayer As devDept.Eyeshot.Layer = esModel.Layers(cLayer.LayerName)
 
                 entLayers.Add(removedLayer)
                 esModel.Layers.Remove(removedLayer)

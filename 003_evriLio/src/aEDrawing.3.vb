@@ -132,13 +132,13 @@ Partial Public Class aEDrawing
                             End If
                         Next
                         If alreadyAdded = False Then
-                            Dim lyr As New Layer With {.hb = lay, .OriginalVisible = lay.Visible}
+                            Dim lyr As New Layer With {.EyeshotLayer = lay, .OriginalVisible = lay.Visible}
                             For Each en As Entity In esModel.Entities
                                 ' Only top-level entities are counted. Entities inside blocks are
                                 ' not included.
                                 If en.LayerName = lay.Name Then lyr.Entities += 1
                             Next
-                            LayerList.Add(lyr.hb.Name, lyr)
+                            LayerList.Add(lyr.EyeshotLayer.Name, lyr)
                             AddHandler lyr.PropertyChanged, AddressOf LayerChanged
                         End If
                     Next

@@ -167,7 +167,7 @@ Partial Public Class aEDrawing
     Private CustomLayers As New List(Of CustomLayer)
 
     Private EntityColours As New Dictionary(Of Entity, EntityColour)
-    Private EntityLayers As New Dictionary(Of Layer, System.Drawing.Color)
+    Private EntityLayers As New Dictionary(Of devDept.Eyeshot.Layer, System.Drawing.Color)
     Private EntityBlocks As New List(Of Block)
 
     Private Layer_SelectedTree As String
