@@ -47,26 +47,26 @@ Partial Public Class ArbExcel
                     ' The full TreeNoText is written only when a separate prefix column exists.
                     ' Otherwise BaseTreeNoText is written.
                     If Columns.TreePrefix.Exists Then
-                        Columns.TreeNo.SetValue(row, Function() tree.TreeNoText)
+                        Columns.TreeNo.SetValue(row, Function() tree.TreeNoExport)
                     Else
-                        Columns.TreeNo.SetValue(row, Function() tree.BaseTreeNoText)
+                        Columns.TreeNo.SetValue(row, Function() tree.TreeNoSummaryWithoutPrefix)
                     End If
                 End If
                 LogTime("A", tim)
 
-                Columns.TreeID.SetValue(row, Function() tree.ExportKey.ToString)
+                Columns.TreeID.SetValue(row, Function() tree.TreeReference)
 
-                Columns.TreeGUID.SetValue(row, Function() tree.GlobalKey.ToString)
-                Columns.TreePrefix.SetValue(row, Function() tree.CurrentTreeSurvey.Prefix)
+                Columns.TreeGUID.SetValue(row, Function() tree.TreeGUID.ToString)
+                Columns.TreePrefix.SetValue(row, Function() tree.TreeNoPrefix)
                 ' A count of 1 is left blank, so only multi-tree entries show a number.
-                If Columns.TreeCount.Exists Then Columns.TreeCount.SetValue(row, Function() If(tree.Count = 1, "", CStr(tree.Count)))
-                Columns.TagNo.SetValue(row, Function() tree.CurrentTreeSurvey.TagNo)
-                Columns.TPONo.SetValue(row, Function() tree.CurrentTreeSurvey.TPONo)
+                If Columns.TreeCount.Exists Then Columns.TreeCount.SetValue(row, Function() If(tree.NumberOfTrees = 1, "", CStr(tree.NumberOfTrees)))
+                Columns.TagNo.SetValue(row, Function() tree.TagNo)
+                Columns.TPONo.SetValue(row, Function() tree.TPO)
                 LogTime("B", tim)
 
                 ' When the Comments column exists, the later CommentsWork write replaces this
                 ' value, because the last write to a cell wins.
-                Columns.Comments.SetValue(row, Function() SimpleComment)
+                Columns.Comments.SetValue(row, Function() tree.CommentsSummary)
                 LogTime("C1", tim)
 
                 ' The same species is written in three forms. Each call targets its own column and
@@ -77,11 +77,11 @@ Partial Public Class ArbExcel
                 LogTime("C3", tim)
                 SetSpecies(tree, Columns.Species_Common, row, Species.ExportOptions.CommonOnly, True, True)
                 LogTime("C4", tim)
-                Columns.Height.SetValue(row, Function() tree.CurrentTreeSurvey.GetHeightString(False))
+                Columns.Height.SetValue(row, Function() tree.CurrentTreeSurvey.Heights.SummaryXL)
                 LogTime("C5", tim)
 
                 ' An average height of zero or below is written as 0.
-                Columns.Height_xM.SetValue(row, Function() If(tree.CurrentTreeSurvey.AverageHeight > 0, tree.CurrentTreeSurvey.AverageHeight, 0))
+                Columns.Height_xM.SetValue(row, Function() If(tree.Height > 0, tree.Height, 0))
 
                 LogTime("C", tim)
 
@@ -90,13 +90,13 @@ Partial Public Class ArbExcel
                 Dim RPARadius As TreeTrunk.Collection.RPACalculation.Collection = tree.CurrentTreeSurvey.Trunks.TrunksRPARadius
 
                 If Columns.Stem.Exists Then
-                    Columns.Stem.SetValue(row, Function() tree.StemText)
+                    Columns.Stem.SetValue(row, Function() tree.CurrentTreeSurvey.TrunkSummaryXL)
                 End If
 
                 LogTime("D", tim)
 
                 If Columns.Stems.Exists Then
-                    Columns.Stems.SetValue(row, Function() tree.StemText)
+                    Columns.Stems.SetValue(row, Function() tree.CurrentTreeSurvey.StemCount)
                 End If
 
                 If Columns.Stem1.Exists Then OutputStem(Columns.Stem1, tree, 1, row)
@@ -106,7 +106,7 @@ Partial Public Class ArbExcel
                 If Columns.Stem5.Exists Then OutputStem(Columns.Stem5, tree, 5, row)
 
                 If Columns.DBh.Exists Then
-                    Columns.DBh.SetValue(row, Function() tree.CurrentTreeSurvey.GetTrunkText("RCSmm"))
+                    Columns.DBh.SetValue(row, Function() tree.CurrentTreeSurvey.TrunkDBHSummary)
                 End If
                 LogTime("E", tim)
 
@@ -119,31 +119,31 @@ Partial Public Class ArbExcel
                     Columns.RCS.SetValue(row, Function() RCSText)
                 End If
                 If Columns.RCS_KS.Exists Then
-                    Columns.RCS_KS.SetValue(row, Function() tree.CurrentTreeSurvey.CrownSpreadRadiusKS)
+                    Columns.RCS_KS.SetValue(row, Function() tree.CurrentTreeSurvey.RadialCrownSpread.CompassAverage)
                 End If
                 If Columns.RCS_N.Exists Then
-                    Columns.RCS_N.SetValue(row, Function() tree.RCS.N)
+                    Columns.RCS_N.SetValue(row, Function() tree.CurrentTreeSurvey.RadialCrownSpread.N)
                 End If
                 If Columns.RCS_NE.Exists Then
-                    Columns.RCS_NE.SetValue(row, Function() tree.RCS.NE)
+                    Columns.RCS_NE.SetValue(row, Function() tree.CurrentTreeSurvey.RadialCrownSpread.NE)
                 End If
                 If Columns.RCS_E.Exists Then
-                    Columns.RCS_E.SetValue(row, Function() tree.RCS.E)
+                    Columns.RCS_E.SetValue(row, Function() tree.CurrentTreeSurvey.RadialCrownSpread.E)
                 End If
                 If Columns.RCS_SE.Exists Then
-                    Columns.RCS_SE.SetValue(row, Function() tree.RCS.SE)
+                    Columns.RCS_SE.SetValue(row, Function() tree.CurrentTreeSurvey.RadialCrownSpread.SE)
                 End If
                 If Columns.RCS_S.Exists Then
-                    Columns.RCS_S.SetValue(row, Function() tree.RCS.S)
+                    Columns.RCS_S.SetValue(row, Function() tree.CurrentTreeSurvey.RadialCrownSpread.S)
                 End If
                 If Columns.RCS_SW.Exists Then
-                    Columns.RCS_SW.SetValue(row, Function() tree.RCS.SW)
+                    Columns.RCS_SW.SetValue(row, Function() tree.CurrentTreeSurvey.RadialCrownSpread.SW)
                 End If
                 If Columns.RCS_W.Exists Then
-                    Columns.RCS_W.SetValue(row, Function() tree.RCS.W)
+                    Columns.RCS_W.SetValue(row, Function() tree.CurrentTreeSurvey.RadialCrownSpread.W)
                 End If
                 If Columns.RCS_NW.Exists Then
-                    Columns.RCS_NW.SetValue(row, Function() tree.RCS.NW)
+                    Columns.RCS_NW.SetValue(row, Function() tree.CurrentTreeSurvey.RadialCrownSpread.NW)
                 End If
                 ' A tree that is not a group gets the literal "POLYGON (())". For groups, the
                 ' location points are written as "X Y" pairs separated by ", ", in stored order,
@@ -169,36 +169,36 @@ Partial Public Class ArbExcel
                 End If
                 LogTime("F", tim)
 
-                Columns.CH.SetValue(row, Function() tree.CurrentTreeSurvey.CanopyHeightText)
-                Columns.CH_KS.SetValue(row, Function() tree.CurrentTreeSurvey.CanopyHeightKS)
+                Columns.CH.SetValue(row, Function() tree.CurrentTreeSurvey.CrownClearance.SummaryExcel)
+                Columns.CH_KS.SetValue(row, Function() tree.CurrentTreeSurvey.CrownClearance.CompassAverage)
 
-                Columns.CB.SetValue(row, Function() tree.CurrentTreeSurvey.CanopyBaseText)
+                Columns.CB.SetValue(row, Function() tree.CurrentTreeSurvey.CrownBreakSummary)
 
-                Columns.CB_Height.SetValue(row, Function() tree.CurrentTreeSurvey.CanopyBaseHeight)
+                Columns.CB_Height.SetValue(row, Function() tree.CurrentTreeSurvey.CrownBreakHeightExport)
                 Columns.CB_Height_KS.SetValue(row, Function() tree.CurrentTreeSurvey.CanopyBaseHeightKS)
 
-                Columns.CB_Direction.SetValue(row, Function() tree.CurrentTreeSurvey.CanopyBaseDirection)
-                Columns.CB_Direction_KS.SetValue(row, Function() tree.CurrentTreeSurvey.CanopyBaseDirectionKS)
+                Columns.CB_Direction.SetValue(row, Function() tree.CurrentTreeSurvey.CrownBreakDirectionExport(True))
+                Columns.CB_Direction_KS.SetValue(row, Function() tree.CurrentTreeSurvey.CrownBreakDirectionExport(False))
 
-                Columns.Age.SetValue(row, Function() tree.CurrentTreeSurvey.AgeText)
+                Columns.Age.SetValue(row, Function() tree.CurrentTreeSurvey.Age)
 
-                Columns.AgeCategory.SetValue(row, Function() tree.CurrentTreeSurvey.AgeCategoryText)
+                Columns.AgeCategory.SetValue(row, Function() tree.CurrentTreeSurvey.AgeCategory)
 
-                Columns.Physiology.SetValue(row, Function() tree.CurrentTreeSurvey.PhysiologyText)
+                Columns.Physiology.SetValue(row, Function() tree.CurrentTreeSurvey.Physiology)
 
-                Columns.SoilCondition.SetValue(row, Function() tree.CurrentTreeSurvey.SoilConditionText)
+                Columns.SoilCondition.SetValue(row, Function() tree.CurrentTreeSurvey.SoilCondition)
 
-                Columns.Quality.SetValue(row, Function() tree.CurrentTreeSurvey.QualityText)
+                Columns.Quality.SetValue(row, Function() tree.CurrentTreeSurvey.Quality)
 
-                Columns.Value.SetValue(row, Function() tree.CurrentTreeSurvey.ValueText)
+                Columns.Value.SetValue(row, Function() tree.CurrentTreeSurvey.LandscapeValue)
 
-                Columns.Cultural.SetValue(row, Function() tree.CurrentTreeSurvey.CulturalSignificanceText)
-                Columns.Structural.SetValue(row, Function() tree.CurrentTreeSurvey.Styles.GetActiveStyleText("Structural Condition"))
-                Columns.Potential.SetValue(row, Function() tree.CurrentTreeSurvey.PotentialText)
-                Columns.BatRoost.SetValue(row, Function() tree.CurrentTreeSurvey.BatRoostText)
-                Columns.DistanceToBuilding.SetValue(row, Function() tree.CurrentTreeSurvey.DistanceToBuildingExcel)
+                Columns.Cultural.SetValue(row, Function() tree.CurrentTreeSurvey.CulturalValue)
+                Columns.Structural.SetValue(row, Function() tree.CurrentTreeSurvey.Structural)
+                Columns.Potential.SetValue(row, Function() tree.CurrentTreeSurvey.Potential)
+                Columns.BatRoost.SetValue(row, Function() tree.CurrentTreeSurvey.BatRoost)
+                Columns.DistanceToBuilding.SetValue(row, Function() tree.CurrentTreeSurvey.DistanceToBuildingSummary)
                 Columns.DistanceToTarget.SetValue(row, Function() tree.CurrentTreeSurvey.DistanceToTarget)
-                Columns.Ownership.SetValue(row, Function() tree.CurrentTreeSurvey.OwnershipText)
+                Columns.Ownership.SetValue(row, Function() tree.Ownership)
                 LogTime("G", tim)
 
 
@@ -214,40 +214,40 @@ Partial Public Class ArbExcel
                         Columns.JustifiableRemoval.SetValue(row, Function() arbDB.clsInputField.xlno)
                     End If
                 End If
-                Columns.TreeStatus.SetValue(row, Function() tree.TreeStatusDescriptionExport)
-                Columns.TreePlanted.SetValue(row, Function() tree.TreePlantedText)
-                Columns.TreeRemoved.SetValue(row, Function() tree.TreeRemovedText)
+                Columns.TreeStatus.SetValue(row, Function() tree.TreeStatusSummary)
+                Columns.TreePlanted.SetValue(row, Function() tree.TreePlantedDate)
+                Columns.TreeRemoved.SetValue(row, Function() tree.TreeRemovedDate)
                 LogTime("H", tim)
 
-                Columns.Target.SetValue(row, Function() tree.TargetText)
-                Columns.Road.SetValue(row, Function() tree.RoadText)
-                Columns.HRFailure.SetValue(row, Function() tree.HRFailureText)
-                Columns.HRSize.SetValue(row, Function() tree.HRSizeText)
-                Columns.HRTarget.SetValue(row, Function() tree.HRTargetText)
-                Columns.HazardRating.SetValue(row, Function() tree.HazardRatingText)
-                Columns.HazardRatingText.SetValue(row, Function() tree.HazardRatingDescription)
+                Columns.Target.SetValue(row, Function() tree.Target)
+                Columns.Road.SetValue(row, Function() tree.Location)
+                Columns.HRFailure.SetValue(row, Function() tree.RiskFailure)
+                Columns.HRSize.SetValue(row, Function() tree.RiskSize)
+                Columns.HRTarget.SetValue(row, Function() tree.RiskTarget)
+                Columns.HazardRating.SetValue(row, Function() tree.CurrentTreeSurvey.RiskTotalScore)
+                Columns.HazardRatingText.SetValue(row, Function() tree.CurrentTreeSurvey.RiskTotalScoreDescription)
                 LogTime("I", tim)
 
 
-                If Columns.TreeRiskZone.Exists Then Columns.TreeRiskZone.SetValue(row, Function() tree.TreeRiskZoneEnum)
+                If Columns.TreeRiskZone.Exists Then Columns.TreeRiskZone.SetValue(row, Function() tree.TreeRiskZone)
                 LogTime("J1", tim)
-                If Columns.ISARisk.Exists Then Columns.ISARisk.SetValue(row, Function() tree.ISARiskText)
-                If Columns.TreeRiskRating.Exists Then Columns.TreeRiskRating.SetValue(row, Function() tree.TreeRiskRatingText)
+                If Columns.ISARisk.Exists Then Columns.ISARisk.SetValue(row, Function() tree.CurrentTreeSurvey.RiskTotalDescription)
+                If Columns.TreeRiskRating.Exists Then Columns.TreeRiskRating.SetValue(row, Function() tree.RiskRating)
                 LogTime("J2", tim)
 
-                If Columns.ISACategory.Exists Then Columns.ISACategory.SetValue(row, Function() tree.TreeRiskCategoryText)
+                If Columns.ISACategory.Exists Then Columns.ISACategory.SetValue(row, Function() tree.CurrentTreeSurvey.RiskTotalScoreColour)
                 LogTime("J3", tim)
-                If Columns.ISAConsequence.Exists Then Columns.ISAConsequence.SetValue(row, Function() tree.TreeRiskAreaOfNoConsequence)
+                If Columns.ISAConsequence.Exists Then Columns.ISAConsequence.SetValue(row, Function() tree.RiskTarget)
                 LogTime("J4", tim)
-                If Columns.ISAFailure.Exists Then Columns.ISAFailure.SetValue(row, Function() tree.TreeRiskTreeFailureLikelihoodText)
+                If Columns.ISAFailure.Exists Then Columns.ISAFailure.SetValue(row, Function() tree.RiskFailure)
                 LogTime("J5", tim)
-                If Columns.ISAImpact.Exists Then Columns.ISAImpact.SetValue(row, Function() tree.TreeRiskProbabilityOfImpactText)
+                If Columns.ISAImpact.Exists Then Columns.ISAImpact.SetValue(row, Function() tree.RiskSize)
                 LogTime("J", tim)
 
-                If Columns.THREATSFailureScore.Exists Then Columns.THREATSFailureScore.SetValue(row, Function() tree.THREATSFailureScore)
-                If Columns.THREATSTargetScore.Exists Then Columns.THREATSTargetScore.SetValue(row, Function() tree.THREATSTargetScore)
-                If Columns.THREATSImpactScore.Exists Then Columns.THREATSImpactScore.SetValue(row, Function() tree.THREATSImpactScore)
-                If Columns.THREATSTotalScore.Exists Then Columns.THREATSTotalScore.SetValue(row, Function() tree.THREATSTotalScore)
+                If Columns.THREATSFailureScore.Exists Then Columns.THREATSFailureScore.SetValue(row, Function() tree.CurrentTreeSurvey.THREATS_FailureScore)
+                If Columns.THREATSTargetScore.Exists Then Columns.THREATSTargetScore.SetValue(row, Function() tree.CurrentTreeSurvey.THREATS_TargetScore)
+                If Columns.THREATSImpactScore.Exists Then Columns.THREATSImpactScore.SetValue(row, Function() tree.CurrentTreeSurvey.THREATS_ImpactScore)
+                If Columns.THREATSTotalScore.Exists Then Columns.THREATSTotalScore.SetValue(row, Function() tree.CurrentTreeSurvey.THREATS_TotalScore)
                 If Columns.THREATSCategory.Exists Then Columns.THREATSCategory.SetValue(row, Function() tree.THREATSCategory)
                 If Columns.THREATSCode.Exists Then Columns.THREATSCode.SetValue(row, Function() tree.THREATSCode)
 
@@ -255,7 +255,7 @@ Partial Public Class ArbExcel
                     If work IsNot Nothing Then
                         ' ActionsNotTaken reverses the answer: a work whose actions were not taken
                         ' is reported as "no".
-                        Columns.WorksReqd.SetValue(row, Function() If(work.ActionsNotTaken, arbDB.clsInputField.xlno, arbDB.clsInputField.xlyes))
+                        Columns.WorksReqd.SetValue(row, Function() If(work.IsEmpty, arbDB.clsInputField.xlno, arbDB.clsInputField.xlyes))
                     Else
                         ' Without a specific work, any recorded tree work counts as works
                         ' required, whatever its state.
@@ -269,7 +269,7 @@ Partial Public Class ArbExcel
                 LogTime("K", tim)
                 If Columns.Works.Exists Then
                     If work IsNot Nothing Then
-                        Columns.Works.SetValue(row, Function() work.WorksSummary)
+                        Columns.Works.SetValue(row, Function() work.Summary)
                     Else
                         Dim WorksText = tree.WorksSummary
                         ' A removed tree takes precedence over one with all works completed, so at
@@ -305,7 +305,7 @@ Partial Public Class ArbExcel
 
                 If Columns.WorksDetails.Exists Then
                     If work IsNot Nothing Then
-                        Columns.WorksDetails.SetValue(row, Function() work.WorksDetails)
+                        Columns.WorksDetails.SetValue(row, Function() work.Details)
                     Else
                         Dim WorksText = tree.WorksDetails
                         If String.IsNullOrWhiteSpace(WorksText) AndAlso Not String.IsNullOrWhiteSpace(arbDBStatic.Settings.WorksNoWorksText) Then
@@ -317,7 +317,7 @@ Partial Public Class ArbExcel
 
                 If Columns.WorksPriority.Exists Then
                     If work IsNot Nothing Then
-                        Columns.WorksPriority.SetValue(row, Function() work.TreeWorkPriority)
+                        Columns.WorksPriority.SetValue(row, Function() work.WorkPriority)
                     Else
                         Columns.WorksPriority.SetValue(row, Function() tree.WorksPriority)
                     End If
@@ -325,21 +325,21 @@ Partial Public Class ArbExcel
 
                 If Columns.WorksTime.Exists Then
                     If work IsNot Nothing Then
-                        Columns.WorksTime.SetValue(row, Function() work.WorksTime)
+                        Columns.WorksTime.SetValue(row, Function() work.EstimatedTimeHours)
                     Else
-                        Columns.WorksTime.SetValue(row, Function() tree.WorksTime)
+                        Columns.WorksTime.SetValue(row, Function() tree.WorksTotalEstimate)
                     End If
                 End If
                 If Columns.WorksCost.Exists Then
                     If work IsNot Nothing Then
-                        Columns.WorksCost.SetValue(row, Function() work.WorksTotalCost)
+                        Columns.WorksCost.SetValue(row, Function() work.EstimatedCost)
                     Else
-                        Columns.WorksCost.SetValue(row, Function() tree.WorksCost)
+                        Columns.WorksCost.SetValue(row, Function() tree.TreeWorks.TotalCostEstimate)
                     End If
                 End If
                 If Columns.WorksCompleted.Exists Then
                     If work IsNot Nothing Then
-                        Columns.WorksCompleted.SetValue(row, Function() work.WorksCompleted)
+                        Columns.WorksCompleted.SetValue(row, Function() work.WorkCompletedDate)
                     Else
                         ' Without a specific work, this shows whether every one of the tree's
                         ' works is completed.
@@ -349,52 +349,52 @@ Partial Public Class ArbExcel
 
                 If Columns.WorksPurpose.Exists Then
                     If work IsNot Nothing Then
-                        Columns.WorksPurpose.SetValue(row, Function() work.WorksPurpose)
+                        Columns.WorksPurpose.SetValue(row, Function() work.WorkPurpose)
                     Else
-                        Columns.WorksPurpose.SetValue(row, Function() tree.WorksPurpose)
+                        Columns.WorksPurpose.SetValue(row, Function() tree.TreeWorks.TotalPurpose)
                     End If
                 End If
 
                 If Columns.WorksRepeatOptions.Exists Then
                     If work IsNot Nothing Then
-                        Columns.WorksRepeatOptions.SetValue(row, Function() work.WorksRepeat)
+                        Columns.WorksRepeatOptions.SetValue(row, Function() work.WorkRepeatOption)
                     Else
-                        Columns.WorksRepeatOptions.SetValue(row, Function() tree.WorksRepeatOptions)
+                        Columns.WorksRepeatOptions.SetValue(row, Function() tree.TreeWorks.TotalRepeatOptions)
                     End If
                 End If
                 If Columns.WorksRequiredByDate.Exists Then
                     If work IsNot Nothing Then
-                        Columns.WorksRequiredByDate.SetValue(row, Function() work.WorksRequiredByDateDescription)
+                        Columns.WorksRequiredByDate.SetValue(row, Function() work.WorkRequiredByDate)
                     Else
-                        Columns.WorksRequiredByDate.SetValue(row, Function() tree.WorksRequiredByDateDescription)
+                        Columns.WorksRequiredByDate.SetValue(row, Function() tree.WorksDueDate)
                     End If
                 End If
 
                 If Columns.InspectionDueDate.Exists Then
-                    Columns.InspectionDueDate.SetValue(row, Function() tree.CurrentTreeSurvey.InspectionDueDateDescription)
+                    Columns.InspectionDueDate.SetValue(row, Function() tree.InspectionDueDate)
                 End If
                 If Columns.WorksDueDate.Exists Then
-                    Columns.WorksDueDate.SetValue(row, Function() tree.CurrentTreeSurvey.WorksDueDateDescription)
+                    Columns.WorksDueDate.SetValue(row, Function() tree.WorksDueDate)
                 End If
 
                 If Columns.InspectionStatus.Exists Then
-                    Columns.InspectionStatus.SetValue(row, Function() tree.CurrentTreeSurvey.InspectionStatusText)
+                    Columns.InspectionStatus.SetValue(row, Function() tree.InspectionStatusKey)
                 End If
 
                 If Columns.WorksStatus.Exists Then
-                    Columns.WorksStatus.SetValue(row, Function() tree.CurrentTreeSurvey.WorksStatusText)
+                    Columns.WorksStatus.SetValue(row, Function() tree.WorksStatusKey)
                 End If
 
                 If Columns.WorksInspectionStatus.Exists Then
-                    Columns.WorksInspectionStatus.SetValue(row, Function() tree.CurrentTreeSurvey.InspectionAndWorksStatusText)
+                    Columns.WorksInspectionStatus.SetValue(row, Function() tree.WorksInspectionStatusKey)
                 End If
 
                 If Columns.WorksComments.Exists Then
                     If work IsNot Nothing Then
-                        Columns.WorksComments.SetValue(row, Function() work.WorksComment)
+                        Columns.WorksComments.SetValue(row, Function() work.WorksComments)
                     Else
 
-                        Columns.WorksRepeatOptions.SetValue(row, Function() work.WorksTotalCost)
+                        Columns.WorksComments.SetValue(row, Function() tree.TreeWorks.TotalComments)
                     End If
                 End If
 
@@ -406,11 +406,11 @@ Partial Public Class ArbExcel
                         ' of a blank or a default date.
                         Columns.ReInspectionDate.SetValue(row, Function() arbDB.clsInputField.xlonetime)
                     Else
-                        Columns.ReInspectionDate.SetValue(row, Function() tree.CurrentTreeSurvey.ReInspectionDateDescription)
+                        Columns.ReInspectionDate.SetValue(row, Function() tree.CurrentTreeSurvey.ReInspectionDate)
                     End If
                 End If
                 If Columns.ReInspectionComments.Exists Then
-                    Columns.ReInspectionComments.SetValue(row, Function() tree.CurrentTreeSurvey.ReInspectionComments)
+                    Columns.ReInspectionComments.SetValue(row, Function() tree.CurrentTreeSurvey.InspectionCommentsSummary)
                 End If
 
                 If tree.Species.Count > 0 Then
@@ -556,67 +556,67 @@ Partial Public Class ArbExcel
                 End If
 
                 If Columns.RPAIncursionPct.Exists Then
-                    Columns.RPAIncursionPct.SetValue(row, Function() tree.CurrentTreeSurvey.RPAIncursionText)
+                    Columns.RPAIncursionPct.SetValue(row, Function() tree.CurrentTreeSurvey.RPAIncursionPercent)
                 End If
                 If Columns.RPAIncursions.Exists Then
                     Columns.RPAIncursions.SetValue(row, Function() tree.CurrentTreeSurvey.RPAIncursions)
                 End If
 
                 If Columns.GroupRPA.Exists Then
-                    Columns.GroupRPA.SetValue(row, Function() tree.CurrentTreeSurvey.Styles.GetValue("Radial Protection Area"))
+                    Columns.GroupRPA.SetValue(row, Function() tree.GroupRPADistance)
                 End If
 
                 If Columns.CanopyArea.Exists Then
-                    Columns.CanopyArea.SetValue(row, Function() tree.CurrentTreeSurvey.CanopyArea)
+                    Columns.CanopyArea.SetValue(row, Function() tree.CurrentTreeSurvey.RadialCrownSpread.Area)
                 End If
 
                 If Columns.CanopyRadius.Exists Then
-                    Columns.CanopyRadius.SetValue(row, Function() tree.CurrentTreeSurvey.CanopyRadius)
+                    Columns.CanopyRadius.SetValue(row, Function() tree.CurrentTreeSurvey.RadialCrownSpread.Average)
                 End If
-                Columns.TreeVolume.SetValue(row, Function() tree.CurrentTreeSurvey.Volume)
+                Columns.TreeVolume.SetValue(row, Function() tree.TreeVolume)
 
-                Columns.TreeSize.SetValue(row, Function() tree.Size)
-                If Columns.Location.Exists Then Columns.Location.SetValue(row, Function() tree.LocationText)
+                Columns.TreeSize.SetValue(row, Function() tree.TreeSize)
+                If Columns.Location.Exists Then Columns.Location.SetValue(row, Function() Locations(tree))
 
-                Columns.LocationGPS.SetValue(row, Function() tree.LocationGPS)
+                Columns.LocationGPS.SetValue(row, Function() LocationsGPS(tree, GPSOutputs.XandY))
                 ' When the WKT column exists, group trees are described by the polygon, so their
                 ' single easting and northing are not written.
                 If Not Columns.RCS_WKT.Exists OrElse Not tree.IsGroupOfTrees Then
-                    Columns.LocationGPS_E.SetValue(row, Function() tree.LocationGPS_E)
-                    Columns.LocationGPS_N.SetValue(row, Function() tree.LocationGPS_N)
+                    Columns.LocationGPS_E.SetValue(row, Function() LocationsGPS(tree, GPSOutputs.X))
+                    Columns.LocationGPS_N.SetValue(row, Function() LocationsGPS(tree, GPSOutputs.Y))
                 End If
 
-                Columns.OSGridRef.SetValue(row, Function() tree.LocationOSGridRef)
-                Columns.GPSOffset.SetValue(row, Function() tree.LocationGPSOffset)
-                Columns.What3Words.SetValue(row, Function() tree.LocationWhat3Words)
-                Columns.IsOffsite.SetValue(row, Function() tree.LocationIsOffsite)
-                Columns.ProbableAge.SetValue(row, Function() tree.AgeProbable)
+                Columns.OSGridRef.SetValue(row, Function() tree.OSGridRef)
+                Columns.GPSOffset.SetValue(row, Function() LocationsGPS(tree, GPSOutputs.Offset))
+                Columns.What3Words.SetValue(row, Function() tree.What3WordsOutput)
+                Columns.IsOffsite.SetValue(row, Function() tree.IsOffsite)
+                Columns.ProbableAge.SetValue(row, Function() tree.ProbableAge)
                 LogTime("Q", tim)
 
                 If Columns.HeightToLive.Exists Then
                     ' When heights are recorded, the height string is used. Otherwise HCB is
                     ' written.
                     If tree.CurrentTreeSurvey.Heights.Count > 0 Then
-                        Columns.HeightToLive.SetValue(row, Function() tree.CurrentTreeSurvey.GetHeightString(True))
+                        Columns.HeightToLive.SetValue(row, Function() tree.CurrentTreeSurvey.Heights(0).HeightToLive)
                     Else
-                        Columns.HeightToLive.SetValue(row, Function() tree.CurrentTreeSurvey.HCB)
+                        Columns.HeightToLive.SetValue(row, Function() tree.CurrentTreeSurvey.CrownBreakHeightExport)
                     End If
                 End If
 
                 If Columns.CrownMissing.Exists Then
-                    Columns.CrownMissing.SetValue(row, Function() tree.CrownMissingText)
+                    Columns.CrownMissing.SetValue(row, Function() tree.CurrentTreeSurvey.CrownMissing)
                 End If
                 If Columns.CrownDieBack.Exists Then
-                    Columns.CrownDieBack.SetValue(row, Function() tree.CrownDieBackText)
+                    Columns.CrownDieBack.SetValue(row, Function() tree.CurrentTreeSurvey.CrownDieback)
                 End If
                 If Columns.CrownLightExposure.Exists Then
-                    Columns.CrownLightExposure.SetValue(row, Function() tree.CrownLightExposureText)
+                    Columns.CrownLightExposure.SetValue(row, Function() tree.CurrentTreeSurvey.CrownLightExposure)
                 End If
                 If Columns.SafeRemainingLifeExpectancy.Exists Then
                     Columns.SafeRemainingLifeExpectancy.SetValue(row, Function() tree.SafeRemainingLifeExpectancy)
                 End If
                 If Columns.GroundCover.Exists Then
-                    Columns.GroundCover.SetValue(row, Function() tree.CurrentTreeSurvey.GroundCoverText)
+                    Columns.GroundCover.SetValue(row, Function() tree.CurrentTreeSurvey.GroundCover)
                 End If
 
 
@@ -638,60 +638,60 @@ Partial Public Class ArbExcel
                 If Columns.Organisation.Exists AndAlso Columns.Organisation.IsNotSingleOutput Then
                     ' A missing survey or organisation gives an empty cell instead of an
                     ' exception.
-                    Columns.Organisation.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing AndAlso Not IsNothing(tree.CurrentTreeSurvey.Survey.Organisation), tree.CurrentTreeSurvey.Survey.Organisation.Name, ""))
+                    Columns.Organisation.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing AndAlso Not IsNothing(tree.CurrentTreeSurvey.Survey.Site.Organisation), tree.CurrentTreeSurvey.Survey.Site.Organisation.Description, ""))
                 End If
                 If Columns.Client.Exists AndAlso Columns.Client.IsNotSingleOutput Then
-                    Columns.Client.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing AndAlso Not IsNothing(tree.CurrentTreeSurvey.Survey.Client), tree.CurrentTreeSurvey.Survey.Client.FullName, ""))
+                    Columns.Client.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing AndAlso Not IsNothing(tree.CurrentTreeSurvey.Survey.Site.Organisation), tree.CurrentTreeSurvey.Survey.Site.Organisation.Description, ""))
                 End If
                 If Columns.JobNo.Exists AndAlso Columns.JobNo.IsNotSingleOutput Then
-                    Columns.JobNo.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing, tree.CurrentTreeSurvey.Survey.ProjectRef, ""))
+                    Columns.JobNo.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing, tree.CurrentTreeSurvey.Survey.JobNo, ""))
                 End If
                 If Columns.Weather.Exists AndAlso Columns.Weather.IsNotSingleOutput Then
                     Columns.Weather.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing, tree.CurrentTreeSurvey.Survey.Weather.Description, ""))
                 End If
                 If Columns.Leaf.Exists AndAlso Columns.Leaf.IsNotSingleOutput Then
-                    Columns.Leaf.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing, tree.CurrentTreeSurvey.Survey.LeafCover.Description, ""))
+                    Columns.Leaf.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing, tree.CurrentTreeSurvey.Survey.LeafType.Description, ""))
                 End If
                 If Columns.SurveyDate.Exists AndAlso Columns.SurveyDate.IsNotSingleOutput Then
                     Columns.SurveyDate.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing, tree.CurrentTreeSurvey.Survey.SurveyDate, CDate("")))
                 End If
                 If Columns.SurveyType.Exists AndAlso Columns.SurveyType.IsNotSingleOutput Then
-                    Columns.SurveyType.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing, tree.CurrentTreeSurvey.Survey.Group.Description, ""))
+                    Columns.SurveyType.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing, tree.CurrentTreeSurvey.Survey.SurveyType.Description, ""))
                 End If
                 If Columns.Surveyor.Exists AndAlso Columns.Surveyor.IsNotSingleOutput Then
                     ' A missing survey or surveyor is written as "Unknown", not left blank.
-                    Columns.Surveyor.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing AndAlso tree.CurrentTreeSurvey.Survey.Surveyor IsNot Nothing, tree.CurrentTreeSurvey.Survey.Surveyor.FullName, "Unknown"))
+                    Columns.Surveyor.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing AndAlso tree.CurrentTreeSurvey.Survey.Surveyor IsNot Nothing, tree.CurrentTreeSurvey.Survey.Surveyor.Description, "Unknown"))
                 End If
                 If Columns.SurveyorInitials.Exists AndAlso Columns.SurveyorInitials.IsNotSingleOutput Then
-                    Columns.SurveyorInitials.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing AndAlso tree.CurrentTreeSurvey.Survey.Surveyor IsNot Nothing, tree.CurrentTreeSurvey.Survey.Surveyor.FullName, "Unknown"))
+                    Columns.SurveyorInitials.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing AndAlso tree.CurrentTreeSurvey.Survey.Surveyor IsNot Nothing, tree.CurrentTreeSurvey.Survey.Surveyor.UserInitials, "Unknown"))
                 End If
                 ' This gate tests the survey argument, but the values inside are read from
                 ' tree.CurrentTreeSurvey.Survey, so the two surveys can differ.
                 If survey.Site IsNot Nothing Then
                     If Columns.SiteName.Exists AndAlso Columns.SiteName.IsNotSingleOutput Then
-                        Columns.SiteName.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing AndAlso tree.CurrentTreeSurvey.Survey.Site IsNot Nothing AndAlso Not IsNothing(tree.CurrentTreeSurvey.Survey.Site.Name), tree.CurrentTreeSurvey.Survey.Site.Name, ""))
+                        Columns.SiteName.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing AndAlso tree.CurrentTreeSurvey.Survey.Site IsNot Nothing AndAlso Not IsNothing(tree.CurrentTreeSurvey.Survey.Site.SiteName), tree.CurrentTreeSurvey.Survey.Site.SiteName, ""))
                     End If
                     If Columns.Address.Exists AndAlso Columns.Address.IsNotSingleOutput Then
-                        Columns.Address.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing AndAlso tree.CurrentTreeSurvey.Survey.Site IsNot Nothing AndAlso Not IsNothing(tree.CurrentTreeSurvey.Survey.Site.Address), tree.CurrentTreeSurvey.Survey.Site.Address.SingleLineDescription, ""))
+                        Columns.Address.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing AndAlso tree.CurrentTreeSurvey.Survey.Site IsNot Nothing AndAlso Not IsNothing(tree.CurrentTreeSurvey.Survey.Site.Address), tree.CurrentTreeSurvey.Survey.Site.Address.Replace(vbCrLf, ", "), ""))
                     End If
                     If Columns.Responsible.Exists AndAlso Columns.Responsible.IsNotSingleOutput Then
-                        Columns.Responsible.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing AndAlso tree.CurrentTreeSurvey.Survey.Site IsNot Nothing AndAlso Not IsNothing(tree.CurrentTreeSurvey.Survey.Site.ManagedBy), tree.CurrentTreeSurvey.Survey.Site.ManagedBy.FullNameInitials, ""))
+                        Columns.Responsible.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing AndAlso tree.CurrentTreeSurvey.Survey.Site IsNot Nothing AndAlso Not IsNothing(tree.CurrentTreeSurvey.Survey.Site.ResponsibleTeam), tree.CurrentTreeSurvey.Survey.Site.ResponsibleTeam.Description, ""))
                     End If
 
                     If Columns.PostCode.Exists AndAlso Columns.PostCode.IsNotSingleOutput Then
-                        Columns.PostCode.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing AndAlso tree.CurrentTreeSurvey.Survey.Site IsNot Nothing AndAlso Not IsNothing(tree.CurrentTreeSurvey.Survey.Site.Address), tree.CurrentTreeSurvey.Survey.Site.Address.PostCode, ""))
+                        Columns.PostCode.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing AndAlso tree.CurrentTreeSurvey.Survey.Site IsNot Nothing AndAlso Not IsNothing(tree.CurrentTreeSurvey.Survey.Site.Address), tree.CurrentTreeSurvey.Survey.Site.PostCode, ""))
                     End If
                     If Columns.SoilType.Exists AndAlso Columns.SoilType.IsNotSingleOutput Then
-                        Columns.SoilType.SetValue(row, Function() If(Not tree.CurrentTreeSurvey.Survey Is Nothing AndAlso Not tree.CurrentTreeSurvey.Survey.SoilType Is Nothing, tree.CurrentTreeSurvey.Survey.SoilType.Description, ""))
+                        Columns.SoilType.SetValue(row, Function() If(Not tree.CurrentTreeSurvey.Survey Is Nothing AndAlso Not tree.CurrentTreeSurvey.Survey.Site.SoilType Is Nothing, tree.CurrentTreeSurvey.Survey.Site.SoilType.Description, ""))
                     End If
                     If Columns.TPOTitles.Exists AndAlso Columns.TPOTitles.IsNotSingleOutput Then
-                        Columns.TPOTitles.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing, tree.CurrentTreeSurvey.Survey.TPOTitlesExcel, ""))
+                        Columns.TPOTitles.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing, tree.CurrentTreeSurvey.Survey.Site.TPOs.Titles, ""))
                     End If
                     If Columns.TPOReferences.Exists AndAlso Columns.TPOReferences.IsNotSingleOutput Then
-                        Columns.TPOReferences.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing, tree.CurrentTreeSurvey.Survey.TPOReferencesExcel, ""))
+                        Columns.TPOReferences.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing, tree.CurrentTreeSurvey.Survey.Site.TPOs.References, ""))
                     End If
                     If Columns.TPOs.Exists AndAlso Columns.TPOs.IsNotSingleOutput Then
-                        Columns.TPOs.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing, tree.CurrentTreeSurvey.Survey.TPOsExcel, ""))
+                        Columns.TPOs.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing, tree.CurrentTreeSurvey.Survey.Site.TPOs.Summary, ""))
                     End If
 
                 End If

@@ -49,7 +49,7 @@ Partial Public Class ArbExcel
       For Each t In tree.CurrentTreeSurvey.Trunks
         stemCount += t.NoOfStems
         If stemNumber <= stemCount Then
-          column.SetValue(CInt(row), AddressOf t.GetStemValue)
+          column.SetValue(CInt(row), Function() t.Diameter)
           Exit For
         End If
       Next

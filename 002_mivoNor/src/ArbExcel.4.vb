@@ -156,7 +156,7 @@ Partial Public Class ArbExcel
                 End If
                 If Columns.WaterDemand.Exists Then
                     If treeItem.Species(0).Species.WaterDemandID > 0 Then
-                        Columns.WaterDemand.SetValue(row, Function() treeItem.Species(0).Species.WaterDemand)
+                        Columns.WaterDemand.SetValue(row, Function() treeItem.WaterDemand)
                     Else
                         Columns.WaterDemand.SetValue(row, Function() "")
                     End If
