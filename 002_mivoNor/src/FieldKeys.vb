@@ -168,6 +168,7 @@ Public Enum FieldKeys
   CAVATValue = 503
   TreeVolume = 504
   TreeSize = 506
+  History = 507
   ''' <summary>
   ''' Attribute and Photos sit outside every section range.
   ''' </summary>

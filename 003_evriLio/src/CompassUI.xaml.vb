@@ -50,13 +50,13 @@ Partial Public Class CompassUI
         End Get
     End Property
     ''' <summary>
-    ''' Defaults to FieldKeys.none until a key is assigned.
+    ''' Defaults to FieldKeys.Unknown until a key is assigned.
     ''' </summary>
     Public Shared ReadOnly RequiredNameProperty As DependencyProperty = DependencyProperty.RegisterAttached(
         "RequiredName",
         GetType(FieldKeys),
         GetType(CompassUI),
-        New UIPropertyMetadata(FieldKeys.none))
+        New UIPropertyMetadata(FieldKeys.Unknown))
     Public Shared Function GetRequiredName(obj As DependencyObject) As FieldKeys
         Return DirectCast(obj.GetValue(RequiredNameProperty), FieldKeys)
     End Function

@@ -58,7 +58,7 @@ Imports mivoNor
            "RequiredName",
            GetType(FieldKeys),
            GetType(DataLabelUI),
-           New UIPropertyMetadata(FieldKeys.none, New PropertyChangedCallback(AddressOf NameChanged)))
+           New UIPropertyMetadata(FieldKeys.Unknown, New PropertyChangedCallback(AddressOf NameChanged)))
     Public Property RequiredName As FieldKeys
         Get
             Return CInt(GetValue(RequiredNameProperty))

@@ -22,17 +22,17 @@ Public Class TestTreeInput
             .ShowTreesOnly = False,
             .IsFullWidth = True
         })
-        inputs.Add(New TreeTextBoxInput("TreeReference", FieldKeys.TreeRef) With {
+        inputs.Add(New TreeTextBoxInput("TreeReference", FieldKeys.TreeReference) With {
             .Modify = Sub(ctl As Controls.TextBox)
                           ctl.MinWidth = 150
                       End Sub
         })
-        inputs.Add(New TreeBespokeInput("TreeGUIDDisplay", FieldKeys.TreeGUIDDisplay) With {
+        inputs.Add(New TreeBespokeInput("TreeGUIDDisplay", FieldKeys.TreeGUID) With {
             .Input = TreeBespokeInput.Inputs.ReadOnlyString,
             .IsFullWidth = True
         })
         ' The array overload ties one input to two field keys, TPOs and TrackedTPO.
-        inputs.Add(New TreeBespokeInput("TPOSummary", New FieldKeys() {FieldKeys.TPOs, FieldKeys.TrackedTPO}) With {
+        inputs.Add(New TreeBespokeInput("TPOSummary", New FieldKeys() {FieldKeys.TPOs, FieldKeys.TPO}) With {
             .Input = TreeBespokeInput.Inputs.TPO,
             .LabelProperty = "TPOTagLabel"
         })
@@ -40,7 +40,7 @@ Public Class TestTreeInput
             .Input = TreeBespokeInput.Inputs.TPOApplications,
             .IsFullWidth = True
         })
-        inputs.Add(New TreeComboBoxInput("RiskRating", FieldKeys.RiskRating, "RiskRatings"))
+        inputs.Add(New TreeComboBoxInput("RiskRating", FieldKeys.TreeRiskRating, "RiskRatings"))
         ' Editable, with Text bound to Target as well as SelectedItem being bound to Target.
         ' Modify runs before the factory sets its own bindings, so the Text binding is created
         ' first.
@@ -56,31 +56,31 @@ Public Class TestTreeInput
             .Input = TreeBespokeInput.Inputs.Species,
             .IsFullWidth = True
         })
-        inputs.Add(New TreeBespokeInput("TreeDataInput.Summary", FieldKeys.DataInput) With {
+        inputs.Add(New TreeBespokeInput("TreeDataInput.Summary", FieldKeys.TreeData) With {
             .Input = TreeBespokeInput.Inputs.DataInput,
             .IsFullWidth = True
         })
 #Region "survey"
         inputs.Add(New TreeComboBoxInput("CurrentTreeSurvey.GroundCover", FieldKeys.GroundCover, "CurrentTreeSurvey.GroundCovers"))
-        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.HeightSummary", FieldKeys.Height) With {
+        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.HeightSummary", FieldKeys.Heights) With {
             .Input = TreeBespokeInput.Inputs.Heights,
             .IsFullWidth = True
         })
-        inputs.Add(New TreeCheckBoxInput("IsOffsite", FieldKeys.IsOffsite))
-        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.RadialCrownSpread.Summary", FieldKeys.Radial) With {
+        inputs.Add(New TreeCheckBoxInput("IsOffsite", FieldKeys.Offsite))
+        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.RadialCrownSpread.Summary", FieldKeys.RadialCrownSpread) With {
             .Input = TreeBespokeInput.Inputs.Compass
         })
-        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.CrownClearance.Summary", FieldKeys.Clearance) With {
+        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.CrownClearance.Summary", FieldKeys.CrownClearance) With {
             .Input = TreeBespokeInput.Inputs.Compass
         })
-        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.CrownBreakSummary", FieldKeys.CrownBreak) With {
+        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.CrownBreakSummary", FieldKeys.CrownBreakHeight) With {
             .Input = TreeBespokeInput.Inputs.CrownBreak
         })
-        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.Trunks.TrunkSummary", FieldKeys.Trunk) With {
+        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.Trunks.TrunkSummary", FieldKeys.Trunks) With {
             .Input = TreeBespokeInput.Inputs.Trunks,
             .IsFullWidth = True
         })
-        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.RPAIncursionPercent", FieldKeys.RPAIncursion) With {
+        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.RPAIncursionPercent", FieldKeys.RPAIncursionPercentage) With {
             .Input = TreeBespokeInput.Inputs.Incursion
         })
         ' Left False, so no TargetNullValue is set on this binding.
@@ -101,7 +101,7 @@ Public Class TestTreeInput
         inputs.Add(New TreeComboBoxInput("CurrentTreeSurvey.Physiology", FieldKeys.Physiology, "CurrentTreeSurvey.Physiologies"))
         inputs.Add(New TreeComboBoxInput("CurrentTreeSurvey.PhysiologyStem", FieldKeys.PhysiologyStem, "CurrentTreeSurvey.PhysiologiesStem"))
         inputs.Add(New TreeComboBoxInput("CurrentTreeSurvey.PhysiologyBasal", FieldKeys.PhysiologyBasal, "CurrentTreeSurvey.PhysiologiesBasal"))
-        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.Structural", FieldKeys.Structure) With {
+        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.Structural", FieldKeys.Structural) With {
             .Input = TreeBespokeInput.Inputs.Structures
         })
         inputs.Add(New TreeComboBoxInput("CurrentTreeSurvey.CrownMissing", FieldKeys.CrownMissing, "CurrentTreeSurvey.CrownMissings"))
@@ -112,7 +112,7 @@ Public Class TestTreeInput
         inputs.Add(New TreeComboBoxInput("CurrentTreeSurvey.Quality", FieldKeys.Quality, "CurrentTreeSurvey.Qualities"))
         inputs.Add(New TreeComboBoxInput("CurrentTreeSurvey.LandscapeValue", FieldKeys.LandscapeValue, "CurrentTreeSurvey.LandscapeValues"))
         inputs.Add(New TreeComboBoxInput("CurrentTreeSurvey.Potential", FieldKeys.Potential, "CurrentTreeSurvey.Potentials"))
-        inputs.Add(New TreeComboBoxInput("CurrentTreeSurvey.BatRoost", FieldKeys.BatRoost, "CurrentTreeSurvey.BatRoostPotentials"))
+        inputs.Add(New TreeComboBoxInput("CurrentTreeSurvey.BatRoost", FieldKeys.BatRoostPotential, "CurrentTreeSurvey.BatRoostPotentials"))
         inputs.Add(New TreeComboBoxInput("CurrentTreeSurvey.Conservation", FieldKeys.Conservation, "CurrentTreeSurvey.Conservations"))
         inputs.Add(New TreeComboBoxInput("CurrentTreeSurvey.Historical", FieldKeys.Historical, "CurrentTreeSurvey.Historicals"))
         inputs.Add(New TreeComboBoxInput("CurrentTreeSurvey.Commemorative", FieldKeys.Commemorative, "CurrentTreeSurvey.Commemoratives"))
@@ -126,22 +126,22 @@ Public Class TestTreeInput
             .IsFullWidth = True
         })
         ' Adds one comment input per tree-area comment type, so the count follows static data. No
-        ' types means no inputs. All of them share FieldKeys.TreeRiskComment and differ only by
+        ' types means no inputs. All of them share FieldKeys.RiskComments and differ only by
         ' path: a type with key K binds to CurrentTreeSurvey.RiskCommentsByType[K].Summary.
         For Each ct In ArbStaticData.CommentTypes.ByArea(Comment.CommentAreas.Tree)
-            inputs.Add(New TreeBespokeInput($"CurrentTreeSurvey.RiskCommentsByType[{ct.Key}].Summary", FieldKeys.TreeRiskComment) With {
+            inputs.Add(New TreeBespokeInput($"CurrentTreeSurvey.RiskCommentsByType[{ct.Key}].Summary", FieldKeys.RiskComments) With {
                 .Input = TreeBespokeInput.Inputs.Comments,
                 .ShowTreesOnly = True,
                 .Label = ct.Description,
                 .IsFullWidth = True
             })
         Next
-        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.SurveyDataInput.Summary", FieldKeys.SurveyDataInput) With {
+        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.SurveyDataInput.Summary", FieldKeys.SurveyData) With {
             .Input = TreeBespokeInput.Inputs.DataInput,
             .IsFullWidth = True
         })
         ' Each risk factor combo also binds its own label and notes paths on the current survey.
-        inputs.Add(New TreeComboBoxInput("CurrentTreeSurvey.RiskFailure", FieldKeys.RiskFailure, "CurrentTreeSurvey.FailurePotentials") With {
+        inputs.Add(New TreeComboBoxInput("CurrentTreeSurvey.RiskFailure", FieldKeys.FailurePotential, "CurrentTreeSurvey.FailurePotentials") With {
             .LabelProperty = "CurrentTreeSurvey.RiskFailureLabel",
             .NotesProperty = "CurrentTreeSurvey.RiskFailureNotes"
         })
@@ -153,11 +153,11 @@ Public Class TestTreeInput
             .LabelProperty = "CurrentTreeSurvey.RiskTargetLabel",
             .NotesProperty = "CurrentTreeSurvey.RiskTargetNotes"
         })
-        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.RiskTotalScoreDescription", FieldKeys.RiskScore) With {
+        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.RiskTotalScoreDescription", FieldKeys.ISARiskScore) With {
             .Label = "Risk Score",
             .Input = TreeBespokeInput.Inputs.RiskScore
         })
-        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.Comments.Summary", FieldKeys.TreeComments) With {
+        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.Comments.Summary", FieldKeys.Comment) With {
             .Input = TreeBespokeInput.Inputs.Comments,
             .ShowTreesOnly = False,
             .IsFullWidth = True
@@ -172,17 +172,17 @@ Public Class TestTreeInput
             .ShowTreesOnly = False,
             .IsFullWidth = True
         })
-        inputs.Add(New TreeBespokeInput("TreeWorks", FieldKeys.TreeWork) With {
+        inputs.Add(New TreeBespokeInput("TreeWorks", FieldKeys.Work) With {
             .Input = TreeBespokeInput.Inputs.Works,
             .IsFullWidth = True,
             .IsWorks = True,
             .IsRAG = True
         })
-        inputs.Add(New TreeBespokeInput("ReInspectionData", FieldKeys.TreeReInspection) With {
+        inputs.Add(New TreeBespokeInput("ReInspectionData", FieldKeys.ReInspectionDate) With {
             .Input = TreeBespokeInput.Inputs.ReInspection,
             .IsRAG = True
         })
-        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.InspectionComments.Summary", FieldKeys.TreeInspectionComments) With {
+        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.InspectionComments.Summary", FieldKeys.ReInspectionComments) With {
             .Input = TreeBespokeInput.Inputs.Comments,
             .ShowTreesOnly = True,
             .IsFullWidth = True
@@ -193,17 +193,17 @@ Public Class TestTreeInput
         inputs.Add(New TreeBespokeInput("TreeVolumeText", FieldKeys.TreeVolume) With {
             .Input = TreeBespokeInput.Inputs.ReadOnlyInteger
         })
-        inputs.Add(New TreeBespokeInput("TreeAttributes.Summary", FieldKeys.Attributes) With {
+        inputs.Add(New TreeBespokeInput("TreeAttributes.Summary", FieldKeys.Attribute) With {
             .Input = TreeBespokeInput.Inputs.Attributes,
             .ShowTreesOnly = False
         })
-        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.Photos", FieldKeys.SurveyPhotos) With {
+        inputs.Add(New TreeBespokeInput("CurrentTreeSurvey.Photos", FieldKeys.Photos) With {
             .Input = TreeBespokeInput.Inputs.Photos,
             .ShowTreesOnly = False,
             .IsRAG = True,
             .WrapDisplay = True
         })
-        inputs.Add(New TreeBespokeInput("TreeStatusSummary", FieldKeys.TreeStatusDescription) With {
+        inputs.Add(New TreeBespokeInput("TreeStatusSummary", FieldKeys.TreeStatus) With {
             .Input = TreeBespokeInput.Inputs.TreePlanted,
             .ShowTreesOnly = True,
             .IsWorks = True

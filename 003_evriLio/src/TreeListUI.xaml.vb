@@ -132,11 +132,11 @@ Partial Public Class TreeListUI
         End If
         If IsSearchView Then
             AddColumn(FieldKeys.SiteName, "Site", "SiteName", 100)
-            AddColumn(FieldKeys.SiteRisk, "Site Risk", "Area.Site.RiskRating", 100)
-            AddColumn(FieldKeys.SiteResponsibleTeam, "Responsible", "Area.Site.ResponsibleTeam", 100)
-            AddColumn(FieldKeys.SiteOrganisation_, "Organisation", "Area.Site.Organisation", 100)
-            AddColumn(FieldKeys.SiteSoilType, "Soil Type", "Area.Site.SoilType", 100)
-            AddColumn(FieldKeys.SiteIsConservationArea, "Conservation", "Area.Site.IsConservationArea", 60)
+            AddColumn(FieldKeys.SiteRiskRating, "Site Risk", "Area.Site.RiskRating", 100)
+            AddColumn(FieldKeys.ResponsibleTeam, "Responsible", "Area.Site.ResponsibleTeam", 100)
+            AddColumn(FieldKeys.Organisation, "Organisation", "Area.Site.Organisation", 100)
+            AddColumn(FieldKeys.SoilType, "Soil Type", "Area.Site.SoilType", 100)
+            AddColumn(FieldKeys.IsConservationArea, "Conservation", "Area.Site.IsConservationArea", 60)
         End If
 
         If fields(FieldKeys.TreeNo).IsVisible Then
@@ -155,7 +155,7 @@ Partial Public Class TreeListUI
         ' When the map shows items, only RAG, site columns, Tree No, Tree ID and Comments remain.
         If Not fViewTrees Then
 
-            AddColumn(FieldKeys.TreeRisk, "Tree Risk", "RiskRating", 100)
+            AddColumn(FieldKeys.TreeRiskRating, "Tree Risk", "RiskRating", 100)
 
             AddColumn(FieldKeys.Target, aEStatic.ArbStaticData.Fields.ItemByKey(FieldKeys.Target).Description, "Target", 100)
             AddColumn(FieldKeys.TreeRiskZone, aEStatic.ArbStaticData.Fields.ItemByKey(FieldKeys.TreeRiskZone).Description, "TreeRiskZone", 100)
@@ -163,10 +163,10 @@ Partial Public Class TreeListUI
             AddColumn(FieldKeys.Species, "Species", "SpeciesSummary", 120)
             AddColumn(FieldKeys.GroundCover, "Ground Cover", "GroundCover", 100)
             AddColumn(FieldKeys.Category, "Category", "CategorySummary", 60)
-            AddColumn(FieldKeys.Height, "Height", "HeightSummary", 60)
-            AddColumn(FieldKeys.Stem, "Stem", "TrunkSummaryTreeList", 60)
+            AddColumn(FieldKeys.Heights, "Height", "HeightSummary", 60)
+            AddColumn(FieldKeys.Trunks, "Stem", "TrunkSummaryTreeList", 60)
             ' RPA shares the Stem visibility setting, as Priority shares the Works setting below.
-            AddColumn(FieldKeys.Stem, "RPA", "RPASummary", 100)
+            AddColumn(FieldKeys.Trunks, "RPA", "RPASummary", 100)
             AddColumn(FieldKeys.TPO, "TPO", "TPO", 60)
             AddColumn(FieldKeys.TagNo, "Tag No", "TagNo", 60)
 
@@ -175,38 +175,38 @@ Partial Public Class TreeListUI
 
         End If
 
-        AddColumn(FieldKeys.Comments, "Comments", "CommentsSummary", 200)
+        AddColumn(FieldKeys.Comment, "Comments", "CommentsSummary", 200)
 
         If Not fViewTrees Then
 
             AddColumn(FieldKeys.RadialCrownSpread, "Radial Crown Spread", "RadialCrownSpreadSummary", 60)
             AddColumn(FieldKeys.CrownClearance, "Crown Clearance", "CrownClearanceSummary", 60)
-            AddColumn(FieldKeys.CrownBreak, "Crown Break", "CrownBreakSummary", 60)
+            AddColumn(FieldKeys.CrownBreakHeight, "Crown Break", "CrownBreakSummary", 60)
             AddColumn(FieldKeys.LiveCrownRatio, "Live Crown Ratio", "LiveCrownRatio", 60)
             AddColumn(FieldKeys.Age, "Age Class", "Age", 100)
             AddColumn(FieldKeys.AgeCategory, "Age Category", "AgeCategory", 100)
             AddColumn(FieldKeys.Ownership, "Ownership", "Ownership.Description", 100)
             AddColumn(FieldKeys.Physiology, "Physiology", "Physiology", 100)
-            AddColumn(FieldKeys.Structure, "Structure", "Structural", 100)
+            AddColumn(FieldKeys.Structural, "Structure", "Structural", 100)
             AddColumn(FieldKeys.SoilCondition, "Soil Condition", "SoilCondition", 100)
 
             AddColumn(FieldKeys.Quality, "Quality", "Quality", 100)
             AddColumn(FieldKeys.LandscapeValue, "Landscape Value", "LandscapeValue", 100)
             AddColumn(FieldKeys.Potential, "Potential", "Potential", 100)
 
-            AddColumn(FieldKeys.BatRoost, "Bat Roost", "BatRoost", 60)
+            AddColumn(FieldKeys.BatRoostPotential, "Bat Roost", "BatRoost", 60)
 
             AddColumn(FieldKeys.Conservation, "Conservation", "Conservation", 100)
             AddColumn(FieldKeys.Historical, "Historical", "Historical", 100)
             AddColumn(FieldKeys.Commemorative, "Commemorative", "Commemorative", 100)
 
             AddColumn(FieldKeys.SafeRemainingLifeExpectancy, Field.SafeRemainingLifeExpectancy.Label, "SafeRemainingLifeExpectancy", 100)
-            AddColumn(FieldKeys.WorksSummaryOutstanding, "Works", "WorksSummaryOutstanding", 100)
-            AddColumn(FieldKeys.WorksSummaryOutstanding, "Priority", "WorksPriority", 100)
-            AddColumn(FieldKeys.TotalCostEstimate, "Estimated Cost", "TreeWorks.TotalCostEstimate", 60)
+            AddColumn(FieldKeys.Work, "Works", "WorksSummaryOutstanding", 100)
+            AddColumn(FieldKeys.Work, "Priority", "WorksPriority", 100)
+            AddColumn(FieldKeys.EstimatedCosts, "Estimated Cost", "TreeWorks.TotalCostEstimate", 60)
 
 
-            AddColumn(FieldKeys.RiskFailure, TreeSurvey.RiskFailureLabelDefault, "RiskFailure", 60)
+            AddColumn(FieldKeys.FailurePotential, TreeSurvey.RiskFailureLabelDefault, "RiskFailure", 60)
             AddColumn(FieldKeys.RiskSize, TreeSurvey.RiskSizeLabelDefault, "RiskSize", 60)
             AddColumn(FieldKeys.RiskTarget, TreeSurvey.RiskTargetLabelDefault, "RiskTarget", 60)
 
