@@ -226,13 +226,13 @@ Public Class ImportVM
                         si.ImportLocationLatLon({"Lon", "Long"}, {"Lat"})
                         ' Each tree-comment call clears the comments before adding, so only the
                         ' last non-empty column in this list is kept.
-                        si.ImportComment({"Comments", "Description"}, Comment.CommentAreas.Tree)
-                        si.ImportComment({"Branches"}, Comment.CommentAreas.Tree)
-                        si.ImportComment({"Leaf/Buds"}, Comment.CommentAreas.Tree)
-                        si.ImportComment({"Roots"}, Comment.CommentAreas.Tree)
-                        si.ImportComment({"Stem"}, Comment.CommentAreas.Tree)
-                        si.ImportComment({"Pruning history"}, Comment.CommentAreas.Tree)
-                        si.ImportComment({"P+D", "P&D"}, Comment.CommentAreas.Tree)
+                        si.ImportComment({"Comments", "Description"}, Comment.CommentAreas.General)
+                        si.ImportComment({"Branches"}, Comment.CommentAreas.General)
+                        si.ImportComment({"Leaf/Buds"}, Comment.CommentAreas.General)
+                        si.ImportComment({"Roots"}, Comment.CommentAreas.General)
+                        si.ImportComment({"Stem"}, Comment.CommentAreas.General)
+                        si.ImportComment({"Pruning history"}, Comment.CommentAreas.General)
+                        si.ImportComment({"P+D", "P&D"}, Comment.CommentAreas.General)
                         si.ImportComment({"Survey Notes"}, Comment.CommentAreas.Inspection)
 
                         si.ImportColumn({"Target"}, "Target")
@@ -736,7 +736,7 @@ Public Class ImportVM
                 column = ImportColumn(columnNames)
                 If column Is Nothing Then Exit Sub
                 Select Case type
-                    Case Comment.CommentAreas.Tree
+                    Case Comment.CommentAreas.General
                         Dim s = TranslateValue("TreeComments", column)
                         If s > "" Then
                             Me.tree.CurrentTreeSurvey.Comments.Clear()

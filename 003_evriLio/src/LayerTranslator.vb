@@ -60,7 +60,7 @@ Public Class LayerTranslator
         Layer_Works_Amber = AddLayerWorks(RiskRating.Statuses.Amber)
         Layer_Works_Yellow = AddLayerWorks(RiskRating.Statuses.Yellow)
         Layer_Works_Green = AddLayerWorks(RiskRating.Statuses.Green)
-        Layer_Works_None = AddLayerWorks(RiskRating.Statuses.None)
+        Layer_Works_None = AddLayerWorks(RiskRating.Statuses.Blank)
         ' BS5837 surveys get no inspection-due or works-inspection-due layers. Those properties
         ' stay Nothing, so InspectionDueLayer and WorksInspectionsDueLayer then return DoNotOutput
         ' results.
@@ -71,13 +71,13 @@ Public Class LayerTranslator
             Layer_Inspections_Amber = AddLayerInspections(RiskRating.Statuses.Amber)
             Layer_Inspections_Yellow = AddLayerInspections(RiskRating.Statuses.Yellow)
             Layer_Inspections_Green = AddLayerInspections(RiskRating.Statuses.Green)
-            Layer_Inspections_None = AddLayerInspections(RiskRating.Statuses.None)
+            Layer_Inspections_None = AddLayerInspections(RiskRating.Statuses.Blank)
 
             Layer_Works_Inspections_Red = AddLayerWorksInspections(RiskRating.Statuses.Red)
             Layer_Works_Inspections_Amber = AddLayerWorksInspections(RiskRating.Statuses.Amber)
             Layer_Works_Inspections_Yellow = AddLayerWorksInspections(RiskRating.Statuses.Yellow)
             Layer_Works_Inspections_Green = AddLayerWorksInspections(RiskRating.Statuses.Green)
-            Layer_Works_Inspections_None = AddLayerWorksInspections(RiskRating.Statuses.None)
+            Layer_Works_Inspections_None = AddLayerWorksInspections(RiskRating.Statuses.Blank)
         End If
     End Sub
 
@@ -115,7 +115,7 @@ Public Class LayerTranslator
     Public Function SchemeLayer(ByVal tree As Tree, Optional forceOutput As Boolean = False) As String
         ' forceOutput skips the display-style check. Otherwise "" is returned when Scheme is not
         ' the current style. Callers treat an empty name as "do not draw", as LayerOutput does.
-        If forceOutput = True OrElse drawing.Settings.MapDisplayStyle = DisplayStyles.Scheme Then
+        If forceOutput = True OrElse drawing.Settings.MapDisplayStyle = DisplayStyles.Standard Then
 
             If Survey.CurrentSurvey.IsBS5837 Then
                 Return BS5837Layer(tree)
@@ -257,7 +257,7 @@ Public Class LayerTranslator
     End Function
 
     Public Function WorksDueLayer(ByVal tree As Tree) As LayerOutput
-        If drawing.Settings.MapDisplayStyle = DisplayStyles.WorksDue Then
+        If drawing.Settings.MapDisplayStyle = DisplayStyles.WorksStatus Then
             Select Case tree.TreeWorks.Status
                 Case RiskRating.Statuses.Red
                     Return New LayerOutput(Layer_Works_Red)
@@ -269,7 +269,7 @@ Public Class LayerTranslator
                     ' Green and None are drawn without hatching; Red, Amber and Yellow keep the
                     ' default hatch.
                     Return New LayerOutput(Layer_Works_Green) With {.DrawHatch = False}
-                Case RiskRating.Statuses.None
+                Case RiskRating.Statuses.Blank
                     Return New LayerOutput(Layer_Works_None) With {.DrawHatch = False}
                 ' Any other status falls through to DoNotOutputLayer.
                 Case Else
@@ -280,7 +280,7 @@ Public Class LayerTranslator
     End Function
 
     Public Function InspectionDueLayer(ByVal tree As Tree) As LayerOutput
-        If drawing.Settings.MapDisplayStyle = DisplayStyles.InspectionDue Then
+        If drawing.Settings.MapDisplayStyle = DisplayStyles.InspectionsStatus Then
             Select Case tree.InspectionStatus
                 Case RiskRating.Statuses.Red
                     Return New LayerOutput(Layer_Inspections_Red)
@@ -290,7 +290,7 @@ Public Class LayerTranslator
                     Return New LayerOutput(Layer_Inspections_Yellow)
                 Case RiskRating.Statuses.Green
                     Return New LayerOutput(Layer_Inspections_Green) With {.DrawHatch = False}
-                Case RiskRating.Statuses.None
+                Case RiskRating.Statuses.Blank
                     Return New LayerOutput(Layer_Inspections_None) With {.DrawHatch = False}
                 Case Else
 
@@ -300,7 +300,7 @@ Public Class LayerTranslator
     End Function
 
     Public Function WorksInspectionsDueLayer(ByVal tree As Tree) As LayerOutput
-        If drawing.Settings.MapDisplayStyle = DisplayStyles.WorksInspectionDue Then
+        If drawing.Settings.MapDisplayStyle = DisplayStyles.WorksInspectionsStatus Then
             Select Case tree.WorksInspectionStatus
                 Case RiskRating.Statuses.Red
                     Return New LayerOutput(Layer_Works_Inspections_Red)
@@ -310,7 +310,7 @@ Public Class LayerTranslator
                     Return New LayerOutput(Layer_Works_Inspections_Yellow)
                 Case RiskRating.Statuses.Green
                     Return New LayerOutput(Layer_Works_Inspections_Green) With {.DrawHatch = False}
-                Case RiskRating.Statuses.None
+                Case RiskRating.Statuses.Blank
                     Return New LayerOutput(Layer_Works_Inspections_None) With {.DrawHatch = False}
                 Case Else
 
@@ -340,39 +340,39 @@ Public Class LayerTranslator
     Public Sub DisplayCustomLayer(style As mivoNor.DisplayStyles, display As Boolean)
         ' Each layer is shown only when its mode matches style and display is True. Every other
         ' layer is hidden, so one call switches the whole map between modes.
-        drawing.DisplayCustomLayer(Layer_CatA, style = DisplayStyles.Scheme And display)
-        drawing.DisplayCustomLayer(Layer_CatB, style = DisplayStyles.Scheme And display)
-        drawing.DisplayCustomLayer(Layer_CatC, style = DisplayStyles.Scheme And display)
-        drawing.DisplayCustomLayer(Layer_CatU, style = DisplayStyles.Scheme And display)
-        drawing.DisplayCustomLayer(Layer_THREATS1, style = DisplayStyles.Scheme And display)
-        drawing.DisplayCustomLayer(Layer_THREATS2, style = DisplayStyles.Scheme And display)
-        drawing.DisplayCustomLayer(Layer_THREATS3, style = DisplayStyles.Scheme And display)
-        drawing.DisplayCustomLayer(Layer_THREATS4, style = DisplayStyles.Scheme And display)
-        drawing.DisplayCustomLayer(Layer_THREATS5, style = DisplayStyles.Scheme And display)
-        drawing.DisplayCustomLayer(Layer_THREATS6, style = DisplayStyles.Scheme And display)
-        drawing.DisplayCustomLayer(Layer_THREATS7, style = DisplayStyles.Scheme And display)
-        drawing.DisplayCustomLayer(Layer_Standard, style = DisplayStyles.Scheme And display)
+        drawing.DisplayCustomLayer(Layer_CatA, style = DisplayStyles.Standard And display)
+        drawing.DisplayCustomLayer(Layer_CatB, style = DisplayStyles.Standard And display)
+        drawing.DisplayCustomLayer(Layer_CatC, style = DisplayStyles.Standard And display)
+        drawing.DisplayCustomLayer(Layer_CatU, style = DisplayStyles.Standard And display)
+        drawing.DisplayCustomLayer(Layer_THREATS1, style = DisplayStyles.Standard And display)
+        drawing.DisplayCustomLayer(Layer_THREATS2, style = DisplayStyles.Standard And display)
+        drawing.DisplayCustomLayer(Layer_THREATS3, style = DisplayStyles.Standard And display)
+        drawing.DisplayCustomLayer(Layer_THREATS4, style = DisplayStyles.Standard And display)
+        drawing.DisplayCustomLayer(Layer_THREATS5, style = DisplayStyles.Standard And display)
+        drawing.DisplayCustomLayer(Layer_THREATS6, style = DisplayStyles.Standard And display)
+        drawing.DisplayCustomLayer(Layer_THREATS7, style = DisplayStyles.Standard And display)
+        drawing.DisplayCustomLayer(Layer_Standard, style = DisplayStyles.Standard And display)
         For Each layer In Layer_Works.Values
             drawing.DisplayCustomLayer(layer, style = DisplayStyles.Works And display)
         Next
-        drawing.DisplayCustomLayer(Layer_Works_Red, style = DisplayStyles.WorksDue And display)
-        drawing.DisplayCustomLayer(Layer_Works_Amber, style = DisplayStyles.WorksDue And display)
-        drawing.DisplayCustomLayer(Layer_Works_Yellow, style = DisplayStyles.WorksDue And display)
-        drawing.DisplayCustomLayer(Layer_Works_Green, style = DisplayStyles.WorksDue And display)
-        drawing.DisplayCustomLayer(Layer_Works_None, style = DisplayStyles.WorksDue And display)
+        drawing.DisplayCustomLayer(Layer_Works_Red, style = DisplayStyles.WorksStatus And display)
+        drawing.DisplayCustomLayer(Layer_Works_Amber, style = DisplayStyles.WorksStatus And display)
+        drawing.DisplayCustomLayer(Layer_Works_Yellow, style = DisplayStyles.WorksStatus And display)
+        drawing.DisplayCustomLayer(Layer_Works_Green, style = DisplayStyles.WorksStatus And display)
+        drawing.DisplayCustomLayer(Layer_Works_None, style = DisplayStyles.WorksStatus And display)
         For Each layer In Layer_Inspections.Values
             drawing.DisplayCustomLayer(layer, style = DisplayStyles.Inspections And display)
         Next
-        drawing.DisplayCustomLayer(Layer_Inspections_Red, style = DisplayStyles.InspectionDue And display)
-        drawing.DisplayCustomLayer(Layer_Inspections_Amber, style = DisplayStyles.InspectionDue And display)
-        drawing.DisplayCustomLayer(Layer_Inspections_Yellow, style = DisplayStyles.InspectionDue And display)
-        drawing.DisplayCustomLayer(Layer_Inspections_Green, style = DisplayStyles.InspectionDue And display)
-        drawing.DisplayCustomLayer(Layer_Inspections_None, style = DisplayStyles.InspectionDue And display)
-        drawing.DisplayCustomLayer(Layer_Works_Inspections_Red, style = DisplayStyles.WorksInspectionDue And display)
-        drawing.DisplayCustomLayer(Layer_Works_Inspections_Amber, style = DisplayStyles.WorksInspectionDue And display)
-        drawing.DisplayCustomLayer(Layer_Works_Inspections_Yellow, style = DisplayStyles.WorksInspectionDue And display)
-        drawing.DisplayCustomLayer(Layer_Works_Inspections_Green, style = DisplayStyles.WorksInspectionDue And display)
-        drawing.DisplayCustomLayer(Layer_Works_Inspections_None, style = DisplayStyles.WorksInspectionDue And display)
+        drawing.DisplayCustomLayer(Layer_Inspections_Red, style = DisplayStyles.InspectionsStatus And display)
+        drawing.DisplayCustomLayer(Layer_Inspections_Amber, style = DisplayStyles.InspectionsStatus And display)
+        drawing.DisplayCustomLayer(Layer_Inspections_Yellow, style = DisplayStyles.InspectionsStatus And display)
+        drawing.DisplayCustomLayer(Layer_Inspections_Green, style = DisplayStyles.InspectionsStatus And display)
+        drawing.DisplayCustomLayer(Layer_Inspections_None, style = DisplayStyles.InspectionsStatus And display)
+        drawing.DisplayCustomLayer(Layer_Works_Inspections_Red, style = DisplayStyles.WorksInspectionsStatus And display)
+        drawing.DisplayCustomLayer(Layer_Works_Inspections_Amber, style = DisplayStyles.WorksInspectionsStatus And display)
+        drawing.DisplayCustomLayer(Layer_Works_Inspections_Yellow, style = DisplayStyles.WorksInspectionsStatus And display)
+        drawing.DisplayCustomLayer(Layer_Works_Inspections_Green, style = DisplayStyles.WorksInspectionsStatus And display)
+        drawing.DisplayCustomLayer(Layer_Works_Inspections_None, style = DisplayStyles.WorksInspectionsStatus And display)
     End Sub
 
     Private Function AddLayerBS5837(ByVal category As String) As String

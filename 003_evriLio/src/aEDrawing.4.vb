@@ -18,7 +18,7 @@ Partial Public Class aEDrawing
             Dim e1 As Tree = TryCast(sender, Tree)
             Select Case e.Plot
                 ' ReAdd redraws at once, while Plot leaves the redraw to the caller.
-                Case RePlotEventArgs.PlotArgs.ReAdd
+                Case RePlotEventArgs.PlotArgs.RePlot
                     Dim sw As Stopwatch = New Stopwatch
                     sw.Start()
                     Dim e2 As Tree = TryCast(sender, Tree)
@@ -27,7 +27,7 @@ Partial Public Class aEDrawing
                     Invalidate()
                     sw.Stop()
                     DebugPrint(e2.TreeNo, "Replotting took " & sw.ElapsedMilliseconds.ToString & " ms")
-                Case RePlotEventArgs.PlotArgs.Plot
+                Case RePlotEventArgs.PlotArgs.RePlotOnly
                     Dim sw As Stopwatch = New Stopwatch
                     sw.Start()
                     Dim e2 As Tree = TryCast(sender, Tree)
@@ -35,7 +35,7 @@ Partial Public Class aEDrawing
                     RegenAllCurved(e2.Entities)
                     sw.Stop()
                     DebugPrint(e2.TreeNo, "Replotting took " & sw.ElapsedMilliseconds.ToString & " ms")
-                Case RePlotEventArgs.PlotArgs.tbwState
+                Case RePlotEventArgs.PlotArgs.PlotSelected
                     Dim changedTree As Tree = CType(sender, Tree)
                     For Each eyeshotentity As Tree.EyeShotEntity In changedTree.Entities
                         ' Canopy reference circles and regions keep their own line weight. Other
@@ -57,13 +57,13 @@ Partial Public Class aEDrawing
                         If eyeshotentity.Entity.LayerName = Layer_Selected Then eyeshotentity.Entity.Visible = changedTree.IsSelected
                     Next
                     Invalidate()
-                Case RePlotEventArgs.PlotArgs.Selected
+                Case RePlotEventArgs.PlotArgs.IsSelected
                     Dim changedTree As Tree = CType(sender, Tree)
                     For Each eyeshotentity As Tree.EyeShotEntity In changedTree.Entities
                         If eyeshotentity.Entity.LayerName = Layer_Selected Then eyeshotentity.Entity.Visible = changedTree.IsSelected
                     Next
                     Invalidate()
-                Case RePlotEventArgs.PlotArgs.ZoomTo
+                Case RePlotEventArgs.PlotArgs.ZoomToTree
                     Dim t As Tree = CType(sender, Tree)
                     ' A tree without locations, or with no plotted entities, cannot be zoomed to.
                     ' The exception is logged by the handler below.

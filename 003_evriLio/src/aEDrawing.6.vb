@@ -384,7 +384,7 @@ Partial Public Class aEDrawing
     Private Sub ApplyMapDisplayStyle()
 
         Select Case Settings.MapDisplayStyle
-            Case DisplayStyles.drwMap
+            Case DisplayStyles.Standard
                 With Settings
                     Layer_CanopyHatchGroup.DisplayCustomLayer(.MapDisplayStyle, .MapDisplayHatching)
                     Layer_CanopyHatch.DisplayCustomLayer(.MapDisplayStyle, .MapDisplayHatching)
