@@ -1,7 +1,7 @@
 Imports System.Runtime.Serialization.Formatters.Binary
 Imports arbSerialisation
 Public Class TreeNumber
-    Implements IQItem
+    Inherits IQItem
     Public ReadOnly Property TreeNo As Double
     Public Property Prefix As String
 

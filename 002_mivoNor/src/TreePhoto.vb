@@ -97,7 +97,7 @@ Public Class TreePhoto
     Private Sub bgwLoadPhoto_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles bgwLoadPhoto.DoWork
         Try
             ' A copy in the shared folder takes precedence. Otherwise the local copy is read.
-            If Not String.IsNullOrEmpty(aESettings.Settings.SharedPhotoFolder) AndAlso File.Exists(SharedPhotoFileName) Then
+            If Not String.IsNullOrEmpty(aESettings.Settings.SharedPhotoFolder) AndAlso IO.File.Exists(SharedPhotoFileName) Then
                 _Photo = LoadPhotoFromFile(SharedPhotoFileName)
             Else
                 _Photo = LoadPhotoFromFile(LocalPhotoFileName)
@@ -202,7 +202,7 @@ Public Class TreePhoto
     End Sub
 
     Public Shared Function LoadPhotoFromFile(filename As String) As BitmapSource
-        If Not File.Exists(filename) Then
+        If Not IO.File.Exists(filename) Then
             Return Nothing
         End If
         Dim fstream As FileStream = New FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.Read)

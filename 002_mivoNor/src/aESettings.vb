@@ -10,7 +10,7 @@ Imports System.Windows.Data
 Imports System.ComponentModel
 
 Partial Public MustInherit Class aESettings
-    Implements IQItem
+    Inherits IQItem
 
     Public Shared Settings As aESettings
 

@@ -1,7 +1,7 @@
 Imports System.Runtime.Serialization.Formatters.Binary
 Imports arbSerialisation
 Public MustInherit Class BaseSurveyItem
-    Implements IQItem
+    Inherits IQItem
     ''' <summary>
     ''' Set by the constructor and left public for derived items.
     ''' </summary>

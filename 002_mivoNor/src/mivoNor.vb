@@ -61,6 +61,7 @@ End Enum
         End Class
 
     End Class
+Namespace DBClasses
     Public Class File
         Inherits DBC_File
 
@@ -69,6 +70,7 @@ End Enum
         End Class
 
     End Class
+End Namespace
     Public Class MetaData
         Inherits DBC_MetaData
 
