@@ -367,7 +367,7 @@ Partial Public Class WebApiVM
                         ' A photo is moved only when its local file exists and a shared folder is
                         ' set. Paths are compared case-insensitively, so a file already in place
                         ' is not moved.
-                        If File.Exists(photo.LocalPhotoFileName) AndAlso
+                        If IO.File.Exists(photo.LocalPhotoFileName) AndAlso
                             Not String.IsNullOrEmpty(aESettings.Settings.SharedPhotoFolder) Then
                           Dim oldPath = photo.LocalPhotoFileName
                           Dim newPath = photo.SharedPhotoFileName

@@ -166,7 +166,7 @@ Partial Public Class WebApiVM : Inherits BaseVM
                 ' The first backup of the day is kept and later runs that day do not overwrite it.
                 ' The copy is taken before SaveStatic, so it holds the file as it was on disk
                 ' before this merge.
-                If Not File.Exists(backupFolder) Then File.Copy(aEStatic.ArbStaticData.ArbStaticFile, backupFolder)
+                If Not IO.File.Exists(backupFolder) Then IO.File.Copy(aEStatic.ArbStaticData.ArbStaticFile, backupFolder)
                 ' staticDeleted is cleared only here, so it stays True until a run reaches this
                 ' point with it set.
                 staticDeleted = False
