@@ -78,7 +78,7 @@ Public Class CheckFileDetail
             If Not String.IsNullOrEmpty(_WWWZipFile) Then
                 Return _WWWZipFile
             End If
-            Dim result As String = "https://downloads.vendor.example/"
+            Dim result As String = General.DynamicProperty("DownloadServer", "https://downloads.vendor.example/")
             If Core And Not String.IsNullOrEmpty(Version) Then
                 result &= "core.001/" & Path.GetFileNameWithoutExtension(FileName) & "." & Version & ".zip"
             ElseIf Core Then

@@ -37,7 +37,7 @@ Partial Public Class MainControllerVM
 
         If System.IO.Directory.GetFiles(ViewModel.Settings.ExcelTemplateFolder, "*.xl*").Length = 0 Then
             Dim ZipPath = ViewModel.Settings.ExcelTemplateFolder & "Templates.zip"
-            Dim TemplatesDownLoadLocation = "https://downloads.vendor.example/templates.zip"
+            Dim TemplatesDownLoadLocation = General.DynamicProperty("DownloadServer", "https://downloads.vendor.example/") & "templates.zip"
             Dim client As New Net.WebClient()
             client.DownloadFile(TemplatesDownLoadLocation, ZipPath)
             Using archive As System.IO.Compression.ZipArchive = System.IO.Compression.ZipFile.OpenRead(ZipPath)
@@ -59,7 +59,7 @@ Partial Public Class MainControllerVM
 
     Public Shared Sub UpdateVisualCPlusPlus()
         Dim client As New Net.WebClient()
-        Dim dl = "https://downloads.vendor.example/vcredist_x86.txt"
+        Dim dl = General.DynamicProperty("DownloadServer", "https://downloads.vendor.example/") & "vcredist_x86.txt"
         Dim fn = EH.AppPath() & "\vcredist_x86.exe"
         client.DownloadFile(dl, fn)
         EH.MsgBox("The update has been downloaded and will now be installed. Please follow the instructions on the screen.", MessageBoxImage.Asterisk)
