@@ -17,7 +17,7 @@ Namespace My
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.WebServiceUrl),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:5081/wsGarreLia.asmx")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:5080/wsGarreLia.asmx")>  _
         Public ReadOnly Property mivoNor_GarreLia_wsGarreLia() As String
             Get
                 Return CType(Me("mivoNor_GarreLia_wsGarreLia"),String)
@@ -27,7 +27,7 @@ Namespace My
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.WebServiceUrl),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:5082/WebDB.svc")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:5080/WebDB.svc")>  _
         Public ReadOnly Property mivoNor_RallatecWebDB_WebDB() As String
             Get
                 Return CType(Me("mivoNor_RallatecWebDB_WebDB"),String)
