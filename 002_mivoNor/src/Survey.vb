@@ -2848,7 +2848,7 @@ Public Class Survey
         Private lastSortTime As Date
         Private lastSortType As String
         Private Shared Lock As Object = New Object
-        Public Function ItemByID(id As Guid?) As Survey
+        Public Overloads Function ItemByID(id As Guid?) As Survey
             ' An empty or missing GUID never matches.
             If Not id.HasValue OrElse id = Guid.Empty Then Return Nothing
             For Each existing In Me
