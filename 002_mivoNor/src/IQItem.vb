@@ -1,3 +1,4 @@
+Imports System.Collections.Concurrent
 Imports System.Collections.ObjectModel
 Imports System.ComponentModel
 Imports System.Reflection
@@ -21,7 +22,7 @@ Public MustInherit Class IQItem
     Public Const MANDATORY_WARNING_SUFFIX As String = " is required"
     Public Shared ReadOnly Lock As New Object
     ''' <summary>(registering class, property) to the derived properties raised with it.</summary>
-    Private Shared ReadOnly Links As New Dictionary(Of (Type, String), List(Of String))
+    Private Shared ReadOnly Links As New ConcurrentDictionary(Of (Type, String), List(Of String))
 
     Private _ID As Integer
     Public Property ID As Integer
@@ -103,9 +104,7 @@ Public MustInherit Class IQItem
     ''' Called from a Shared Sub New with New StackFrame: the frame names the registering class.
     ''' </summary>
     Public Shared Sub AddLink(frame As StackFrame, propertyName As String, ParamArray dependents() As String)
-        Dim key = (frame.GetMethod.DeclaringType, propertyName)
-        If Not Links.ContainsKey(key) Then Links(key) = New List(Of String)
-        Links(key).AddRange(dependents)
+        Links.GetOrAdd((frame.GetMethod.DeclaringType, propertyName), Function(k) New List(Of String)).AddRange(dependents)
     End Sub
 
     ''' <summary>Asks first when confirm is set, then raises Delete for the owning list.</summary>
