@@ -398,12 +398,12 @@ Public Class Comment
         Get
             If String.IsNullOrEmpty(Me.Type) Then Return True
             If index < 0 Then Return True
-            Dim o As CommentType = aEStatic.ArbStaticData.CommentTypes(index)
+            Dim o As CommentType = aEStatic.ArbStaticData.CommentTypes.Item(index)
             Return (";" & Me.Type & ";").ToLower.Contains(";" & o.Description.ToLower & ";")
         End Get
         Set(value As Boolean)
             If Me.AppliesToCommentType(index) = value Then Exit Property
-            Dim o As CommentType = aEStatic.ArbStaticData.CommentTypes(index)
+            Dim o As CommentType = aEStatic.ArbStaticData.CommentTypes.Item(index)
             If value Then
                 Me.Type = (Me.Type & ";" & o.Description.ToLower).TrimStart(";")
             ElseIf Me.Type = "" Then

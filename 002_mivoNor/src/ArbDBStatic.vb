@@ -167,7 +167,7 @@ Public Class arbDBStatic
     End Property
     Default Public ReadOnly Property CommentTypeDescription(index As Integer) As String
         Get
-            Return CommentTypes(index).ToString
+            Return CommentTypes.Item(index).ToString
         End Get
     End Property
     Private WithEvents _Comments As New Comment.Collection

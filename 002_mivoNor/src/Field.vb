@@ -585,7 +585,7 @@ Public Class Field
 			Dim hasMadeChanges As Boolean
 			'remove all unknowns and "Form" from
 			For n As Integer = Me.Count - 1 To 0 Step -1
-				Dim itm As Field = Me(n)
+				Dim itm As Field = Item(n)
 				If itm.FieldKeyID = FieldKeys.Unknown Then
 					Select Case itm.FieldKey
 						Case "Form"

@@ -157,8 +157,8 @@ Public Class GPSReceiver
     Get
       ' The settings are compared with those of the last open attempt, not with the port actually
       ' open.
-      If GPSOpeningPort <> miderexDBStatic.Settings.GPSComPort Then Return True
-      If GPSOpeningBaudRate <> miderexDBStatic.Settings.GPSBaudRate Then Return True
+      If GPSOpeningPort <> arbDBStatic.Settings.GPSComPort Then Return True
+      If GPSOpeningBaudRate <> arbDBStatic.Settings.GPSBaudRate Then Return True
       Return False
     End Get
   End Property
@@ -173,8 +173,8 @@ Public Class GPSReceiver
     GPSStatus = "Initialising GPS"
     ' The setting is matched case-insensitively as a substring of the device caption. It can be a
     ' port name or part of a description.
-    Dim gpsComPort As String = miderexDBStatic.Settings.GPSComPort
-    Dim baudRate As Integer = miderexDBStatic.Settings.GPSBaudRate
+    Dim gpsComPort As String = arbDBStatic.Settings.GPSComPort
+    Dim baudRate As Integer = arbDBStatic.Settings.GPSBaudRate
 
     comport.BaudRate = baudRate
     comport.DataBits = 8

@@ -32,6 +32,6 @@ Public Class Required
     Private Shared Sub Apply(element As DependencyObject)
         Dim def As Field.FieldKeyDefinition = Nothing
         If _keys Is Nothing OrElse Not TypeOf element Is UIElement OrElse Not _keys.TryGetValue(CType(element.GetValue(NameProperty), FieldKeys), def) Then Exit Sub
-        element.SetCurrentValue(UIElement.VisibilityProperty, If(def.IsVisible, Visibility.Visible, Visibility.Collapsed))
+        element.SetCurrentValue(UIElement.VisibilityProperty, If(def.IsVisible, System.Windows.Visibility.Visible, System.Windows.Visibility.Collapsed))
     End Sub
 End Class

@@ -15,7 +15,7 @@ Public Class RiskAssessmentQuestion
     Get
       ' An unknown ID yields a new blank QuestionType instead of Nothing, so Type can be read
       ' without a null check.
-      Dim rtn = ref.QuestionTypes.ItemByID(QuestionTypeID)
+      Dim rtn = arbDBStatic.Ref.QuestionTypes.ItemByID(QuestionTypeID)
       If rtn Is Nothing Then Return New QuestionType
       Return rtn
     End Get
@@ -41,7 +41,7 @@ Public Class RiskAssessmentQuestion
       If value = "" Then
         value = "YN"
       End If
-      For Each row In ref.QuestionTypes
+      For Each row In arbDBStatic.Ref.QuestionTypes
         If row.QuestionType.ToLower = value.ToLower Then
           QuestionTypeID = row.ID
           Return

@@ -128,7 +128,7 @@ Partial Public Class Site
                 ' "01347".
                 Organisation = New Organisation With {.Description = value, .Key = New Organisation().Prefix & (1 + aEStatic.ArbStaticData.Organisations.Count).ToString("000") & Now.Millisecond.ToString}
                 aEStatic.ArbStaticData.Organisations.Add(Organisation)
-                XmlDataFile.SaveStatic()
+                XmlDataFile.SaveStatic(ArbStaticData)
             End If
             OnPropertyChanged("OrganisationName")
             OnPropertyChanged("Organisation")

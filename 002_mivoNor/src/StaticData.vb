@@ -625,7 +625,7 @@ Partial Public Class SurveyType : Inherits DBC_SurveyType : Implements IUniqueKe
                 Next
             Next
             Dim ret As New SurveyTypeField.Collection
-            For Each item In list.Values
+            For Each item As SurveyTypeField In list.Values
                 ret.Add(item)
                 ' Each read builds a new collection and points every item's InputCollection at it,
                 ' so the most recent read wins.

@@ -1066,7 +1066,7 @@ Public Class Survey
                 ' Tree surveys marked NeedsLoading are filled from the tree's previous survey
                 ' on first selection. isCloning is reset even if Clone throws.
                 If treeSurveyItem.NeedsLoading Then
-                    Dim previousSurvey As Survey = _currentTree.PreviousSurvey
+                    Dim previousSurvey As TreeSurvey = _currentTree.PreviousSurvey
                     If previousSurvey IsNot Nothing Then
                         _currentTree.isCloning = True
                         Try

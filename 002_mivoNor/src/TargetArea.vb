@@ -36,7 +36,7 @@ Public Class TargetArea
       Get
         Dim dict As New Dictionary(Of String, String)
         For Each obj In Me
-          For Each item In obj.TargetAreaCategories.Split(";")
+          For Each item As String In obj.TargetAreaCategories.Split(";")
             If Not dict.ContainsKey(item.ToLower) Then dict.Add(item.ToLower, item)
           Next
         Next

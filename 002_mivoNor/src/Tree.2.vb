@@ -36,6 +36,7 @@ Partial Public Class Tree
 	Private _Ownership As IQItem.ReferenceValue(Of Ownership)
 	Private WithEvents _TreeAttributes As TreeAttribute.Collection
 	Private WithEvents _Locations As TreeLocation.Collection
+	Private _Entities As EyeShotEntity.Collection
 	Private _What3Words As String
 	Private Shared W3W As What3WordsV3
 	Private w3wResponse As what3words.dotnet.wrapper.response.APIResponse(Of what3words.dotnet.wrapper.models.Address)

@@ -362,7 +362,7 @@ Partial Public Class Tree
     If treeNo = -2 Then 'Max value required
       Dim hasMin As Boolean
       'Check if there is not already a min or max value
-      For Each item In measurements
+      For Each item As T In measurements
         If item.TreeNo = -1 Then hasMin = True
       Next
       If Not hasMin Then Return -1 'Add the min value first
@@ -401,7 +401,7 @@ Partial Public Class Tree
   Friend Function CheckAddTreeNo(Of T As TreeSurveyNumberValueItem, C As TreeNumberItemCollection(Of T))(measurements As C, description As String, minMaxOnly As Boolean, ignoreValue As Boolean) As String
     Dim newTree = measurements.NewItem
     If newTree IsNot Nothing Then
-      For Each item In measurements
+      For Each item As T In measurements
         If item Is newTree Then Continue For
         If item.TreeNo = newTree.TreeNo Then
           If item.TreeNo = -1 Then Return "This tree already has a minimum " & description
@@ -512,6 +512,9 @@ Partial Public Class Tree
     End Set
   End Property
   Public ReadOnly Property TreeGroupRemoveCommand As RelayCommand = New RelayCommand(AddressOf TreeGroupRemove)
+  Private Sub TreeGroupRemove()
+    TreeGroup = Nothing
+  End Sub
   Public Property TreeDataInput As RiskAssessment.Collection
     Get
       If _TreeDataInput Is Nothing Then

@@ -258,7 +258,7 @@ Partial Public Class Tree
             ' is not carried over.
             If Not Settings.CADDrawGroupAsPolyline AndAlso IsGroupOfTrees Then
                 _plots.Clear()
-                For Each loc In Locations
+                For Each loc As TreeLocation In Locations
                     Dim newPlot = New TreePlot(Me, CInt(Me.TreeNo), loc)
                     Me._plots.Add(newPlot)
                 Next

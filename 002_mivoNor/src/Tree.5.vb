@@ -58,7 +58,7 @@ Partial Public Class Tree
     ''' </summary>
     Public ReadOnly Property X As Double
         Get
-            For Each loc In Locations
+            For Each loc As TreeLocation In Locations
                 If loc.IsXYSet AndAlso loc.LocationX.HasValue Then
                     Return loc.LocationX.Value
                 End If
@@ -69,7 +69,7 @@ Partial Public Class Tree
 
     Public ReadOnly Property Y As Double
         Get
-            For Each loc In Locations
+            For Each loc As TreeLocation In Locations
                 If loc.IsXYSet AndAlso loc.LocationY.HasValue Then
                     Return loc.LocationY.Value
                 End If
@@ -79,7 +79,7 @@ Partial Public Class Tree
     End Property
 
     Public Sub OffsetLocationBegin()
-        For Each loc In Locations
+        For Each loc As TreeLocation In Locations
             loc.OffsetLocationBegin()
         Next
     End Sub
@@ -88,7 +88,7 @@ Partial Public Class Tree
     ''' Applied to the same set of locations as OffsetLocationBegin.
     ''' </summary>
     Public Sub OffsetLocationUndo()
-        For Each loc In Locations
+        For Each loc As TreeLocation In Locations
             loc.OffsetLocationUndo()
         Next
     End Sub
@@ -98,7 +98,7 @@ Partial Public Class Tree
     ''' overload.
     ''' </summary>
     Public Sub OffsetTree(treeNumber As Double, offsetX As Double, offsetY As Double)
-        For Each loc In Locations
+        For Each loc As TreeLocation In Locations
             If loc.TreeNo = treeNumber Then
                 loc.OffsetLocation(offsetX, offsetY)
             End If
@@ -146,7 +146,7 @@ Partial Public Class Tree
         If tbwSaveTree Is Nothing Then
             tbwSaveTree = New TimedBackgroundWorker("tbwSaveTreeTrigger", Sub() SaveTree(),
                                                    Sub(ex As Exception)
-                                                       Log(ex)
+                                                       EH.Log(ex)
                                                        If ex IsNot Nothing Then
                                                            Me.Survey.SurveyFileCheckSave()
                                                        End If
@@ -827,7 +827,7 @@ Partial Public Class Tree
                 End If
 
                 If points.Count >= 7 Then
-                    For Each loc In LocationPoints
+                    For Each loc As LocationPoint In LocationPoints
                         Dim cLoc = loc.Point
                         If cLoc.X < offset.X Then
                             'west locations

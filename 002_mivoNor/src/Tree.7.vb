@@ -382,7 +382,7 @@ Partial Public Class Tree
         ' validation then runs with isAsynch True.
         If tbwReCheckErrors Is Nothing Then tbwReCheckErrors = New TimedBackgroundWorker("tbwReCheckErrors",
                                                                                          Sub() ValidateTree(True),
-                                                                                         AddressOf ReValidateTreeComplete) With {.TimerDelay = 2000}
+                                                                                         AddressOf ValidateTreeOnPropertyChanged) With {.TimerDelay = 2000}
 
         tbwReCheckErrors.TriggerWork()
 

@@ -185,7 +185,7 @@ elda|elder"
 
         ' Splitting on both CR and LF separately leaves an empty entry between them on CRLF text,
         ' which the next line skips.
-        For Each str In kvpText.Split(vbCrLf.ToCharArray)
+        For Each str As String In kvpText.Split(vbCrLf.ToCharArray)
             If String.IsNullOrEmpty(str) Then Continue For
             Dim kvp() As String = str.Split("|")
             ' Keys and corrections are stored lower-case, and the first entry for a key wins.
@@ -221,13 +221,13 @@ elda|elder"
         Try
             If Comment = "" Then Exit Sub
             If IsSavedComment Then
-                If EH.MsgBox("This comment is already available for use on other trees. Do you want to add it to the general comment list for other surveys?", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.No Then Exit Sub
+                If EH.MsgBox("This comment is already available for use on other trees. Do you want to add it to the general comment list for other surveys?", Windows.MessageBoxButton.YesNo, Windows.MessageBoxImage.Question) = Windows.MessageBoxResult.No Then Exit Sub
                 ArbStaticData.Comments.Add(New Comment With {.CommentDescription = Comment})
-                SaveStatic(ArbStaticData.Comments.ToXML)  'Save comments so rest of aE can use them. Note search for ArbStaticData.Comments.Add if there are other places to save comments.
+                XmlDataFile.SaveStatic(ArbStaticData)  'Save comments so rest of aE can use them. Note search for ArbStaticData.Comments.Add if there are other places to save comments.
                 Tree.Survey.RemoveComment(Comment)
             End If
 
-            If EH.MsgBox("Do you want to re-use this comment on other trees?", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.No Then Exit Sub
+            If EH.MsgBox("Do you want to re-use this comment on other trees?", Windows.MessageBoxButton.YesNo, Windows.MessageBoxImage.Question) = Windows.MessageBoxResult.No Then Exit Sub
             Tree.Survey.AddComment(Comment, Area)
 
             OnPropertyChanged("IsSavedComment")
@@ -288,7 +288,7 @@ elda|elder"
             ' so the Add and Delete buttons catch up.
             If IsSaved Then OnPropertyChanged("IsSaved") : OnPropertyChanged("CanAddComment") : OnPropertyChanged("CanDeleteComment") : Exit Sub
             Tree.CurrentTreeSurvey.Survey.CustomComments.Add(New SurveyComment With {.Comment = Me.Comment})
-            SaveCustomComments(Tree.CurrentTreeSurvey.Survey)
+            XmlDataFile.SaveCustomComments(Tree.CurrentTreeSurvey.Survey)
         Catch ex As Exception
             EH.Log(ex)
         End Try
@@ -309,7 +309,7 @@ elda|elder"
                 ' enumerated further.
                 If customComment.Comment = Me.Comment Then Tree.CurrentTreeSurvey.Survey.CustomComments.Remove(customComment) : Exit For
             Next
-            SaveCustomComments(Tree.CurrentTreeSurvey.Survey)
+            XmlDataFile.SaveCustomComments(Tree.CurrentTreeSurvey.Survey)
         Catch ex As Exception
             EH.Log(ex)
         End Try
@@ -349,7 +349,7 @@ elda|elder"
         Public ReadOnly Property ShowCommentTypes() As Boolean
             Get
                 Select Case Area
-                    Case Comment.CommentAreas.General
+                    Case mivoNor.Comment.CommentAreas.General
                         Return True
                     Case Else
                         Return False

@@ -48,7 +48,7 @@ Public Class TreeNumber
         ''' Nothing.
         ''' </summary>
         Public Function ItemByTreeNo(treeNo As Double?) As TreeNumber
-            For Each item In Me
+            For Each item As TreeNumber In Me
                 If item.TreeNo = treeNo Then
                     Return item
                 End If
@@ -60,7 +60,7 @@ Public Class TreeNumber
         ''' </summary>
         Public Function TextValues() As String()
             Dim aOut = New List(Of String)
-            For Each item In Me
+            For Each item As TreeNumber In Me
                 aOut.Add(item.ToString)
             Next
             Return aOut.ToArray()

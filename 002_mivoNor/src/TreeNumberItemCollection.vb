@@ -142,7 +142,7 @@ Public MustInherit Class TreeNumberItemCollection(Of T As TreeSurveyNumberValueI
     ''' </summary>
     Public Overrides Sub Sort()
         Dim Count As Integer = 0
-        For Each item In From item2 As T In Me Order By item2.TreeNoSort
+        For Each item As T In From item2 As T In Me Order By item2.TreeNoSort
 
             ' Each pass puts the next item in TreeNoSort order at position Count, so the first
             ' Count slots are already sorted; items already in place are left alone.

@@ -152,6 +152,7 @@ Partial Public Class TreeSurvey
         End Get
     End Property
 
+    Private _ReInspect3MCommand, _ReInspect6MCommand, _ReInspect1YCommand, _ReInspect18MCommand, _ReInspect2YCommand, _ReInspect3YCommand, _ReInspect5YCommand, _SetCurrentCommand, _StructureFellCommand As RelayCommand
     Public ReadOnly Property ReInspect3MCommand As RelayCommand
         Get
             If _ReInspect3MCommand Is Nothing Then
@@ -704,7 +705,7 @@ Partial Public Class TreeSurvey
             AddHandler retvalview.CollectionChanged,
                 Sub(sender As Object, e As System.Collections.Specialized.NotifyCollectionChangedEventArgs)
                     If e.NewItems IsNot Nothing Then
-                        For Each item In e.NewItems
+                        For Each item As Object In e.NewItems
 
                             Dim newComment As TreeComment = item
                             newComment.CommentType = aEStatic.ArbStaticData.CommentTypes.ItemByKey(key)
@@ -713,7 +714,7 @@ Partial Public Class TreeSurvey
                         Next
                     End If
                     If e.OldItems IsNot Nothing Then
-                        For Each item In e.OldItems
+                        For Each item As Object In e.OldItems
 
                             Dim newComment As TreeComment = item
                             RiskComments.Remove(newComment)
@@ -1299,7 +1300,7 @@ Partial Public Class TreeSurvey
     End Property
 
     Private Sub StructureFell()
-        If arbFramework.EH.MsgBox("Are you recommending to fell this tree?", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.No Then Exit Sub
+        If EH.MsgBox("Are you recommending to fell this tree?", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.No Then Exit Sub
         ' The crown values are set before the duplicate check, so they change even when a fell
         ' work already exists. Work names are compared ignoring case.
         Me.CrownMissing = ArbStaticData.CrownMissings.ItemByKey("CM1")
@@ -1742,7 +1743,7 @@ Partial Public Class TreeSurvey
                 Exit Sub
             End If
 
-            If arbFramework.EH.MsgBox("Do you want to set " & ArrayToList(inconsistent) & " to dead as well?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question) = MsgBoxResult.No Then Exit Sub
+            If EH.MsgBox("Do you want to set " & ArrayToList(inconsistent) & " to dead as well?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question) = MsgBoxResult.No Then Exit Sub
 
             ' Every dead-capable field with a "dead" option is set, including fields hidden by
             ' Field settings that were not named in the prompt.
@@ -2438,7 +2439,7 @@ Partial Public Class TreeSurvey
                 ' matches any age, and the check's Size must be strictly below the combined
                 ' diameter. Answering No stops without trying later checks.
                 If Me.Category IsNot Nothing AndAlso Me.Category IsNot check.Category AndAlso Me.Category.ID <> check.Category.ID Then
-                    If arbFramework.EH.MsgBox("Do you want To change the category from '" & Me.Category.ID & "' to '" & check.Category.ID & "'?", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.No Then
+                    If EH.MsgBox("Do you want To change the category from '" & Me.Category.ID & "' to '" & check.Category.ID & "'?", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.No Then
                         Exit Sub
                     End If
                 End If
@@ -2504,7 +2505,7 @@ Partial Public Class TreeSurvey
             ElseIf (check.Size > TrunkAvgDiameter) Then
             ElseIf (Me.Category IsNot Nothing AndAlso Me.Category.ID = check.Category.ID) Then
                 'its the same
-            ElseIf Me.Category Is Nothing OrElse arbFramework.EH.MsgBox("Do you want to change the category from '" & Me.Category.Description & "' to '" & check.Category.Description & "'?", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.Yes Then
+            ElseIf Me.Category Is Nothing OrElse EH.MsgBox("Do you want to change the category from '" & Me.Category.Description & "' to '" & check.Category.Description & "'?", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.Yes Then
                 Me.Category = check.Category
                 Return check.Category
             End If
@@ -2530,7 +2531,7 @@ Partial Public Class TreeSurvey
             ElseIf check.CulturalValue IsNot Me.CulturalValue Then
             ElseIf Me.SubCategory Is check.SubCategory Then
                 Return check.SubCategory
-            ElseIf Me.SubCategory Is Nothing OrElse arbFramework.EH.MsgBox("Do you want to change the subcategory from '" & Me.SubCategory.Description & "' to '" & check.SubCategory.Description & "'?", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.Yes Then
+            ElseIf Me.SubCategory Is Nothing OrElse EH.MsgBox("Do you want to change the subcategory from '" & Me.SubCategory.Description & "' to '" & check.SubCategory.Description & "'?", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.Yes Then
                 Me.SubCategory = check.SubCategory
                 Return check.SubCategory
             End If
@@ -2618,7 +2619,7 @@ Partial Public Class TreeSurvey
             ' reference, so two Nothings match. Declining keeps the current quality and stops.
             If (pvsCheck.Physiology Is Me.Physiology) _
                 And (pvsCheck.Structural Is Me.Structural) Then
-                If Me.Quality IsNot Nothing AndAlso Me.Quality IsNot pvsCheck.Quality AndAlso arbFramework.EH.MsgBox("Do you want to change the quality from '" & Me.Quality.Description & "' to '" & pvsCheck.Quality.Description & "'?", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.No Then
+                If Me.Quality IsNot Nothing AndAlso Me.Quality IsNot pvsCheck.Quality AndAlso EH.MsgBox("Do you want to change the quality from '" & Me.Quality.Description & "' to '" & pvsCheck.Quality.Description & "'?", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.No Then
                     Exit Sub
                 End If
                 Me.Quality = pvsCheck.Quality
@@ -2687,6 +2688,8 @@ Partial Public Class TreeSurvey
 #End Region
 
 
+    ''' <summary>Set while the survey fills in default values, so the tree is not marked dirty.</summary>
+    Public Property SettingDefaultValue As Boolean
     Public Property IsClone As Boolean
     Public Sub Clone(previous As TreeSurvey, current As Survey)
         ' Nothing, or this same instance, is ignored. IDs are copied rather than lookup objects,

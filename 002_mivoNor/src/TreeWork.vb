@@ -926,7 +926,7 @@ Public Class TreeWork
 				Next
 			End If
 			' "Total" is raised by name so every bound total refreshes on add or remove.
-			OnPropertyChanged(New PropertyChangedEventArgs("Total"))
+			OnPropertyChanged("Total")
 			cvDueDate.IsSet = False
 			OnPropertyChanged("NetWorkRequiredByDate")
 			OnPropertyChanged("Summary")

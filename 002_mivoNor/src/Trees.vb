@@ -406,6 +406,10 @@ Partial Public Class Tree
     End Get
   End Property
 
+  Private Sub RaiseTargetInputsSet(sender As Object, e As System.Collections.Specialized.NotifyCollectionChangedEventArgs)
+    OnPropertyChanged("TargetInputs")
+  End Sub
+
 #Region "TreeInputsSet Event/Handler"
 
   ''' <summary>
@@ -448,7 +452,7 @@ Partial Public Class Tree
     If tbwReCheckErrors Is Nothing Then
       tbwReCheckErrors = New TimedBackgroundWorker("tbwReCheckErrors", Sub()
                                                                          ValidateTree(True)
-                                                                       End Sub, Sub() BW_ReCheckErrors()) With {.TimerDelay = 2000}
+                                                                       End Sub, Sub() ValidateTreeOnPropertyChanged()) With {.TimerDelay = 2000}
     End If
     tbwReCheckErrors.TriggerWork()
   End Sub

@@ -36,6 +36,8 @@ Partial Public MustInherit Class aESettings
     Public MustOverride Property SharedPhotoFolder As String
     Public MustOverride Property CameraPhotosFolder As String
     Public MustOverride ReadOnly Property LicenseKey As String
+    Public MustOverride ReadOnly Property GPSTestCommand As RelayCommand
+    Public MustOverride ReadOnly Property DeleteOldFilesCommand As RelayCommand
     Public MustOverride Property AutoNumber As Boolean
     Public MustOverride ReadOnly Property OrganisationKey As String
     Public MustOverride ReadOnly Property LogProgress As Boolean
@@ -718,7 +720,7 @@ Partial Public MustInherit Class aESettings
             If _CADCustomLayers Is Nothing Then
                 ' Deleted survey types add no layers. A Custom methodology gets the BS5837
                 ' category layers. The flags are only ever set to True, never cleared.
-                For Each st In SurveyTypes
+                For Each st In ArbStaticData.SurveyTypes
                     If Not st.IsDeleted Then
                         Select Case st.GetMethodology(st)
                             Case SurveyType.Methodologies.BS5837
@@ -988,13 +990,13 @@ Partial Public MustInherit Class aESettings
         If Not hasWorksInspections Then Exit Sub
 
         If colours Is Nothing Then
-            For Each w As WorkPriority In WorkPriorities
+            For Each w As WorkPriority In ArbStaticData.WorkPriorities
                 If Not w.IsDeleted Then
                     _CADCustomLayers.Add(LayerNameWorks(layerSuffix, w), System.Drawing.Color.Black)
                 End If
             Next
         Else
-            For Each w As WorkPriority In WorkPriorities
+            For Each w As WorkPriority In ArbStaticData.WorkPriorities
                 If Not w.IsDeleted Then
                     _CADCustomLayers.Add(LayerNameWorks(layerSuffix, w), colours(w))
                 End If
@@ -1012,13 +1014,13 @@ Partial Public MustInherit Class aESettings
         If Not hasWorksInspections Then Exit Sub
 
         If colours Is Nothing Then
-            For Each w As RiskRating In RiskRatings
+            For Each w As RiskRating In ArbStaticData.RiskRatings
                 If Not w.IsDeleted Then
                     _CADCustomLayers.Add(LayerNameInspections(layerSuffix, w), System.Drawing.Color.Black)
                 End If
             Next
         Else
-            For Each w As RiskRating In RiskRatings
+            For Each w As RiskRating In ArbStaticData.RiskRatings
                 If Not w.IsDeleted Then
                     _CADCustomLayers.Add(LayerNameInspections(layerSuffix, w), colours.Inspection(w))
                 End If
@@ -1856,7 +1858,7 @@ Partial Public MustInherit Class aESettings
             If value Then
                 If Not aEStatic.ArbStaticData.ISATRAQCheck(False) Then
                     If Not Initialising Then
-                        arbDBStatic.ISATRAQCheck(Nothing)
+                        arbDBStatic.ISATRAQCheck(surveyType:=Nothing)
                     End If
                 End If
             End If
@@ -1878,7 +1880,7 @@ Partial Public MustInherit Class aESettings
             If value Then
                 If Not aEStatic.ArbStaticData.THREATCheck(False) Then
                     If Not Initialising Then
-                        arbDBStatic.THREATCheck(Nothing)
+                        arbDBStatic.THREATCheck(surveyType:=Nothing)
                     End If
                 End If
             End If

@@ -24,7 +24,7 @@ Public Class Search
     xXMLDoc.LoadXml(Me.Search)
     ' Each child of the root element becomes one criterion, appended to any already in the list.
     For Each xokNode As XmlNode In xXMLDoc.DocumentElement.ChildNodes
-      _SearchCriterian.Add(LoadSearchCriteria(Ref, xokNode))
+      _SearchCriterian.Add(XmlDataFile.LoadSearchCriteria(arbDBStatic.Ref, xokNode))
     Next
   End Sub
   Public Sub SaveCriteria()
@@ -33,7 +33,7 @@ Public Class Search
     ' Reading SearchCriterian may first load or add a blank criterion, and that criterion is saved
     ' too.
     For Each xSearchCriteria In SearchCriterian
-      SaveSearchCriteria(xXMLDoc, xSearchCriteria)
+      XmlDataFile.SaveSearchCriteria(xXMLDoc, xSearchCriteria)
     Next
     Dim xStringWriter As New System.IO.StringWriter
     ' A StringWriter reports UTF-16, so the saved declaration names that encoding.
@@ -123,12 +123,12 @@ Public Class Search
             ShowCriteriaList = True
             ' The field type names a property on Ref that returns the choosable items. If no such
             ' property exists, the result is Nothing.
-            Dim xPropInfo As Reflection.PropertyInfo = Ref.GetType.GetProperty(Me.SearchField.SearchFieldType)
+            Dim xPropInfo As Reflection.PropertyInfo = arbDBStatic.Ref.GetType.GetProperty(Me.SearchField.SearchFieldType)
             If xPropInfo IsNot Nothing Then
               ' Each read rebuilds the items, so IsSelected flags on earlier CriteriaItem
               ' instances are not carried over.
               _SearchCriteriaList.Clear()
-              For Each xItem As IQStaticItem In CType(xPropInfo.GetValue(Ref), IEnumerable(Of IQStaticItem))
+              For Each xItem As IQStaticItem In CType(xPropInfo.GetValue(arbDBStatic.Ref), IEnumerable(Of IQStaticItem))
                 _SearchCriteriaList.Add(New CriteriaItem With {.Item = xItem})
               Next
               Return _SearchCriteriaList
