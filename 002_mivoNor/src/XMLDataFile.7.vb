@@ -450,7 +450,7 @@ Partial Public Class XmlDataFile
                 Next
             Next
         Else
-            itm.yb = GetAttribute(node, "Criteria")
+            itm.SearchCriteria = GetAttribute(node, "Criteria")
         End If
 
 
@@ -474,7 +474,7 @@ Partial Public Class XmlDataFile
             Next
             SetAttribute(node, "Criteria", criteria)
         Else
-            SetAttribute(node, "Criteria", itm.yb)
+            SetAttribute(node, "Criteria", itm.SearchCriteria)
         End If
     End Sub
 

@@ -120,7 +120,7 @@ Partial Public Class XmlDataFile
     ''' </summary>
     Public Shared Function SaveSpecies(species As TreeSpecies.Collection) As String
         If species Is Nothing Then Throw New ArgumentNullException("species")
-        Dim value As New Text.StringBuilder
+        Dim value As New System.Text.StringBuilder
         value.Append("|-")
         For Each item As TreeSpecies In species
             If item.Species IsNot Nothing Then

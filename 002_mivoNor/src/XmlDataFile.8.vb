@@ -202,7 +202,7 @@ Partial Public Class XmlDataFile
         ' The first main item whose text matches after RawText wins, so the main list's order
         ' decides between near-duplicates. For Species, a matching English name is enough.
         If RawText(item.ToString) = RawText(fromSurvey.ToString) Then Return item
-        If TypeOf item Is Species AndAlso RawText(CType(item, Species).SpeciesEnglish) = RawText(CType(fromSurvey, Species).SpeciesEnglish) Then Return item
+        If TypeOf item Is Species AndAlso RawText(CType(CObj(item), Species).SpeciesEnglish) = RawText(CType(CObj(fromSurvey), Species).SpeciesEnglish) Then Return item
       Next
       Dim staticError As String = TypeName(New T) & " from attribute " & CStr(id) & " (" & fromSurvey.ToString & ")"
       If errors IsNot Nothing Then

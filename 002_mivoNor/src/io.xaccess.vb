@@ -365,8 +365,8 @@ Partial Public Class XmlDataFile
 
         XmlDataFile.LoadStatic(Of TreeStatus)([ref], myXML, [ref].TreeStatuses)
         ' The ToBeRemoved status is always present after loading, even when the file lacks it.
-        If [ref].TreeStatuses.ItemByID(TreeStatus.TreeStatuses.ToBeRemoved) Is Nothing Then
-            [ref].TreeStatuses.Add(New TreeStatus With {.ID = TreeStatus.TreeStatuses.ToBeRemoved, .TreeStatusDescription = "To be removed"})
+        If [ref].TreeStatuses.ItemByID(2) Is Nothing Then
+            [ref].TreeStatuses.Add(New TreeStatus With {.ID = 2, .TreeStatusDescription = "To be removed"})
         End If
 
         XmlDataFile.LoadStatic(Of Site)([ref], myXML, [ref].Sites, AddressOf XmlDataFile.LoadSiteStatic)
