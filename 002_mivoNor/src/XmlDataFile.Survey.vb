@@ -46,16 +46,16 @@ Partial Public Class XmlDataFile
 
     Public Shared ReadOnly Property IsTablet As Boolean
         Get
-            Return Windows.Input.Tablet.TabletDevices.Cast(Of Windows.Input.TabletDevice).Any(Function(d) d.Type = Windows.Input.TabletDeviceType.Touch)
+            Return System.Windows.Input.Tablet.TabletDevices.Cast(Of System.Windows.Input.TabletDevice).Any(Function(d) d.Type = System.Windows.Input.TabletDeviceType.Touch)
         End Get
     End Property
 
     ''' <summary>
     ''' File layout: a root element holding the Survey header (custom comment, target area and
-    ''' recommendation lists under it), the Site (its TPOs, conservation areas and the trees under
-    ''' it), and the Road list. With saveTrees every loaded tree is written too; otherwise only
-    ''' trees saved one by one through SaveTree are in the document. The file is written when the
-    ''' document changed or ForceSave is set.
+    ''' recommendation lists under it), the Site (its TPOs, conservation areas and trees under it)
+    ''' and the Road list. With saveTrees every loaded tree is written as well (callers pass True
+    ''' after changing many trees); otherwise only the trees SaveTree wrote one by one. The file is
+    ''' written when the document changed or ForceSave is set.
     ''' </summary>
     Public Shared Sub SaveSurveyToFile(survey As Survey, saveTrees As Boolean)
         If survey Is Nothing OrElse survey.SuspendSaving Then Exit Sub
@@ -98,18 +98,20 @@ Partial Public Class XmlDataFile
             For Each item As ConservationArea In survey.Site.ConservationAreas
                 Save(item)
             Next
-            If saveTrees AndAlso survey.Trees IsNot Nothing Then
-                For Each item As Tree In survey.Trees.ToList
-                    SaveTree(survey, item)
-                Next
-                survey.LastFullSave = Now
+            ' Trees and custom lists are in memory only once LoadTrees has run.
+            If Not survey.HasTreesToLoad Then
+                If saveTrees AndAlso survey.Trees IsNot Nothing Then
+                    For Each item As Tree In survey.Trees.ToList
+                        SaveTree(survey, item)
+                    Next
+                    survey.LastFullSave = Now
+                End If
+                SaveCustomComments(survey)
+                SaveCustomTargetAreas(survey)
+                SaveCustomRecommendations(survey)
+                SaveCustomLocations(survey)
             End If
             survey.NoOfTrees = survey.xmlDoc.GetElementsByTagName(XML_NODE_TREE).Count
-
-            SaveCustomComments(survey)
-            SaveCustomTargetAreas(survey)
-            SaveCustomRecommendations(survey)
-            SaveCustomLocations(survey)
 
             If survey.IsDirty OrElse survey.ForceSave Then
                 ' One backup an hour of the file as it was before this save.
