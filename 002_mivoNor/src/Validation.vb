@@ -1,6 +1,13 @@
 Public Module Validation
 
+    ''' <summary>
+    ''' Throws a ValidationException naming the field when the text is shorter than minLength or
+    ''' longer than maxLength; Nothing counts as empty.
+    ''' </summary>
     Public Sub ValidateText(ByVal value As String, ByVal description As String, ByVal minLength As Integer, ByVal maxLength As Integer)
+        Dim length As Integer = If(value Is Nothing, 0, value.Length)
+        If length < minLength Then Throw New ValidationException(description, description & " must be at least " & minLength & " characters long")
+        If length > maxLength Then Throw New ValidationException(description, description & " must be no more than " & maxLength & " characters long")
     End Sub
 
     ''' <summary>
