@@ -1,0 +1,79 @@
+Imports System.IO
+Imports System.Net.Http
+Imports System.Net.Sockets
+
+''' <summary>
+''' Starts the stand-in services (stubs/Services) on the port that the program's settings name,
+''' with a data folder of its own, for the tests of the outside services.
+''' </summary>
+Public Class ServicesFixture
+    Implements IDisposable
+    Public ReadOnly Data As String = Path.Combine(Path.GetTempPath(), "arbServices" & Guid.NewGuid.ToString("N"))
+    Public Const Address As String = "http://127.0.0.1:5080/"
+    Private ReadOnly server As Process
+
+    Public Sub New()
+        Dim exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ArbServices.exe")
+        Dim mono = Type.GetType("Mono.Runtime") IsNot Nothing
+        server = Process.Start(New ProcessStartInfo(If(mono, "mono", exe), If(mono, """" & exe & """ ", "") & "5080 """ & Data & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        For i = 1 To 100
+            Try
+                Using c As New TcpClient("127.0.0.1", 5080)
+                    Return
+                End Using
+            Catch ex As SocketException
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        server.Kill()
+        server.WaitForExit()
+    End Sub
+End Class
+
+Public Class ServicesTests
+    Implements IClassFixture(Of ServicesFixture)
+    Private ReadOnly services As ServicesFixture
+
+    Public Sub New(services As ServicesFixture)
+        Me.services = services
+    End Sub
+
+    <Fact>
+    Public Sub LicenceCheckIsRefused()
+        Dim ws As New GarreLia.wsGarreLia()
+        Dim answer = ws.CheckLicenseVersion("ANY-KEY")
+        Assert.StartsWith("*", answer.LicenseResponse)
+        Assert.True(answer.Versions Is Nothing OrElse answer.Versions.Length = 0)
+    End Sub
+
+    <Fact>
+    Public Sub ErrorIsLoggedByTheService()
+        Dim ws As New GarreLia.wsGarreLia()
+        ws.LogError("arbEvolve", "surveyor", "PC1", "Tree number missing", "at Tree.Save", "")
+        Assert.Contains("Tree number missing", File.ReadAllText(Path.Combine(services.Data, "errors.log")))
+    End Sub
+
+    <Fact>
+    Public Sub HelpArticleIsFoundOncePosted()
+        arbHelp.HelpPost("KEY", "Renumbering trees", "Use the renumber command on the tree list.", "")
+        Dim found = arbHelp.HelpSearch("KEY", "renumber")
+        Assert.Contains(found, Function(a) a.Title = "Renumbering trees")
+        Assert.Empty(arbHelp.HelpSearch("KEY", "hedgehog"))
+    End Sub
+
+    <Fact>
+    Public Sub UnknownAccountIsNotLinked()
+        Dim request As New webApi.DataGet With {.id = webApi.eLoadSpecificationDataItem._basic}
+        request.user.organisationKey = "NOBODY"
+        request.user.userName = "surveyor"
+        Using client As New HttpClient With {.BaseAddress = New Uri(ServicesFixture.Address)}
+            Dim response = client.PostAsJsonAsync("api/referencedata", request).Result
+            Assert.True(response.IsSuccessStatusCode)
+            Dim answer = response.Content.ReadAsAsync(Of webApi.DataGet)().Result
+            Assert.Equal(1, answer.respone.success)
+        End Using
+    End Sub
+End Class
