@@ -400,6 +400,13 @@ Public Class TreeLocation
 
         Private _LocationUndo As Point
 
+        ''' <summary>
+        ''' Moves the label of one tree number by x and y.
+        ''' </summary>
+        Public Sub OffsetText(treeNo As Double, x As Double, y As Double)
+            TextOffset(treeNo) = New Point(TextOffset(treeNo).X + x, TextOffset(treeNo).Y + y)
+        End Sub
+
         ' NB NO operator overloads (they aren't supported on Universal platform)
         Public Sub New(tree As Tree)
             MyBase.New(tree)

@@ -124,8 +124,8 @@ Partial Public Class aEDrawing
 #End Region
 
 #Region "Properties"
-    Public Property OriginOffset As Point3D
-    Private Property dicOriginOffsets As Dictionary(Of Entity, Point3D)
+    Public Property OriginOffset As New Point3D
+    Private Property dicOriginOffsets As New Dictionary(Of Entity, Point3D)
     Private Sub OffsetAllEnties(x As Double, y As Double)
         ' A NaN coordinate means there is no usable offset, so no entity is moved.
         If Double.IsNaN(x) Or Double.IsNaN(y) Then Return

@@ -392,17 +392,17 @@ Partial Public Class aEDrawing
 #End Region
 
 #Region "Display Style Colours"
-    Private Property Layer_Trunk As LayerTranslator
-    Private Property Layer_TrunkHatch As LayerTranslator
-    Private Property Layer_Canopy As LayerTranslator
-    Private Property Layer_CanopyHatch As LayerTranslator
-    Private Property Layer_CanopyHatchGroup As LayerTranslator
-    Private Property Layer_RPA As LayerTranslator
-    Private Property Layer_TreeNo As LayerTranslator
-    Private Property Layer_Species As LayerTranslator
-    Private Property Layer_Category As LayerTranslator
-    Private Property Layer_Shadow As LayerTranslator
-    Private Property Layer_Leader As LayerTranslator
+    Private Property Layer_Trunk As New LayerTranslator(aESettings.AE_LAYER_TRUNK, Me)
+    Private Property Layer_TrunkHatch As New LayerTranslator(aESettings.AE_LAYER_TRUNK_HATCH, Me)
+    Private Property Layer_Canopy As New LayerTranslator(aESettings.AE_LAYER_CANOPY, Me)
+    Private Property Layer_CanopyHatch As New LayerTranslator(aESettings.AE_LAYER_CANOPY_HATCH, Me)
+    Private Property Layer_CanopyHatchGroup As New LayerTranslator(aESettings.AE_LAYER_CANOPY_HATCH_GROUP, Me)
+    Private Property Layer_RPA As New LayerTranslator(aESettings.AE_LAYER_RPA, Me)
+    Private Property Layer_TreeNo As New LayerTranslator(aESettings.AE_LAYER_NUMBER, Me)
+    Private Property Layer_Species As New LayerTranslator(aESettings.AE_LAYER_SPECIES, Me)
+    Private Property Layer_Category As New LayerTranslator(aESettings.AE_LAYER_CATEGORY, Me)
+    Private Property Layer_Shadow As New LayerTranslator(aESettings.AE_LAYER_SHADOW, Me)
+    Private Property Layer_Leader As New LayerTranslator(aESettings.AE_LAYER_LEADER, Me)
 
 #End Region
 

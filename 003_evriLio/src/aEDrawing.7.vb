@@ -96,7 +96,7 @@ Partial Public Class aEDrawing
 
     Private Sub DispatcherDoWork(work As Action)
         ' The work runs on the UI dispatcher once the background task completes.
-        TimedBackgroundWorker.RunTaskAsync("ApplySettings", Nothing, Sub(sender As Object, e As ComponentModel.RunWorkerCompletedEventArgs) Application.Current.Dispatcher.Invoke(work), 10)
+        TimedBackgroundWorker.RunTaskAsync("ApplySettings", Nothing, Sub(ex) Application.Current.Dispatcher.Invoke(work), 10)
     End Sub
 
     Friend Sub PlotTrees(Optional forcePlot As Boolean = False)

@@ -430,7 +430,15 @@ Partial Public Class aEDrawing
     Private Sub DrawingUtility_WorkCompleted(sender As Object, e As EventArgs) Handles esModel.WorkCompleted
         Try
             ' Any background work that completes on the model triggers a reload. Errors are logged
-            ' rather than rethrown from the event handler.
+            ' rather than rethrown from the event handler. A finished read of a new map file marks
+            ' it loaded, sets the area bounds and completes the load through DrawingLoaded.
+            If mapFileLoaded <> MapFileName Then
+                mapFileLoaded = MapFileName
+                Dim loadedArea = GetArea(esModel.Entities)
+                SetAreaBounds(loadedArea)
+                DrawingLoaded(False, loadedArea)
+                Return
+            End If
             LoadDrawing()
         Catch ex As Exception
             EH.Log(ex)

@@ -147,7 +147,7 @@ Partial Public Class aEDrawing
             ibwLoadDrawingMapFileChanged.Start()
         End Set
     End Property
-    Dim ibwLoadDrawingMapFileChanged As New InstantBackgroundWorker("ibwLoadDrawingMapFileChanged", Nothing, Sub() LoadDrawingMapFile)
+    Dim ibwLoadDrawingMapFileChanged As New InstantBackgroundWorker("ibwLoadDrawingMapFileChanged", Nothing, Sub() LoadDrawing)
 
     Private nextGroupIndex As Integer = 0
     Friend isDrawingLoaded As Boolean = False
@@ -193,7 +193,7 @@ Partial Public Class aEDrawing
         Try
             Testing.Test("arbEvolveViewportLayout_Loaded")
             If esModel.renderContext Is Nothing Then
-                TimedBackgroundWorker.RunTaskAsync(Nothing, Sub() Settings = New mcControl(aEDatabases.Settings).aESettings)
+                TimedBackgroundWorker.RunTaskAsync(Nothing, Sub() Settings = arbDBStatic.Settings)
                 Exit Sub
             End If
             If isControlLoaded Then
@@ -238,7 +238,7 @@ Partial Public Class aEDrawing
     Private movingGroupCanopy As LocationPoint
     Private xyPlane As New Plane
     Private moveFrom As Point3D
-    Private tbwMoveTreeInvalidate As New TimedBackgroundWorker("", Nothing, Sub() MoveTreeInvalidate()) With {.TimerDelay = 1000}
+    Private tbwMoveTreeInvalidate As New TimedBackgroundWorker("", Nothing, Sub() Invalidate()) With {.TimerDelay = 1000}
 
     Private text1 As Text
     Private text2 As Text
