@@ -24,7 +24,7 @@ Public Class WidthWrapConverter
         End Try
         ' Reached only when CInt throws, for example on non-numeric text. Nothing converts to 0
         ' and returns False.
-        Return Visibility.Visible
+        Return System.Windows.Visibility.Visible
     End Function
 
     ''' <summary>
