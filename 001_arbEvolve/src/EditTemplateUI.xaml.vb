@@ -1,0 +1,2 @@
+Public Class EditTemplateUI
+End Class

@@ -1,0 +1,2 @@
+Public Class ListBoxUI
+End Class

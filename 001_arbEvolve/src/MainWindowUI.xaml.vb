@@ -1,0 +1,2 @@
+Public Class MainWindowUI
+End Class

@@ -1,0 +1,2 @@
+Public Class MapUI
+End Class

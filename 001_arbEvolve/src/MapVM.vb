@@ -1,0 +1,3 @@
+Public Class MapVM
+    Inherits BaseVM
+End Class

@@ -1,0 +1,2 @@
+Public Class OKCancelWindow
+End Class

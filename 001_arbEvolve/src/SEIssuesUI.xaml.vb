@@ -1,0 +1,2 @@
+Public Class SEIssuesUI
+End Class

@@ -1,0 +1,2 @@
+Public Class SearchHelpUI
+End Class

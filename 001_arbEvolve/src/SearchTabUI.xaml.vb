@@ -1,0 +1,2 @@
+Public Class SearchTabUI
+End Class

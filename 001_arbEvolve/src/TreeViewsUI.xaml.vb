@@ -1,0 +1,2 @@
+Public Class TreeViewsUI
+End Class

@@ -1,0 +1,2 @@
+Public Class ReportsTabUI
+End Class

@@ -1,0 +1,2 @@
+Public Class RiskAssessmentUI
+End Class
