@@ -127,8 +127,11 @@ Public Class BaseVM
     ''' CallerMemberName fills in the name when this is called with no argument from a property.
     ''' Pass a name explicitly when raising for another property.
     ''' </summary>
-    Public Sub OnPropertyChanged(<CallerMemberName> Optional propertyName As String = Nothing) Implements mivoNor.ISharePropertyChanged.OnPropertyChanged
+    Public Sub OnPropertyChanged(<CallerMemberName> Optional propertyName As String = Nothing)
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+    End Sub
+    Private Sub ISharePropertyChanged_OnPropertyChanged(propertyName As String) Implements mivoNor.ISharePropertyChanged.OnPropertyChanged
+        OnPropertyChanged(propertyName)
     End Sub
 
     ''' <summary>

@@ -102,7 +102,6 @@ Partial Public Class MainControllerVM
         ibwLoadSurveys.DoWorkNow()
 
     End Sub
-    Private WithEvents fw As FileSystemWatcher
     Private Sub LoadSurveys()
         'Define that the _Surveys collection can be modified on any thread (true 4.5)
         Application.Current.Dispatcher.Invoke(Sub()
@@ -298,7 +297,6 @@ Partial Public Class MainControllerVM
 #End Region
 #Region "CAMERAROLL"
 
-    Private WithEvents fswCameraRoll As System.IO.FileSystemWatcher
 
     Private Sub fsw_Created(sender As Object, e As System.IO.FileSystemEventArgs) Handles fswCameraRoll.Created
         Try
@@ -312,7 +310,6 @@ Partial Public Class MainControllerVM
             EH.Log(ex)
         End Try
     End Sub
-    Private WithEvents tmrNewPhoto As System.Timers.Timer
     ''' <summary>
     ''' Elapsed runs off the UI thread, hence the Dispatcher.Invoke. The path is taken and cleared
     ''' before use so a new photo can queue again.

@@ -49,7 +49,6 @@ Partial Public Class MainControllerVM
 #End Region
 
 #Region "Search"
-    Private _Search As SearchControllerVM
 #End Region
 
 #Region "Save"
@@ -58,17 +57,13 @@ Partial Public Class MainControllerVM
     ''' a very large span before the first save.
     ''' </summary>
     Private lastSaved As DateTime
-    Private _IsSaving As Boolean
 #End Region
 
 #Region "Open / New Survey"
-    Private _OpenSurveyListCommand As RelayCommand
 
-    Private _OpenSurveyCommand As RelayCommand
 #End Region
 
 #Region "Properties: General"
-    Private _IsEnabled As Boolean
     Private _showKeyboard As Boolean
 #End Region
 
@@ -82,7 +77,6 @@ Partial Public Class MainControllerVM
 #End Region
 
 #Region "Tree Properties"
-    Private _AddItemName As String
 #End Region
 
 #Region "Search Toolbar"
@@ -228,7 +222,6 @@ Partial Public Class MainControllerVM
     Private _SetupCloseCommand As RelayCommand
     Private _SetupSaveCommand As RelayCommand
     Private _SetupSynchCommand As RelayCommand
-    Private _RiskAssessmentUI As RiskAssessmentUI
 #End Region
 
 #Region "Survey List"
@@ -262,33 +255,26 @@ Partial Public Class MainControllerVM
 #End Region
 
 #Region "Excel Templates"
-    Private _ExcelTemplateFieldsCommand As RelayCommand
 #End Region
 
 #Region "Charting Chart Data"
-    Private _IsLoadingChartData As Boolean
     Private _ChartData As acCharting.Collection
-    Private _ChartDataRefreshCommand As RelayCommand
 #End Region
 
 #Region "Import CAD & SQL"
     Private ImportVM As ImportVM
-    Private _ImportCommand As RelayCommand
 #End Region
 
 #Region "Split CAD & SQL"
-    Private _SplitCommand As RelayCommand
 #End Region
 
 #Region "Edit Template"
-    Private _EditTemplateCloseCommand As RelayCommand
 
     Private _ExcelReportTemplateEdit As Report
     Private tbwLoadTemplate As TimedBackgroundWorker
 #End Region
 
 #Region "Synchronise"
-    Private _ExcelReport As ArbExcel.ArbEvolveExcelOutput
 
     Private _SynchroniseCommand As RelayCommand
 #End Region

@@ -11,7 +11,6 @@ Partial Public Class MainControllerVM
     Implements mivoNor.IViewModel
 
 
-    Public Shared ViewModel As MainControllerVM
 
 #Region "Utilities"
 
@@ -72,7 +71,6 @@ Partial Public Class MainControllerVM
         EH.MsgBox("The update has been run. You will need to restart cymeBex.", MessageBoxImage.Asterisk)
     End Sub
 
-    Private _UpdatingCoreFiles As Boolean
     Public Property UpdatingCoreFiles As Boolean
         Get
             Return _UpdatingCoreFiles
@@ -84,10 +82,10 @@ Partial Public Class MainControllerVM
         End Set
     End Property
 
-    Public ReadOnly Property UpdatingCoreFilesVisibility As Visibility
+    Public ReadOnly Property UpdatingCoreFilesVisibility As System.Windows.Visibility
         Get
-            If UpdatingCoreFiles Then Return Visibility.Collapsed
-            Return Visibility.Visible
+            If UpdatingCoreFiles Then Return System.Windows.Visibility.Collapsed
+            Return System.Windows.Visibility.Visible
         End Get
     End Property
 
@@ -95,7 +93,6 @@ Partial Public Class MainControllerVM
 
 #Region "Search"
 
-    Private _LoadingStatus As String
     Public Property LoadingStatus As String
         Get
             Return _LoadingStatus
@@ -108,10 +105,10 @@ Partial Public Class MainControllerVM
 
     Public Property Search As SearchControllerVM
 
-    Public ReadOnly Property OakTreeVisible As Visibility
+    Public ReadOnly Property OakTreeVisible As System.Windows.Visibility
         Get
-            If ShowSurveyList Then Return Visibility.Collapsed
-            Return Visibility.Visible
+            If ShowSurveyList Then Return System.Windows.Visibility.Collapsed
+            Return System.Windows.Visibility.Visible
         End Get
     End Property
 
@@ -120,7 +117,6 @@ Partial Public Class MainControllerVM
 #Region "Commands"
 
 
-    Private lastSaved As Date
     Public Sub Save()
         If CurrentSurvey Is Nothing Then Exit Sub
         If CurrentSurvey.IsReadOnly OrElse CurrentSurvey.IsUnEdited Then Exit Sub
@@ -236,7 +232,6 @@ Partial Public Class MainControllerVM
     End Sub
 
 
-    Private _showKeyboard As Boolean
     Public Property ShowKeyboard As Boolean
         Get
             Return _showKeyboard
@@ -368,7 +363,6 @@ Partial Public Class MainControllerVM
 
         End Set
     End Property
-    Private WithEvents _CurrentSurvey As Survey
     Public ReadOnly Property AddItemName As String
     Public ReadOnly Property ShowAddMoreButton As Boolean
         Get
@@ -422,7 +416,6 @@ Partial Public Class MainControllerVM
     End Sub
 
 
-    Private WithEvents _currentTree As Tree
     Public ReadOnly Property CurrentTree As Tree
         Get
             Return _currentTree
@@ -446,7 +439,6 @@ Partial Public Class MainControllerVM
     End Sub
 
 
-    Private _SearchTreeNo As String
     Public Property SearchTreeNo As String
         Get
             If _SearchTreeNo = "" AndAlso CurrentSurvey IsNot Nothing AndAlso CurrentSurvey.CurrentTree IsNot Nothing Then
@@ -462,7 +454,6 @@ Partial Public Class MainControllerVM
         End Set
     End Property
 
-    Private tbwSearchTreeNo As TimedBackgroundWorker
     Private Sub SearchTreeNo_Search(ex As Exception)
         Dim oT As Tree
         Dim sTreeNo As String
@@ -525,8 +516,6 @@ Partial Public Class MainControllerVM
 #End Region
 
 #Region "Surveys"
-    Private newSurveys As Survey.Collection
-    Private _SurveyTemplates As Survey.Collection
     Public ReadOnly Property SurveyTemplates As Survey.Collection
         Get
             Return _SurveyTemplates
@@ -538,9 +527,6 @@ Partial Public Class MainControllerVM
         End Get
     End Property
 
-    Private WithEvents _surveys As Survey.Collection
-    Private WithEvents _surveyBackups As Survey.Collection
-    Private WithEvents _SurveysList As CollectionViewSource
     Public ReadOnly Property SurveysList As CollectionViewSource
         Get
             If _SurveysList Is Nothing Then
@@ -564,8 +550,5 @@ Partial Public Class MainControllerVM
 
 #End Region
 
-    Private _SurveyArchiveYear As ArchiveYear
-    Private tbwSetMapDataContext As TimedBackgroundWorker
-    Private _RiskAssessmentUI As evriLio.RiskAssessmentUI
 End Class
 End Namespace
