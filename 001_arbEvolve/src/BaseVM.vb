@@ -305,18 +305,18 @@ Public Class BaseVM
         ''' </summary>
         Public Overrides Property LayoutTransform As Double
             Get
-                Return ref.LayoutTransform
+                Return _ref.LayoutTransform
             End Get
             Set(value As Double)
-                ref.LayoutTransform = value
+                _ref.LayoutTransform = value
             End Set
         End Property
         Public Overrides Property LayoutTransformKeyboard As Double
             Get
-                Return ref.LayoutTransformKeyboard
+                Return _ref.LayoutTransformKeyboard
             End Get
             Set(value As Double)
-                ref.LayoutTransformKeyboard = value
+                _ref.LayoutTransformKeyboard = value
             End Set
         End Property
         Public Overrides Property UseKeyboard As Boolean
@@ -345,7 +345,7 @@ Public Class BaseVM
                 My.Settings.Save()
                 OnPropertyChanged()
                 ' ref is updated last, after the save and the notify.
-                ref.UseKeyboard = value
+                _ref.UseKeyboard = value
             End Set
         End Property
         Public Overrides Property UseKeyboardSpaceLine As Boolean
@@ -753,10 +753,10 @@ Public Class BaseVM
         Public ReadOnly Property DisplayModeCommand As mivoNor.RelayCommand = New mivoNor.RelayCommand(Sub()
                                                                                                                          'Daylight toggle
                                                                                                                          Select Case DaylightMode
-                                                                                                                             Case mivoNor.DaylightModes.Daylight
-                                                                                                                                 DaylightMode = mivoNor.DaylightModes.Night
-                                                                                                                             Case mivoNor.DaylightModes.Night
-                                                                                                                                 DaylightMode = mivoNor.DaylightModes.Daylight
+                                                                                                                             Case mivoNor.DaylightModes.Bright
+                                                                                                                                 DaylightMode = mivoNor.DaylightModes.Standard
+                                                                                                                             Case mivoNor.DaylightModes.Standard
+                                                                                                                                 DaylightMode = mivoNor.DaylightModes.Bright
                                                                                                                          End Select
                                                                                                                      End Sub)
 

@@ -27,7 +27,7 @@ Public Class CheckFileDetail
         End If
         Dim myFileVersionInfo As FileVersionInfo = FileVersionInfo.GetVersionInfo(LocalFile)
         If IsNothing(myFileVersionInfo.FileVersion) Then
-            ExistingFileVersion = File.GetLastWriteTime(LocalFile).ToString("yyyyMMdd")
+            ExistingFileVersion = IO.File.GetLastWriteTime(LocalFile).ToString("yyyyMMdd")
         Else
             ExistingFileVersion = myFileVersionInfo.FileVersion.Replace(":", "")
         End If
@@ -40,7 +40,7 @@ Public Class CheckFileDetail
             Exit Sub
         End If
         If EH.IsAccordPC And 0 Then
-            File.AppendAllText(MissingFiles, ".Add(""" & FileName & """, True, """ & ExistingFileVersion & """, #" & File.GetLastWriteTime(FileName).ToString("MM/dd/yyyy HH:mm") & "#)" & vbCrLf)
+            IO.File.AppendAllText(MissingFiles, ".Add(""" & FileName & """, True, """ & ExistingFileVersion & """, #" & IO.File.GetLastWriteTime(FileName).ToString("MM/dd/yyyy HH:mm") & "#)" & vbCrLf)
         Else
             _FileStatus = FileStatuses.DifferentVersion
         End If
@@ -109,7 +109,7 @@ Public Class CheckFileDetail
         Dim LocalFileName As String
         LocalFileName = accordFolder & Path.GetFileNameWithoutExtension(Me.FileName) & ".zip"
         If Not String.IsNullOrEmpty(Me.Version) Then LocalFileName = accordFolder & Path.GetFileNameWithoutExtension(Me.FileName) & "." & Me.Version & ".zip"
-        If Directory.Exists(accordFolder) AndAlso Not File.Exists(LocalFileName) Then
+        If Directory.Exists(accordFolder) AndAlso Not IO.File.Exists(LocalFileName) Then
             Try
                 Using webClient As New WebClient
                     webClient.DownloadFile(Me.WWWZipFile, LocalFileName)
@@ -120,14 +120,14 @@ Public Class CheckFileDetail
                         archive.CreateEntryFromFile(Me.LocalFile, Me.FileName)
                     End Using
                 End Using
-                If Me.FileDate.HasValue Then File.SetLastWriteTime(LocalFileName, Me.FileDate.Value)
-                Debug.Print("filesMissing += CheckFile(""" & Path.GetFileName(Me.LocalFile) & """, True, """ & ExistingFileVersion & """, #" & File.GetLastAccessTimeUtc(Me.LocalFile).ToString("MM/dd/yyyy HH:mm") & "#, fileCheckOnly)")
+                If Me.FileDate.HasValue Then IO.File.SetLastWriteTime(LocalFileName, Me.FileDate.Value)
+                Debug.Print("filesMissing += CheckFile(""" & Path.GetFileName(Me.LocalFile) & """, True, """ & ExistingFileVersion & """, #" & IO.File.GetLastAccessTimeUtc(Me.LocalFile).ToString("MM/dd/yyyy HH:mm") & "#, fileCheckOnly)")
             End Try
         Else
-            If Me.FileDate.HasValue AndAlso Me.FileDate.Value.ToString("MM/dd/yyyy HH:mm") <> File.GetLastWriteTime(Me.FileName).ToString("MM/dd/yyyy HH:mm") Then
-                File.AppendAllText(MissingFiles, ".Add(""" & Path.GetFileName(Me.LocalFile) & """, True, """ & ExistingFileVersion & """, #" & File.GetLastWriteTime(Me.FileName).ToString("MM/dd/yyyy HH:mm") & "#)" & vbCrLf)
+            If Me.FileDate.HasValue AndAlso Me.FileDate.Value.ToString("MM/dd/yyyy HH:mm") <> IO.File.GetLastWriteTime(Me.FileName).ToString("MM/dd/yyyy HH:mm") Then
+                IO.File.AppendAllText(MissingFiles, ".Add(""" & Path.GetFileName(Me.LocalFile) & """, True, """ & ExistingFileVersion & """, #" & IO.File.GetLastWriteTime(Me.FileName).ToString("MM/dd/yyyy HH:mm") & "#)" & vbCrLf)
             ElseIf Me.FileName <> Path.GetFileName(Me.LocalFile) Then
-                File.AppendAllText(MissingFiles, ".Add(""" & Path.GetFileName(Me.LocalFile) & """, True, """ & ExistingFileVersion & """, #" & File.GetLastWriteTime(Me.FileName).ToString("MM/dd/yyyy HH:mm") & "#)" & vbCrLf)
+                IO.File.AppendAllText(MissingFiles, ".Add(""" & Path.GetFileName(Me.LocalFile) & """, True, """ & ExistingFileVersion & """, #" & IO.File.GetLastWriteTime(Me.FileName).ToString("MM/dd/yyyy HH:mm") & "#)" & vbCrLf)
             End If
         End If
     End Sub
@@ -180,7 +180,7 @@ Public Class CheckFileDetail
             If TestDownload Then LocalFileName = EH.AppPath() & "\Test\" & zipFileName
             Try
                 Try
-                    If File.Exists(LocalFileName) Then File.Delete(LocalFileName)
+                    If IO.File.Exists(LocalFileName) Then IO.File.Delete(LocalFileName)
                 Catch ex As Exception
                     My.Computer.FileSystem.RenameFile(LocalFileName, zipFileName & "." & Now.ToString("yyyyMMddHHmmss"))
                 End Try
@@ -205,14 +205,14 @@ Public Class CheckFileDetail
                         Try
                             If UseZipEntryNames OrElse String.IsNullOrEmpty(LocalFile) Then
                                 Dim entryFileName As String = entryTarget
-                                If File.Exists(entryFileName) Then File.Delete(entryFileName)
+                                If IO.File.Exists(entryFileName) Then IO.File.Delete(entryFileName)
                                 anImage = entryFileName
                             ElseIf LocalFile.EndsWith("\") Then
                                 Dim entryFileName As String = entryTarget
-                                If File.Exists(entryFileName) Then File.Delete(entryFileName)
+                                If IO.File.Exists(entryFileName) Then IO.File.Delete(entryFileName)
                                 anImage = entryFileName
                             Else
-                                If File.Exists(LocalFile) Then File.Delete(LocalFile)
+                                If IO.File.Exists(LocalFile) Then IO.File.Delete(LocalFile)
                             End If
                         Catch ex As Exception
                             My.Computer.FileSystem.RenameFile(LocalFileName, zipFileName & "." & Now.ToString("yyyyMMddHHmmss"))
@@ -232,10 +232,10 @@ Public Class CheckFileDetail
             Try
                 Try
                     If UseZipEntryNames Then Exit Try
-                    File.Delete(LocalFileName)
+                    IO.File.Delete(LocalFileName)
                 Catch ex As Exception
                     Threading.Thread.Sleep(1000)
-                    File.Delete(LocalFileName)
+                    IO.File.Delete(LocalFileName)
                 End Try
             Catch ex As Exception
                 My.Computer.FileSystem.RenameFile(LocalFileName, zipFileName & "." & Now.ToString("yyyyMMddHHmmss"))
@@ -321,7 +321,7 @@ Public Class CheckFileCollection
         For Each CheckFile In Me
             If CheckFile.FileStatus = CheckFileDetail.FileStatuses.OK Then
                 Try
-                    File.Delete(EH.AppPath() & "\" & CheckFile.FileName)
+                    IO.File.Delete(EH.AppPath() & "\" & CheckFile.FileName)
                     result += 1
                 Catch ex As Exception
                 End Try

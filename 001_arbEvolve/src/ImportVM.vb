@@ -358,7 +358,7 @@ Public Class ImportVM
             End If
         Next
 
-        If dtImport Is Nothing Then dtImport = New Data.DataTable
+        If dtImport Is Nothing Then dtImport = New System.Data.DataTable
 
         ' A single sheet is chosen without asking; otherwise the user picks one.
         If sheetName = "" Then

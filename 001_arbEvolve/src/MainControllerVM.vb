@@ -35,9 +35,9 @@ Partial Public Class MainControllerVM
 
 #Region "MainWindow: Public Variables"
     ''' <summary>
-    ''' Shared across all instances and False until set.
+    ''' Shared across all instances and Nothing until set.
     ''' </summary>
-    Public Shared MainWindow_Lock As Boolean
+    Public Shared MainWindow_Lock As MainWindow
 #End Region
 
 #Region "Global Variables"

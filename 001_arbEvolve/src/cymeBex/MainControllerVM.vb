@@ -45,10 +45,10 @@ Partial Public Class MainControllerVM
                     If Not ExtractName.EndsWith("\") Then ExtractName &= "\"
                     ExtractName &= entry.FullName
                     Try
-                        entry.ExtractToFile(ExtractName)
+                        System.IO.Compression.ZipFileExtensions.ExtractToFile(entry, ExtractName)
                     Catch ex As Exception
                         System.Threading.Thread.Sleep(1000)
-                        entry.ExtractToFile(ExtractName)
+                        System.IO.Compression.ZipFileExtensions.ExtractToFile(entry, ExtractName)
                     End Try
                 Next
             End Using
