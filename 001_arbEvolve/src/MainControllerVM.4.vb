@@ -203,9 +203,9 @@ Partial Public Class MainControllerVM
                     col.Add(surv)
                     survList.Add(surv)
                     surv.LoadBackUps = Sub()
-                                           For Each Sc In surv.Backups
-                                               Dim v As Int32 = surv.Backups.Count
-                                               Dim fp As String = Sc.File.ToLower
+                                           For Each Sc In surv.BackUpCopies
+                                               Dim v As Int32 = surv.BackUpCopies.Count
+                                               Dim fp As String = Sc.SurveyFile.ToLower
                                                Dim fi As String = surv.FileName.ToLower
                                                Dim ct As Boolean = (fp Like fi & ".xml.2*")
                                            Next

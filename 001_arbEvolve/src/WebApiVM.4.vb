@@ -22,7 +22,7 @@ Partial Public Class WebApiVM
       If survey.Surveyor Is Nothing Then
         Throw New ValidationException("You must enter the name of the surveyor")
       End If
-      If Field.AllKeys.Item(FieldKeys.Survey_Weather).IsMandatory AndAlso survey.Weather Is Nothing Then
+      If Field.AllKeys.Item(FieldKeys.Weather).IsMandatory AndAlso survey.Weather Is Nothing Then
         Throw New ValidationException("You must enter the weather for the survey")
       End If
 

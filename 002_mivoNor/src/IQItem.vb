@@ -100,6 +100,11 @@ Public MustInherit Class IQItem
         Loop
     End Sub
 
+    ''' <summary>Raises a change of every property, after the values were refreshed from the server.</summary>
+    Public Sub Refreshed()
+        OnPropertyChanged("")
+    End Sub
+
     ''' <summary>
     ''' Called from a Shared Sub New with New StackFrame: the frame names the registering class.
     ''' </summary>

@@ -288,6 +288,14 @@ Public Class Survey
     Public Property BackUpCopies As List(Of Survey)
 
     Public Property MasterSurvey As Survey
+    ''' <summary>A deleted conflicted copy leaves its master's list.</summary>
+    Public Function DeleteAsync() As Task
+        If MasterSurvey IsNot Nothing Then
+            MasterSurvey.ConflictedCopies.Remove(Me)
+            MasterSurvey.OnPropertyChanged("ConflictedCopies")
+        End If
+        Return Task.CompletedTask
+    End Function
     Public ReadOnly Property FileDate As Date?
         Get
             If SurveyFile = "" Then Return Nothing

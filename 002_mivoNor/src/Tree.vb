@@ -59,6 +59,11 @@ Public Class TreeAttribute
             Return New TreeAttribute(Me.Tree)
         End Function
 
+        ''' <summary>Adds an attribute made from a web API record.</summary>
+        Public Sub AddNew(api As webApi.TreeAttribute)
+            Add(SetAPIModel(api, Tree))
+        End Sub
+
         ''' <summary>
         ''' Joins item summaries as a list: A, B, C gives "A, B &amp; C"; two give "A &amp; B";
         ''' one gives "A". Position is found by reference against the first and last item. Empty

@@ -361,6 +361,11 @@ Public Class TreeLocation
             Return New TreeLocation(Tree)
         End Function
 
+        ''' <summary>Adds a location made from a web API record.</summary>
+        Public Sub AddNew(api As webApi.TreeLocation)
+            Add(SetAPIModel(api, Tree))
+        End Sub
+
         Public Property TextOffsets As New Dictionary(Of Double, Point)
         Public Property TextOffset(treeNo As Double) As Point
             Get

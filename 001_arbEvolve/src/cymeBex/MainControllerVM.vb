@@ -405,7 +405,7 @@ Partial Public Class MainControllerVM
         Select Case e.ShowOption
             Case Survey.ShowOptions.Keyboard
                 ShowKeyboard = CurrentSurvey.CurrentTree.ShowKeyboard
-            Case Survey.ShowOptions.PlotTrees
+            Case Survey.ShowOptions.Plotting
                 Map.ShowPlotting = True
                 AutoShowMap(True)
         End Select
