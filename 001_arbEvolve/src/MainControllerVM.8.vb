@@ -40,10 +40,10 @@ Public Class TreeInputList
             _tree = value
             ' Every item is pointed at the new tree before any TreeUpdated runs, so each item sees
             ' the whole list already updated.
-            For Each item In Me
+            For Each item As TreeInput In Me
                 item._tree = value
             Next
-            For Each item In Me
+            For Each item As TreeInput In Me
                 item.TreeUpdated()
             Next
             ' The tree's back-link is set only for a non-null tree; setting Nothing leaves the
