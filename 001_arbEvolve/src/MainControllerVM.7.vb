@@ -30,6 +30,7 @@ Partial Public Class MainControllerVM
         Dim rpt As Report = TryCast(sender, Report)
         Try
             If rpt Is Nothing Then Exit Sub
+            runningReport = rpt
             If rpt.IsSynch Then
                 SetSynchStatus("Synchronising")
                 Await Me.Synchronise()

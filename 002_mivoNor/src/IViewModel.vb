@@ -7,4 +7,5 @@ Public Interface IViewModel
     Property ShowTreeList As Boolean
     Property ShowTreeEdit As Boolean
     Sub ShowSetupUsers()
+    Sub RunWordReport(report As Report)
 End Interface

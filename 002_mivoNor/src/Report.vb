@@ -228,6 +228,14 @@ Public Class Report
 
     Public Delegate Sub dsExport(rpt As Report, status As ArbExcel.dsUpdateStatus)
 
+    ''' <summary>
+    ''' Background work of a Word report: the program's view model merges the current survey into
+    ''' this template.
+    ''' </summary>
+    Public Sub RunAsyncReport()
+        MainArbEvolve.ViewModel.RunWordReport(Me)
+    End Sub
+
 
 #Region "XMLEngine Realization"
     Public Overrides ReadOnly Property XMLGroupName As String = "Report"
