@@ -65,6 +65,15 @@ Public Class ServicesTests
     End Sub
 
     <Fact>
+    Public Sub IssueLogListsPostedIssues()
+        Dim client As New RallatecWebDB.WebDBClient(New ServiceModel.BasicHttpBinding, New ServiceModel.EndpointAddress(ServicesFixture.Address & "WebDB.svc"))
+        client.PostIssue("Map does not zoom", "surveyor", New RallatecWebDB.SERallatecIssueUpdate With {.Body = "Zoom to tree does nothing"})
+        client.Close()
+        SEWeb.Issues.LoadIssues("arbEvolve")
+        Assert.Contains(SEWeb.Issues.List, Function(i) i.Issue.Title = "Map does not zoom")
+    End Sub
+
+    <Fact>
     Public Sub UnknownAccountIsNotLinked()
         Dim request As New webApi.DataGet With {.id = webApi.eLoadSpecificationDataItem._basic}
         request.user.organisationKey = "NOBODY"
