@@ -468,7 +468,7 @@ Partial Public Class MainControllerVM
 
 #Region " ReturnToSurvey and SurveyListHistory "
 
-    Public ReadOnly Property History As History
+    Public ReadOnly Property History As New History
 
 #End Region
 

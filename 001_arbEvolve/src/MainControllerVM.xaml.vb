@@ -138,6 +138,7 @@ Partial Public Class MainControllerVM
         ' must run on the UI thread.
         dispatcher = System.Windows.Threading.Dispatcher.CurrentDispatcher
         CommonBackgroundWorker.Dispatcher = dispatcher
+        SetupMembers()
         tbwEH.TriggerWork()
 
         TimedBackgroundWorker.RunTaskAsync("Main_LoadFilesFromEarlier", Sub()
