@@ -30,7 +30,7 @@ Partial Public Class MainControllerVM
 
         ' The camera roll is watched for new photographs, which SetPhoto adds to the current tree.
         tmrNewPhoto = New Timers.Timer(2000)
-        If Directory.Exists(Settings.MyPictures) Then fswCameraRoll = New FileSystemWatcher(Settings.MyPictures) With {.EnableRaisingEvents = True}
+        If Directory.Exists(Settings.MyPictures) Then fswCameraRoll = New FileSystemWatcher(Settings.MyPictures) With {.IncludeSubdirectories = True, .EnableRaisingEvents = True}
 
         OpenSurveyCommand = New RelayCommand(AddressOf OpenSurvey)
         OpenSurveyListCommand = New RelayCommand(AddressOf OpenSurveyList)
