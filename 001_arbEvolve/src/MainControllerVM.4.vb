@@ -102,7 +102,6 @@ Partial Public Class MainControllerVM
         ibwLoadSurveys.DoWorkNow()
 
     End Sub
-    Private WithEvents fw As FileSystemWatcher
     Private Sub LoadSurveys()
         'Define that the _Surveys collection can be modified on any thread (true 4.5)
         Application.Current.Dispatcher.Invoke(Sub()
@@ -204,9 +203,9 @@ Partial Public Class MainControllerVM
                     col.Add(surv)
                     survList.Add(surv)
                     surv.LoadBackUps = Sub()
-                                           For Each Sc In surv.Backups
-                                               Dim v As Int32 = surv.Backups.Count
-                                               Dim fp As String = Sc.File.ToLower
+                                           For Each Sc In surv.BackUpCopies
+                                               Dim v As Int32 = surv.BackUpCopies.Count
+                                               Dim fp As String = Sc.SurveyFile.ToLower
                                                Dim fi As String = surv.FileName.ToLower
                                                Dim ct As Boolean = (fp Like fi & ".xml.2*")
                                            Next
@@ -298,7 +297,6 @@ Partial Public Class MainControllerVM
 #End Region
 #Region "CAMERAROLL"
 
-    Private WithEvents fswCameraRoll As System.IO.FileSystemWatcher
 
     Private Sub fsw_Created(sender As Object, e As System.IO.FileSystemEventArgs) Handles fswCameraRoll.Created
         Try
@@ -312,7 +310,6 @@ Partial Public Class MainControllerVM
             EH.Log(ex)
         End Try
     End Sub
-    Private WithEvents tmrNewPhoto As System.Timers.Timer
     ''' <summary>
     ''' Elapsed runs off the UI thread, hence the Dispatcher.Invoke. The path is taken and cleared
     ''' before use so a new photo can queue again.
