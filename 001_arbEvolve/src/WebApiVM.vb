@@ -19,7 +19,7 @@ Partial Public Class WebApiVM : Inherits BaseVM
             If aEStatic.ArbStaticData.Ages.Merge(apiRef.ages, AddressOf DBC_Age.SetAPIModel, deleteMissingLocalRecords) Then staticDeleted = True
             ' This call and the Species call pass an extra key-name argument that the other tables
             ' don't. Keep it if the line is copied or reordered.
-            If aEStatic.ArbStaticData.ArbEvolveSettings.Merge(apiRef.arbEvolveSettings, AddressOf DBC_ArbEvolveSetting.SetAPIModel, deleteMissingLocalRecords, "GlobalKey") Then staticDeleted = True
+            If aEStatic.ArbStaticData.ArbEvolveSettings.Merge(apiRef.arbEvolveSettings, AddressOf DBC_ArbEvolveSetting.SetAPIModel, deleteMissingLocalRecords, "settingKey") Then staticDeleted = True
             If aEStatic.ArbStaticData.Attributes.Merge(apiRef.attributes, AddressOf DBC_Attribute.SetAPIModel, deleteMissingLocalRecords) Then staticDeleted = True
             If aEStatic.ArbStaticData.BatRoostPotentials.Merge(apiRef.batRoostPotentials, AddressOf DBC_BatRoostPotential.SetAPIModel, deleteMissingLocalRecords) Then staticDeleted = True
             If aEStatic.ArbStaticData.Categories.Merge(apiRef.categories, AddressOf DBC_Category.SetAPIModel, deleteMissingLocalRecords) Then staticDeleted = True
