@@ -440,6 +440,7 @@ Partial Public Class MainControllerVM
 
     Private Sub EditReport(sender As Object, e As EventArgs)
         Dim r = TryCast(sender, Report)
+        ExcelReportTemplateEdit = r
         ShowTemplateEdit = True
     End Sub
 
