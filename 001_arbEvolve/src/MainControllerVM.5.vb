@@ -26,10 +26,9 @@ Partial Public Class MainControllerVM
             If Not File.Exists(e.FullPath) Then Exit Sub
             Dim filename As String = e.FullPath
             Select Case Path.GetExtension(filename).ToLower
-                Case ".doc", ".docx", ".dot", ".dotx"
-                    AllSurveyReports.Add(New Report With {.ReportTitle = Path.GetFileNameWithoutExtension(filename), .TemplateFile = filename, .IsWord = True})
-                Case ".xls", ".xlsx", ".xlt", ".xltx", ".xlsm", ".xltm"
-                    AllSurveyReports.Add(New Report With {.ReportTitle = Path.GetFileNameWithoutExtension(filename), .TemplateFile = filename, .IsExcel = True})
+                Case ".doc", ".docx", ".dot", ".dotx", ".xls", ".xlsx", ".xlt", ".xltx", ".xlsm", ".xltm"
+                    ' AllSurveyReports is rebuilt from the template folder on each read.
+                    AllSurveyReportsReset()
             End Select
         Catch ex As Exception
             EH.Log(ex)
