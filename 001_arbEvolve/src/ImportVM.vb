@@ -495,7 +495,7 @@ Public Class ImportVM
                 newTree.TagNo = NzString(dr("Tag Number"))
                 newTree.TPO = NzString(dr("TPO No"))
                 newTree.Locations.Add(New TreeLocation(newTree) With {.LocationX = NzDouble(dr("Easting")), .LocationY = NzDouble(dr("Northing"))})
-                newTree.IsConservationArea = NzString("In Conservation Area") > ""
+                newTree.IsConservationArea = NzString(dr("In Conservation Area")) > ""
 
                 si.rowNo = i
                 si.row = dr
