@@ -197,6 +197,7 @@ Partial Public Class MainControllerVM
                 .IsUnEdited = False
             End With
             oTempl.IsEnabled = True
+            newSurveys.Add(oNewSurvey)
             CurrentSurvey = oNewSurvey
         Catch ex As Exception
             EH.Log(ex)
