@@ -68,7 +68,7 @@ Partial Public Class ArbExcel
       WriteSurveyToWorkbook(Columns.TreeTypesList, wkbk, trees, aEStatic.ArbStaticData.TreeTypes, AddressOf MatchTree_TreeSpecies, output)
 
       WriteSurveyToWorkbook(Columns.CommentsList, wkbk, trees, Columns.CommentsList.RangeOutputSuffixes, AddressOf MatchTree_ObservationComment, output)
-      WriteSurveyToWorkbook(Columns.WorksList, wkbk, trees, Columns.CommentsList.RangeOutputSuffixes, AddressOf MatchTree_ObservationWorkType, output)
+      WriteSurveyToWorkbook(Columns.WorksList, wkbk, trees, Columns.WorksList.RangeOutputSuffixes, AddressOf MatchTree_ObservationWorkType, output)
     End Sub
 
     Private Sub WriteSurveyToWorkbook(ByVal field As wsColumns.OutputColumn, _
