@@ -126,15 +126,16 @@ Partial Public Class ArbExcel
         For Each p In field.RangeOutputs
           ' A range is used when its name ends with "_" plus the key, or, for the "*" pass only,
           ' when it ends with "_List" or "_Count".
-          If (Not p.NamedRange.EndsWith("_" & key) AndAlso _
-              Not (p.NamedRange.EndsWith("_List") And key = "*")) AndAlso _
-             Not (p.NamedRange.EndsWith("_Count") And key = "*") Then Continue For
+          ' Range names are held upper-cased (InitialiseOutputs).
+          If (Not p.NamedRange.EndsWith("_" & key.ToUpper) AndAlso _
+              Not (p.NamedRange.EndsWith("_LIST") And key = "*")) AndAlso _
+             Not (p.NamedRange.EndsWith("_COUNT") And key = "*") Then Continue For
           Dim f = p.RangeAddress
-          If p.NamedRange.Contains("_List_") Then
+          If p.NamedRange.Contains("_LIST_") Then
             Dim s = oc.ToString
             If s Is Nothing Then s = ""
             If Not f Is Nothing Then f.Range.Value = s.ToString
-          ElseIf p.NamedRange.Contains("_Count_") Then
+          ElseIf p.NamedRange.Contains("_COUNT_") Then
             If Not f Is Nothing Then f.Range.Value = c
           End If
         Next
