@@ -217,6 +217,11 @@ Public Class MapVM
         End Get
     End Property
 
+    ''' <summary>
+    ''' Read by name by TreeListUI: while set, the tree list shows only its short column set.
+    ''' </summary>
+    Public Property ShowItems As Boolean
+
     Private _IsPointMode As Boolean = True
     ''' <summary>
     ''' A point replaces the tree's locations; otherwise each point is added to them (groups,
