@@ -246,10 +246,10 @@ Partial Public Class MainControllerVM
 
                 called = 1
 
-                ' The callback runs UpdateFiles(ex), which calls Initialise again once the files are
-                ' updated; that call goes on to load organisation and survey data.
+                ' The callback calls Initialise again once the files are updated; that call goes
+                ' on to load organisation and survey data.
                 Call SystemUpdateVM.UpdateFiles(Sub()
-                                                    UpdateFiles(Nothing)
+                                                    Initialise()
                                                 End Sub,
                                                 AddressOf Me.FileUpdated)
                 Exit Sub
