@@ -2,7 +2,7 @@ Namespace DBClasses
 
 
   ''' <summary>
-  ''' Base for the options under a work item. The service model carries the option ID as workID.
+  ''' Base for the options under a work item.
   ''' </summary>
   Public MustInherit Class DBC_WorkOption
     Inherits IQStaticItem
@@ -156,7 +156,7 @@ Namespace DBClasses
 
     Public Function GetAPIModel() As webApi.WorkOption
       Dim itm As New webApi.WorkOption
-      itm.workID = ID
+      itm.id = ID
       itm.workOptionShortName = WorkOptionShortName
       itm.workOptionDescription = WorkOptionDescription
       itm.workOptionInput = WorkOptionInput
@@ -173,7 +173,7 @@ Namespace DBClasses
     End Function
 
     Public Shared Function SetAPIModel(ByVal api As webApi.WorkOption, ByVal itm As WorkOption) As WorkOption
-      itm.ID = api.workID
+      itm.ID = api.id
       itm.WorkOptionShortName = api.workOptionShortName
       itm.WorkOptionDescription = api.workOptionDescription
       itm.WorkOptionInput = api.workOptionInput
