@@ -281,7 +281,7 @@ Partial Public Class WebApiVM
             End If
 
             If Not obj.IsDeleted Or obj.ID <> 0 Then
-                loadData.species.Add(obj.GetAPIModel)
+                loadData.species.Add(s)
             End If
         Next
         For Each obj In ArbStaticData.Structurals
@@ -373,11 +373,6 @@ Partial Public Class WebApiVM
         For Each obj In ArbStaticData.WorkStatuses
             If Not obj.IsDeleted Or obj.ID <> 0 Then
                 loadData.workStatuses.Add(obj.GetAPIModel)
-            End If
-        Next
-        For Each obj In ArbStaticData.CommentSummaries
-            If Not obj.IsDeleted Or obj.ID <> 0 Then
-                loadData.commentSummaries.Add(obj.GetAPIModel)
             End If
         Next
 
