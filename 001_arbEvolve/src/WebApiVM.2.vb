@@ -98,7 +98,7 @@ Partial Public Class WebApiVM
                         If treesurvey.SurveyGUID <> Guid.Empty Then
                             treesurvey.Survey = dbsite.Surveys.ItemByID(treesurvey.SurveyGUID)
                         End If
-                        If tree.Survey Is Nothing Then treesurvey.Survey = dbsite.Surveys.ItemByID(treesurvey.SurveyID)
+                        If treesurvey.Survey Is Nothing Then treesurvey.Survey = dbsite.Surveys.ItemByID(treesurvey.SurveyID)
                         ' Every tree survey from a search result is marked historic.
                         treesurvey.IsHistoric = True
                         tree.TreeSurveys.Add(treesurvey)
