@@ -136,7 +136,7 @@ Public Class CheckFileDetail
     End Sub
     Public Function TriggerUpdate(updated As CheckFileCollection.FileUpdated) As Boolean
         If FileStatus = FileStatuses.OK Then Return False
-        If FileStatus = FileStatuses.Updating Then Return False
+        If FileStatus = FileStatuses.Updating OrElse FileStatus = FileStatuses.UpdateFailed Then Return False
         OnUpdated = updated
         _FileStatus = FileStatuses.Updating
         _UpdateFailure = Nothing

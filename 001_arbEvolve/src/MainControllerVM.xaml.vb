@@ -292,6 +292,7 @@ Partial Public Class MainControllerVM
 
     Private Sub FileUpdated(file As CheckFileDetail)
         EH.DebugLog("FileUpdated_Main " & file.FileName)
+        If file.FileStatus = CheckFileDetail.FileStatuses.UpdateFailed Then filesStillToUpdate += 1
         OnPropertyChanged("UpdatingText")
 
     End Sub
