@@ -107,7 +107,7 @@ Public Class EH
     End Function
 
     Public Shared Function AppEXEName() As String
-        Return System.IO.Path.GetDirectoryName(Assembly.GetExecutingAssembly.Location)
+        Return System.IO.Path.GetFileName(Assembly.GetExecutingAssembly.Location)
     End Function
 
     Public Shared ReadOnly Property AppVersion As String
