@@ -42,7 +42,8 @@ Module WebApi
         Send(c, 200, "application/json; charset=utf-8", req.ToString(Formatting.None))
     End Sub
 
-    ''' <summary>DataGet: id 0 _basic, 1 _full (stores full when given), 2 _LicenseOnly.</summary>
+    ''' <summary>DataGet: id 0 _basic, 1 _full (stores full when given; survey type fields, posted under their survey type and
+    ''' kept one per fieldKey, come back also as the top-level list), 2 _LicenseOnly (the files of downloads/CommonFiles).</summary>
     Private Sub ReferenceData(req As JObject)
         Select Case Num(req("id"))
             Case 0
@@ -51,11 +52,18 @@ Module WebApi
                 req("basic") = basic
             Case 1
                 If TypeOf req("full") Is JObject Then MergeRow(Store, req("full"))
+                For Each st In Arr(Store, "surveyTypes")
+                    For Each f In Arr(st, "surveyTypeFields")
+                        f("surveyTypeID") = st("id")
+                        f("fieldID") = If(Arr(Store, "fields").FirstOrDefault(Function(x) String.Equals(x("fieldKey")?.ToString, f("fieldKey")?.ToString, StringComparison.OrdinalIgnoreCase))?("id"), f("fieldID"))
+                    Next
+                Next
                 Dim full = CType(Store.DeepClone, JObject)
                 For Each s In Arr(full, "sites") : Strip(s) : Next
+                full("surveyTypeFields") = New JArray(Arr(full, "surveyTypes").SelectMany(Function(s) Arr(s, "surveyTypeFields")))
                 req("full") = full
             Case 2
-                Dim d = Path.Combine(Data, "commonfiles")
+                Dim d = Path.Combine(Data, "downloads", "CommonFiles")
                 req("commonFiles") = New JArray(If(Directory.Exists(d), Directory.GetFiles(d), New String() {}).Select(Function(f) New JObject From {{"fileName", Path.GetFileName(f)}, {"fileDate", File.GetLastWriteTime(f)}}))
         End Select
     End Sub
@@ -142,7 +150,7 @@ Module WebApi
             Dim gk = p.Properties.FirstOrDefault(Function(x) x.Name.EndsWith("GUID"))
             Dim gv = gk?.Value.ToString
             If gv = "" OrElse gv = Guid.Empty.ToString Then gv = Nothing
-            Dim s = stored.OfType(Of JObject).FirstOrDefault(Function(x) (gv IsNot Nothing AndAlso x(gk.Name)?.ToString = gv) OrElse (Num(p("id")) > 0 AndAlso Num(x("id")) = Num(p("id"))))
+            Dim s = stored.OfType(Of JObject).FirstOrDefault(Function(x) (gv IsNot Nothing AndAlso x(gk.Name)?.ToString = gv) OrElse (Num(p("id")) > 0 AndAlso Num(x("id")) = Num(p("id"))) OrElse (kind = "surveyTypeFields" AndAlso String.Equals(x("fieldKey")?.ToString, p("fieldKey")?.ToString, StringComparison.OrdinalIgnoreCase)))
             If s Is Nothing Then
                 If Num(p("id")) = 0 Then p("id") = NextId(kind)
                 s = New JObject
