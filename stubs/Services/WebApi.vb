@@ -1,5 +1,6 @@
 ' Stand-in for the program's web API (the LocalAPI address): reference data, inspections, sites, searches and reports.
 ' Known accounts: accounts.json in the data folder, {"organisationKey": ["userName", ...]}; add a key or a name there.
+' The common-file list (referencedata id 2), asked for at every start, standalone too, needs no account.
 ' Each organisation's data is kept in store.<organisationKey>.json; basic.json holds the reports, searches and searchFields.
 Imports System.IO
 Imports System.Net
@@ -20,7 +21,10 @@ Module WebApi
         Dim req = CType(ReadJson(c.Request.InputStream), JObject)
         Dim org = If(req("user")?("organisationKey")?.ToString, "")
         Dim users = TryCast(ReadFile("accounts.json")?(org), JArray)
-        If org = "" OrElse users Is Nothing OrElse Not users.Any(Function(u) String.Equals(u.ToString, req("user")("userName")?.ToString, StringComparison.OrdinalIgnoreCase)) Then
+        If route = "/api/referencedata" AndAlso Num(req("id")) = 2 Then
+            req("respone") = Answer(0, Nothing)
+            ReferenceData(req)
+        ElseIf org = "" OrElse users Is Nothing OrElse Not users.Any(Function(u) String.Equals(u.ToString, req("user")("userName")?.ToString, StringComparison.OrdinalIgnoreCase)) Then
             req("respone") = Answer(1, "The account is not linked to this database")
         Else
             Dim file = "store." & org & ".json"
