@@ -144,7 +144,7 @@ Partial Public Class MainControllerVM
     End Sub
     Private Sub GetCommonFiles(file As CheckFileDetail)
         Select Case file.FileName.ToLower
-            Case "aEDictionary.kvp".ToLower
+            Case "aEDictionary.zip".ToLower
                 TreeComment.InitialiseCommonTypos()
         End Select
     End Sub
