@@ -74,6 +74,23 @@ Public Class ServicesTests
     End Sub
 
     <Fact>
+    Public Sub SurveyTypeFieldsComeBackWithTheirIds()
+        File.WriteAllText(Path.Combine(services.Data, "accounts.json"), "{""ORG"": [""surveyor""]}")
+        Dim full As New webApi.AllReferenceData
+        full.fields.Add(New webApi.Field With {.fieldKey = "TreeNo"})
+        full.surveyTypes.Add(New webApi.SurveyType With {.surveyTypeKey = "BS", .surveyTypeFields = New webApi.SurveyTypeField.Collection From {New webApi.SurveyTypeField With {.fieldKey = "TreeNo", .requiredFieldID = 2}}})
+        Dim request As New webApi.DataGet With {.id = webApi.eLoadSpecificationDataItem._full, .full = full}
+        request.user.organisationKey = "ORG"
+        request.user.userName = "surveyor"
+        Using client As New HttpClient With {.BaseAddress = New Uri(ServicesFixture.Address)}
+            Dim answer = client.PostAsJsonAsync("api/referencedata", request).Result.Content.ReadAsAsync(Of webApi.DataGet)().Result
+            Dim stf = Assert.Single(answer.full.surveyTypeFields)
+            Assert.Equal(answer.full.fields(0).id, stf.fieldID)
+            Assert.Equal(answer.full.surveyTypes(0).id, stf.surveyTypeID)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub UnknownAccountIsNotLinked()
         Dim request As New webApi.DataGet With {.id = webApi.eLoadSpecificationDataItem._basic}
         request.user.organisationKey = "NOBODY"

@@ -18,6 +18,13 @@ Public Class WebApiModelTests
     End Sub
 
     <Fact>
+    Public Sub WorkOptionTravelsUnderItsOwnId()
+        Dim api = New WorkOption With {.ID = 4}.GetAPIModel()
+        Assert.Equal(4, api.id)
+        Assert.Equal(4, WorkOption.SetAPIModel(api, New WorkOption).ID)
+    End Sub
+
+    <Fact>
     Public Sub TextLongerThanItsColumnIsRefused()
         Dim age As New AgeCategory()
         age.AgeCategoryShortName = New String("x"c, 50)
