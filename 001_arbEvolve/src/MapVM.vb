@@ -182,7 +182,7 @@ Public Class MapVM
     ''' The drawing offers to fetch the C++ runtime it needs when it cannot load.
     ''' </summary>
     Public Sub UpdateCPlusPlus()
-        Process.Start("http://downloads.vendor.example/vcredist_x86.exe")
+        MainControllerVM.UpdateVisualCPlusPlus()
     End Sub
 #End Region
 
