@@ -31,17 +31,7 @@ Public Class BoolToVisibilityConverter
 End Class
 
 ''' <summary>
-''' A date shown as short date text, and text read back as a date.
+''' Named only as the type of WidthToAdjConverter's instance; nothing converts through it.
 ''' </summary>
 Public Class DateToStringConverter
-    Implements IValueConverter
-    Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
-        If TypeOf value Is Date Then Return CDate(value).ToString("d", culture)
-        Return ""
-    End Function
-    Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Dim d As Date
-        If Date.TryParse(CStr(value), culture, DateTimeStyles.None, d) Then Return d
-        Return Nothing
-    End Function
 End Class
