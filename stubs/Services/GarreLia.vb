@@ -15,10 +15,9 @@ Module GarreLia
                 Dim log = Path.Combine(Data, "errors.log")
                 Const Sep = "------------------------------------------------------------"
                 File.AppendAllLines(log, {Sep, Now.ToString("yyyy-MM-dd HH:mm:ss")}.Concat({"application", "userName", "pcID", "errorMessage", "stackTrace", "otherData"}.Select(Function(n) n & ": " & arg(n))))
-                result = File.ReadLines(log).Count(Function(l) l = Sep)
+                result = ""
             Case "CheckLicenseVersion"
-                Dim key = arg("data").Split({vbCr, vbLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) l.Split(vbTab(0))).FirstOrDefault(Function(l) l(0) = "LicenseKey")
-                result = {New XElement(T + "LicenseResponse", "*No licence can be granted by this service (licence key '" & If(key?.ElementAtOrDefault(1), "") & "')."), New XElement(T + "Versions")}
+                result = {New XElement(T + "LicenseResponse", "*No licence can be granted by this service."), New XElement(T + "Versions")}
             Case Else
                 SendFault(c, op.Name.LocalName & " is not provided by this service")
                 Return
