@@ -184,9 +184,6 @@ Public MustInherit Class IQItem
         _IsSqlConnected = value
         RaiseEvent SqlConnectedChanged(Nothing, EventArgs.Empty)
     End Sub
-    Protected Sub OnSqlConnectedChanged(sender As Object, e As EventArgs)
-        OnPropertyChanged("IsSqlConnected")
-    End Sub
 
     Public Interface ItemIDCollection(Of T)
         Function ItemByID(id As Integer) As T
