@@ -176,13 +176,16 @@ Public Class RiskAssessment
         If IsTB AndAlso Value = "" AndAlso OwnerAssessment IsNot Nothing AndAlso OwnerAssessment.IsChecked Then Return False
         Return True
     End Function
+    ''' <summary>
+    ''' One answer as Survey.HandS holds it: the question's prefix and key, "=", then "1" or "0"
+    ''' for yes/no and HA questions (nothing for an unset HA) and Value for the others.
+    ''' </summary>
     Public Function Save() As String
         If IsH1 Then Return ""
-        If Not IsHA Then Return HandS.ID & "=" & Value
-        If Not IsYN Then Return HandS.ID & "=" & Value
-        If IsChecked Then Return HandS.ID & "=1"
-        If Not IsChecked Then Return HandS.ID & "=0"
-        Return HandS.ID & "="
+        If Not IsHA AndAlso Not IsYN Then Return HandS.Prefix & HandS.Key & "=" & Value
+        If IsChecked Then Return HandS.Prefix & HandS.Key & "=1"
+        If Not IsChecked Then Return HandS.Prefix & HandS.Key & "=0"
+        Return HandS.Prefix & HandS.Key & "="
 
     End Function
 

@@ -1269,7 +1269,9 @@ Public Class Survey
             For Each assessment As RiskAssessment In Me.RiskAssessment
                 assessment.ValidateData()
                 ' H1 entries add nothing. Every other question adds its Save text in list
-                ' order, and that concatenation becomes HandS.
+                ' order, separated by "/" as the RiskAssessment getter splits them, and that
+                ' becomes HandS.
+                If Not assessment.IsH1 AndAlso s.Length > 0 Then s.Append("/")
                 If assessment.IsH1 Then
                 ElseIf Not assessment.IsHA Then
                     s.Append(assessment.Save)
