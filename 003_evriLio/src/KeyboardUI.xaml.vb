@@ -226,9 +226,9 @@ Public Class KeyboardUI
             s = "letter:=" & letter
 
 
-            ' "↑" is a one-shot shift and clears caps lock. "cap" toggles caps lock and sets the
-            ' case to match it.
-            If (letter = "↑") Or (letter = "cap") Then
+            ' "↑" is a one-shot shift and clears caps lock; so does "Caps", the key shown in its
+            ' place while caps lock is on. "cap" toggles caps lock and sets the case to match it.
+            If (letter = "↑") Or (letter = "Caps") Or (letter = "cap") Then
                 'toggle upper case
                 If letter = "cap" Then
                     SetIsCapsLock(Me, Not GetIsCapsLock(Me))
@@ -481,21 +481,26 @@ Public Class KeyboardUI
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub SetKeysCase()
-        ' Every direct child of keyboardGrid must be a Grid, or the For Each cast throws. Only
-        ' Buttons that are direct children of those Grids are looked at.
-        For Each g As Grid In keyboardGrid.Children
-            For Each e As UIElement In g.Children
-                Dim this As Button = TryCast(e, Button)
-                If this Is Nothing Then Continue For
-                ' Only one-character labels change case, so "del", "space" and "123@" keep theirs.
-                If this.Content.ToString.Length = 1 Then
-                    If IsUpperCase Then
-                        this.Content = this.Content.ToString.ToUpper
-                    Else
-                        this.Content = this.Content.ToString.ToLower
-                    End If
+        SetKeysCase(keyboardGrid)
+    End Sub
+    ''' <summary>
+    ''' The keys sit in StackPanels inside Grids inside each panel's Grid, so every panel under
+    ''' keyboardGrid is looked through. Buttons whose label is only set on show (dbh100...) have
+    ''' no content yet and are passed over.
+    ''' </summary>
+    Private Sub SetKeysCase(panel As Panel)
+        For Each e As UIElement In panel.Children
+            If TypeOf e Is Panel Then SetKeysCase(DirectCast(e, Panel))
+            Dim this As Button = TryCast(e, Button)
+            If this Is Nothing OrElse this.Content Is Nothing Then Continue For
+            ' Only one-character labels change case, so "del", "space" and "123@" keep theirs.
+            If this.Content.ToString.Length = 1 Then
+                If IsUpperCase Then
+                    this.Content = this.Content.ToString.ToUpper
+                Else
+                    this.Content = this.Content.ToString.ToLower
                 End If
-            Next
+            End If
         Next
     End Sub
 
