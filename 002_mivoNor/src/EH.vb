@@ -328,19 +328,24 @@ Public Class EH
     Private Shared Sub LogDisplay(ByVal ex As Exception, ByVal hasBeenLogged As Boolean)
         Try
             Dim sMess As String = ExtractErrorMessage(ex)
+            ' Repeats are matched on the innermost error, which is the same for every file of a failed update.
+            Dim sRepeat As String = ExtractErrorMessage(ex.GetBaseException)
 
             Dim i As Integer
 
-            If DisplayedErrors.Count > 0 Then 'Avoid error messages popping up every second
-                For i = DisplayedErrors.Count - 1 To 0 'Start from the top to automatically remove older dates and avoid increasing list.
-                    Dim de As DisplayedError = DisplayedErrors(i)
-                    If de.Displayed < Now.AddSeconds(10) Then
-                        DisplayedErrors.RemoveAt(i)
-                    ElseIf de.Message = sMess Then
-                        Exit Sub
-                    End If
-                Next
-            End If
+            SyncLock DisplayedErrors 'Several background tasks can fail at once.
+                If DisplayedErrors.Count > 0 Then 'Avoid error messages popping up every second: one shown in the last 10 seconds is not shown again.
+                    For i = DisplayedErrors.Count - 1 To 0 Step -1 'Start from the top to remove entries older than 10 seconds as it goes and avoid increasing list.
+                        Dim de As DisplayedError = DisplayedErrors(i)
+                        If de.Displayed < Now.AddSeconds(-10) Then
+                            DisplayedErrors.RemoveAt(i)
+                        ElseIf de.Message = sRepeat Then
+                            Exit Sub
+                        End If
+                    Next
+                End If
+                DisplayedErrors.Add(New DisplayedError With {.Message = sRepeat, .Displayed = Now})
+            End SyncLock
 
             ' Validation exceptions keep their bare message unless in design mode; everything else
             ' gets the logged and contact text.
