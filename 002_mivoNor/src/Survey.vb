@@ -945,7 +945,7 @@ Public Class Survey
                 End If
                 Dim dirName As String = Path.GetDirectoryName(SurveyFile)
 
-                If IO.Directory.GetFiles(dirName, "*.*").Length = 0 Then
+                If IO.Directory.GetFileSystemEntries(dirName).Length = 0 Then
                     IO.Directory.Delete(dirName)
                 End If
             End If
@@ -956,6 +956,8 @@ Public Class Survey
                 Next
             End If
             OnDelete(False)
+            ' The survey list drops a survey when IsDeleted changes.
+            IsDeleted = True
 
         Catch ex As Exception
             EH.Log(ex)
