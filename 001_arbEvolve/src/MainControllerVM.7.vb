@@ -201,11 +201,17 @@ Partial Public Class MainControllerVM
                             End If
                         Next
                         If t Is Nothing Then ' merge in new tree
-                            ' Clearing the XML nodes means the added tree and its tree surveys
-                            ' keep no node from the source survey.
+                            ' Clearing the XML nodes means the added tree, its tree surveys and
+                            ' everything saved under them keep no node from the source survey,
+                            ' so all of it is written into this survey's file.
                             tm.xmlNode = Nothing
                             For Each ts As TreeSurvey In tm.TreeSurveys
                                 ts.xmlNode = Nothing
+                                ClearXmlNodes(ts.Photos, ts.RiskComments, ts.InspectionComments, ts.PestAndDiseases)
+                            Next
+                            ClearXmlNodes(tm.Locations, tm.TreeAttributes, tm.TPOApplications, tm.TreeWorks)
+                            For Each work As TreeWork In tm.TreeWorks
+                                ClearXmlNodes(work.Comments)
                             Next
                             Call CurrentSurvey.Trees.Add(tm)
                             CountAdded += 1
@@ -222,6 +228,7 @@ Partial Public Class MainControllerVM
                 tm.ValidationReset()
             Next
             CurrentSurvey.Trees.ValidateTrees()
+            XmlDataFile.SaveSurveyToFile(CurrentSurvey, True)
             ' Only new trees are counted, so this reports 0 when every selected tree was
             ' already present.
             EH.MsgBox(CountAdded & " new trees have been merged into this survey", MessageBoxImage.Information)
@@ -231,4 +238,12 @@ Partial Public Class MainControllerVM
         ' Cleared even after an error, since the Catch block swallows it.
         LoadingStatus = ""
     End Function
+
+    Private Shared Sub ClearXmlNodes(ParamArray lists() As IEnumerable(Of IQItem))
+        For Each list In lists
+            For Each item In list
+                If item IsNot Nothing Then item.xmlNode = Nothing
+            Next
+        Next
+    End Sub
 End Class
