@@ -46,6 +46,8 @@ Public MustInherit Class BaseDialogVM
 
     Public Overridable Property SummaryText As String
 
+    Public ReadOnly Property OKIsDefaultButton As Boolean = True
+
     ''' <summary>
     ''' The defaults of 600 x 400 apply only when the title-only constructor is used.
     ''' </summary>

@@ -72,7 +72,6 @@ Public Class HelpArticleVM
     End Property
     Private _SelectedArticle As HelpArticle
 
-    Public ReadOnly Property OKIsDefaultButton As Boolean = True
     Public ReadOnly Property MenuItems
 
     ''' <summary>
