@@ -13,8 +13,8 @@ Public Class SetupSettingsUI
     End Sub
 
     ''' <summary>
-    ''' Each item is drawn by the XAML row template, which binds the item's Label and binds
-    ''' Value to a "Yes" radio button.
+    ''' Each SettingItem is drawn by the XAML row template, which shows its Description and binds
+    ''' its Setting to a "Yes" check box.
     ''' </summary>
     Public Property SettingsList() As Object
         Get
