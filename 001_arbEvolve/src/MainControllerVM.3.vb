@@ -707,7 +707,7 @@ Partial Public Class MainControllerVM
 	Public Sub ShowSetupUsers() Implements IViewModel.ShowSetupUsers
 		ShowSetup = True
 		' SelectedTabIndex is an auto-property, so its change must be raised by hand.
-		SelectedTabIndex = 4
+		SelectedTabIndex = 3
 		OnPropertyChanged("SelectedTabIndex")
 	End Sub
 

@@ -36,4 +36,18 @@ Public Class SetupUI
         End If
     End Sub
 
+    ''' <summary>
+    ''' The Settings tab lists the yes/no settings: the items bound to a Boolean setting.
+    ''' </summary>
+    Private Sub YesNoSettings_Filter(sender As Object, e As System.Windows.Data.FilterEventArgs)
+        e.Accepted = TypeOf e.Item Is SettingItem AndAlso CType(e.Item, SettingItem).SettingType Is GetType(Boolean)
+    End Sub
+
+    ''' <summary>
+    ''' The Folders tab lists the folder and file settings.
+    ''' </summary>
+    Private Sub FolderSettings_Filter(sender As Object, e As System.Windows.Data.FilterEventArgs)
+        e.Accepted = TypeOf e.Item Is FileSettingItem
+    End Sub
+
 End Class
