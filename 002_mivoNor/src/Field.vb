@@ -940,6 +940,7 @@ Public Class Field
 	Public Shared TreeStatus As New FieldKeyDefinition(FieldKeys.TreeStatus, "Tree ID", "TreeStatus", ObjectTypes.Tree, "Tree Status", "Tree Status", True, AllKeys) With {.IsUI = True}
 	Public Shared CAVATValue As New FieldKeyDefinition(FieldKeys.CAVATValue, "Statistics", "CAVATValue", ObjectTypes.TreeSurvey, "CAVAT Value", "CAVAT Value", False, AllKeys) With {.IsReadOnly = True, .IsUI = True}
 	Public Shared TreeVolume As New FieldKeyDefinition(FieldKeys.TreeVolume, "Statistics", "TreeVolume", ObjectTypes.Tree, "Tree Volume", "Tree Volume", False, AllKeys) With {.IsReadOnly = True, .IsUI = True}
+	Public Shared History As New FieldKeyDefinition(FieldKeys.History, "Location", "Locations", ObjectTypes.Tree, "Location history", "Earlier locations of the tree", False, AllKeys, "Location") With {.IsUI = True}
 	Public Shared Attributes As New FieldKeyDefinition(FieldKeys.Attribute, "Attributes", "TreeAttributes", ObjectTypes.Tree, "Attributes", "Attributes", False, AllKeys) With {.IsUI = True}
 	Public Shared Photos As New FieldKeyDefinition(FieldKeys.Photos, "Photos", "Photos", ObjectTypes.TreeSurvey, "Photos", "Photos", False, AllKeys) With {.IsUI = True}
 
