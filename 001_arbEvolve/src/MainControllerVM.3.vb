@@ -119,11 +119,14 @@ Partial Public Class MainControllerVM
 		End If
 
 		' The list is refilled in place rather than replaced, so the current tree keeps its
-		' reference to the same instance.
+		' reference to the same instance; an input newly shown is pointed at the list's tree, and
+		' the views bound to the list are told it was refilled.
 		_TreeInputs.Clear()
 		For Each UseItem As TreeInput In Ordered.Values
+			UseItem.Tree = _TreeInputs.Tree
 			_TreeInputs.Add(UseItem)
 		Next
+		_TreeInputs.Refilled()
 	End Sub
 
 	Private Sub TreeInputsReset(sender As Object, e As EventArgs)

@@ -29,7 +29,7 @@ End Class
 
 Public Class TreeInputList
     Inherits List(Of TreeInput)
-    Implements INotifyPropertyChanged
+    Implements INotifyPropertyChanged, Specialized.INotifyCollectionChanged
 
     Private _tree As Tree
     Public Property Tree As Tree
@@ -55,6 +55,14 @@ Public Class TreeInputList
     End Property
 
     Public Event PropertyChanged(sender As Object, e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
+    Public Event CollectionChanged As Specialized.NotifyCollectionChangedEventHandler Implements Specialized.INotifyCollectionChanged.CollectionChanged
+
+    ''' <summary>
+    ''' The list is refilled in place, so the views bound to it are told it was reset.
+    ''' </summary>
+    Public Sub Refilled()
+        RaiseEvent CollectionChanged(Me, New Specialized.NotifyCollectionChangedEventArgs(Specialized.NotifyCollectionChangedAction.Reset))
+    End Sub
 
 End Class
 

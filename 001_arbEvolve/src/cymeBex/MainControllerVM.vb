@@ -381,6 +381,7 @@ Partial Public Class MainControllerVM
                     SetCurrentTree()
                 Case "SurveyType"
                     ArbStaticData.Fields.ReLoad(CurrentSurvey.SurveyType)
+                    TreeInputsReset()
                 Case "MapFileName"
                     If Not CurrentSurvey.HasTreesToLoad Then XmlDataFile.SaveSurveyToFile(CurrentSurvey, False)
                 Case "Trees"
