@@ -546,6 +546,8 @@ Partial Public Class MainControllerVM
 				ShowMap = _PreCameraShowMap
 			End If
 			_ShowCamera = value
+			' The photo screen starts the camera when the current tree is set to use it.
+			If _currentTree IsNot Nothing Then _currentTree.UseCamera = value
 			OnPropertyChanged("ShowCamera")
 			ChangeLayout()
 		End Set

@@ -187,6 +187,7 @@ Public Class TreePhotoUI
         Else
           ' With no camera, _initialized stays False, so Take Photo does nothing.
           ChangeCameraButton.Visibility = Visibility.Collapsed
+          EH.MsgBox("No camera was found.", MessageBoxImage.Information)
 
         End If
       End If
