@@ -152,8 +152,8 @@ Partial Public Class XmlDataFile
 
         ' Heights and trunks are stored on each survey node by SaveTreeSurvey, so any copies left
         ' on the tree element are dropped.
-        If thisTreeNode.Attributes.Item(XML_TREE_HEIGHT) IsNot Nothing Then thisTreeNode.Attributes.RemoveNamedItem(XML_TREE_HEIGHT)
-        If thisTreeNode.Attributes.Item(XML_TREE_TRUNK) IsNot Nothing Then thisTreeNode.Attributes.RemoveNamedItem(XML_TREE_TRUNK)
+        If thisTreeNode.Attributes(XML_TREE_HEIGHT) IsNot Nothing Then thisTreeNode.Attributes.RemoveNamedItem(XML_TREE_HEIGHT)
+        If thisTreeNode.Attributes(XML_TREE_TRUNK) IsNot Nothing Then thisTreeNode.Attributes.RemoveNamedItem(XML_TREE_TRUNK)
 
         For Each TSur As TreeSurvey In tree.TreeSurveys
             ' Clone surveys are never written to the file.

@@ -27,7 +27,7 @@ Partial Public Class XmlDataFile
 
     If node Is Nothing Then Return System.Guid.Empty
     If node.Attributes Is Nothing Then Return System.Guid.Empty
-    Dim xa As XmlAttribute = node.Attributes.Item(attribute)
+    Dim xa As XmlAttribute = node.Attributes(attribute)
     If xa Is Nothing Then Return System.Guid.Empty
     Dim aValue As String = xa.Value
     ' Reading has a side effect: an empty attribute is removed from the node. Text that is not a
@@ -49,7 +49,7 @@ Partial Public Class XmlDataFile
 
     If node Is Nothing Then Return Nothing
     If node.Attributes Is Nothing Then Return Nothing
-    Dim xa As XmlAttribute = node.Attributes.Item(attribute)
+    Dim xa As XmlAttribute = node.Attributes(attribute)
     If xa Is Nothing Then Return Nothing
     Dim aValue As String = xa.Value
     If String.IsNullOrEmpty(aValue) Then
@@ -65,7 +65,7 @@ Partial Public Class XmlDataFile
 
     If node Is Nothing Then Return Nothing
     If node.Attributes Is Nothing Then Return Nothing
-    Dim xa As XmlAttribute = node.Attributes.Item(attribute)
+    Dim xa As XmlAttribute = node.Attributes(attribute)
     If xa Is Nothing Then Return Nothing
     Dim aText As String = xa.Value
     If String.IsNullOrEmpty(aText) Then
@@ -83,7 +83,7 @@ Partial Public Class XmlDataFile
   Public Shared Function GetAttributeDate(node As XmlNode, Attribute As String) As Date
 
     If node Is Nothing Then Return Nothing
-    Dim xa As XmlAttribute = node.Attributes.Item(Attribute)
+    Dim xa As XmlAttribute = node.Attributes(Attribute)
     If xa IsNot Nothing Then
       If xa.Value > "" Then
         ' Returns Date.MinValue when the attribute is absent or empty. Text that CDate cannot read
@@ -99,7 +99,7 @@ Partial Public Class XmlDataFile
 
     If node Is Nothing Then Return Nothing
 
-    Dim xa As XmlAttribute = node.Attributes.Item(Attribute)
+    Dim xa As XmlAttribute = node.Attributes(Attribute)
     If xa IsNot Nothing Then
       If xa.Value > "" Then
         Dim returnValue As Date = CDate(xa.Value)
@@ -113,7 +113,7 @@ Partial Public Class XmlDataFile
   Public Shared Function GetAttributeTimeSpan(node As XmlNode, Attribute As String) As TimeSpan
 
     If node Is Nothing Then Return Nothing
-    Dim xa As XmlAttribute = node.Attributes.Item(Attribute)
+    Dim xa As XmlAttribute = node.Attributes(Attribute)
     If xa IsNot Nothing Then
       ' An attribute that is present but empty makes TimeSpan.Parse throw. The setter removes the
       ' attribute for zero rather than leaving it empty.
@@ -147,7 +147,7 @@ Partial Public Class XmlDataFile
         Return New T
       End If
     End If
-    Dim xa As XmlAttribute = node.Attributes.Item(attribute)
+    Dim xa As XmlAttribute = node.Attributes(attribute)
 
     If xa IsNot Nothing Then
       Return GetValue(xa.Value, col, colLive, errors, isNullable)
@@ -266,7 +266,7 @@ Partial Public Class XmlDataFile
 
     If node Is Nothing Then Return New TreeCompass(tree, propertyName)
     If node.Attributes Is Nothing Then Return New TreeCompass(tree, propertyName)
-    Dim xa As XmlAttribute = node.Attributes.Item(attribute)
+    Dim xa As XmlAttribute = node.Attributes(attribute)
     If xa Is Nothing Then Return New TreeCompass(tree, propertyName)
 
     Dim bearings As New TreeCompass(tree, propertyName)
@@ -327,7 +327,7 @@ Partial Public Class XmlDataFile
     Dim a As XmlAttribute = Nothing
     ' nd must be an XmlElement or the cast throws.
     If CType(nd, XmlElement).HasAttribute(Name) Then
-      a = nd.Attributes.Item(Name)
+      a = nd.Attributes(Name)
     End If
 
     ' IsDeleted False and SortOrder 0 are defaults and are stored as no attribute.
@@ -367,7 +367,7 @@ Partial Public Class XmlDataFile
     End If
 
     'Set the time stamp
-    a = nd.Attributes.Item(XML_TREE_TIMESTAMP)
+    a = nd.Attributes(XML_TREE_TIMESTAMP)
     If a Is Nothing Then
       a = nd.OwnerDocument.CreateAttribute(XML_TREE_TIMESTAMP)
       nd.Attributes.SetNamedItem(a)
@@ -555,10 +555,10 @@ Partial Public Class XmlDataFile
     Get
       ' An absent attribute reads as Indeterminate. Setting Indeterminate writes "0", which also
       ' reads back as Indeterminate.
-      If nd.Attributes.Item(attribute) Is Nothing Then
+      If nd.Attributes(attribute) Is Nothing Then
         Return Survey.CheckState.Indeterminate
       End If
-      Dim value As String = nd.Attributes.Item(attribute).Value
+      Dim value As String = nd.Attributes(attribute).Value
       Select Case value.ToLower
         Case "1"
           Return Survey.CheckState.Checked
