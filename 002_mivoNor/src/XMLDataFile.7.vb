@@ -440,8 +440,9 @@ Partial Public Class XmlDataFile
         itm.SearchField = GetAttribute(Of SearchField)(node, "Field", ref.SearchFields, ArbStaticData.SearchFields, Nothing, False)
         itm.SearchComparator = GetAttribute(node, "Comparator")
 
-        If itm.ShowCriteriaList Then
-            ' When the list is shown, Criteria holds comma-separated IDs that are all parsed with
+        ' Reading SearchCriteriaList builds the field's items and sets ShowCriteriaList.
+        If itm.SearchCriteriaList IsNot Nothing Then
+            ' For a list field, Criteria holds comma-separated IDs that are all parsed with
             ' CInt. For example "3,7" selects the items with ID 3 and 7. Otherwise the raw text
             ' goes to SearchCriteria.
             For Each i As String In GetAttribute(node, "Criteria").Split(","c)

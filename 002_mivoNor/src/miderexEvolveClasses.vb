@@ -67,6 +67,7 @@ Public Class Search
         ' the field, so all of them are announced when it changes.
         If Me._SearchField Is value Then Return
         _SearchField = value
+        _SearchCriteriaList.Clear()
         OnPropertyChanged("SearchField")
         OnPropertyChanged("SearchComparator")
         OnPropertyChanged("SearchComparators")
@@ -125,12 +126,13 @@ Public Class Search
             ' property exists, the result is Nothing.
             Dim xPropInfo As Reflection.PropertyInfo = arbDBStatic.Ref.GetType.GetProperty(Me.SearchField.SearchFieldType)
             If xPropInfo IsNot Nothing Then
-              ' Each read rebuilds the items, so IsSelected flags on earlier CriteriaItem
-              ' instances are not carried over.
-              _SearchCriteriaList.Clear()
-              For Each xItem As IQStaticItem In CType(xPropInfo.GetValue(arbDBStatic.Ref), IEnumerable(Of IQStaticItem))
-                _SearchCriteriaList.Add(New CriteriaItem With {.Item = xItem})
-              Next
+              ' The items are built once per field (the SearchField setter clears them), so the
+              ' IsSelected flags ticked or loaded from a saved search are kept.
+              If _SearchCriteriaList.Count = 0 Then
+                For Each xItem As IQStaticItem In CType(xPropInfo.GetValue(arbDBStatic.Ref), IEnumerable(Of IQStaticItem))
+                  _SearchCriteriaList.Add(New CriteriaItem With {.Item = xItem})
+                Next
+              End If
               Return _SearchCriteriaList
             End If
         End Select
