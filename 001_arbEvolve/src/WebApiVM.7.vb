@@ -59,7 +59,8 @@ Partial Public Class WebApiVM
 
     Private Async Function ApiGetSearch(search As mivoNor.Search) As Task(Of WebApiSite.Collection)
         Dim req = Await ApiRequest("/api/search/", search.GetAPIModel(), "search database")
-
+        ' A named search is kept by the database, which answers with its id.
+        search.ID = req.id
         Return req.sites
     End Function
 #End Region

@@ -1,7 +1,7 @@
 ' Stand-in for the program's web API (the LocalAPI address): reference data, inspections, sites, searches and reports.
 ' Known accounts: accounts.json in the data folder, {"organisationKey": ["userName", ...]}; add a key or a name there.
 ' The common-file list (referencedata id 2), asked for at every start, standalone too, needs no account.
-' Each organisation's data is kept in store.<organisationKey>.json; basic.json holds the reports, searches and searchFields.
+' Each organisation's data (and the searches saved) is kept in store.<organisationKey>.json; basic.json holds the reports, searches and searchFields.
 Imports System.IO
 Imports System.Net
 Imports Newtonsoft.Json
@@ -46,12 +46,14 @@ Module WebApi
         Send(c, 200, "application/json; charset=utf-8", req.ToString(Formatting.None))
     End Sub
 
-    ''' <summary>DataGet: id 0 _basic, 1 _full (stores full when given; survey type fields, posted under their survey type and
+    ''' <summary>DataGet: id 0 _basic (with the searches kept, in place of basic.json's of the same id), 1 _full (stores full when given; survey type fields, posted under their survey type and
     ''' kept one per fieldKey, come back also as the top-level list), 2 _LicenseOnly (the files of downloads/CommonFiles).</summary>
     Private Sub ReferenceData(req As JObject)
         Select Case Num(req("id"))
             Case 0
                 Dim basic = If(ReadFile("basic.json"), New JObject)
+                Dim kept = Arr(Store, "searches")
+                basic("searches") = New JArray(Arr(basic, "searches").Where(Function(b) Not kept.Any(Function(k) Num(k("id")) = Num(b("id")))).Concat(kept))
                 basic("sites") = New JArray(Arr(Store, "sites").Select(Function(s) Strip(s.DeepClone)))
                 req("basic") = basic
             Case 1
@@ -85,17 +87,38 @@ Module WebApi
         site("areas") = areas
     End Sub
 
-    ''' <summary>The stored sites meeting every criterion of the search XML (Criteria Field/Comparator/Criteria), with trees under their areas.</summary>
+    ''' <summary>A named search is kept (new ones take the next id after those of basic.json and the store) and answered with its id.
+    ''' The trees meeting every criterion of the search XML (Criteria Field/Comparator/Criteria) come back under their areas, in their sites.</summary>
     Private Sub Search(req As JObject)
+        If req("searchShortName")?.ToString > "" Then
+            Dim kept = CType(req.DeepClone, JObject)
+            For Each n In {"user", "respone", "sites"} : kept.Remove(n) : Next
+            Ids("searches") = Arr(If(ReadFile("basic.json"), New JObject), "searches").Concat(Arr(Store, "searches")).Select(Function(s) Num(s("id"))).DefaultIfEmpty(0).Max
+            MergeList(Arr(Store, "searches"), New JArray(kept), "searches", Nothing, Nothing)
+            req("id") = kept("id")
+        End If
         Dim x = req("search")?.ToString
         Dim crit = If(x > "", XDocument.Parse(x).Root.Elements.ToList, New List(Of XElement))
-        req("sites") = New JArray(Arr(Store, "sites").Where(Function(s) crit.All(Function(k) Matches(SiteOf(s, False), k))).Select(Function(s) SiteOf(s, True)))
+        Dim found As New JArray
+        For Each s In Arr(Store, "sites")
+            Dim own = SiteOf(s, False)
+            own.Remove("trees")
+            Dim c = CType(s.DeepClone, JObject)
+            c("trees") = New JArray(Arr(c, "trees").Where(Function(t) crit.All(Function(k) Matches(t, own, k))))
+            If c("trees").HasValues Then found.Add(SiteOf(c, True))
+        Next
+        req("sites") = found
     End Sub
 
-    Private Function Matches(site As JObject, k As XElement) As Boolean
+    ''' <summary>Tests the criterion on the tree's values of the field, or on its site's when the tree holds none. The field may carry a
+    ''' table prefix ([Tree].[TreeNo]); a list field (Species, with ids) is held as its id (speciesID).</summary>
+    Private Function Matches(tree As JToken, site As JObject, k As XElement) As Boolean
         Dim f = If(k.@Field, "")
         f = f.Substring(f.LastIndexOf("."c) + 1).Trim("["c, "]"c)
-        Return site.Descendants.OfType(Of JProperty).Any(Function(p) String.Equals(p.Name, f, StringComparison.OrdinalIgnoreCase) AndAlso TypeOf p.Value Is JValue AndAlso Test(p.Value.ToString, If(k.@Comparator, "="), If(k.@Criteria, "")))
+        Dim values = Function(o As JContainer) o.Descendants.OfType(Of JProperty).Where(Function(p) TypeOf p.Value Is JValue AndAlso (String.Equals(p.Name, f, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(p.Name, f & "ID", StringComparison.OrdinalIgnoreCase))).ToList
+        Dim v = values(tree)
+        If v.Count = 0 Then v = values(site)
+        Return v.Any(Function(p) Test(p.Value.ToString, If(k.@Comparator, "="), If(k.@Criteria, "")))
     End Function
 
     Private Function Test(v As String, op As String, c As String) As Boolean
