@@ -73,6 +73,9 @@ Public Class SearchControllerVM
         Set(ByVal Value As Boolean)
             _ShowTreeEdit = Value
             OnPropertyChanged("ShowTreeEdit")
+            OnPropertyChanged("FirstColumnWidth")
+            OnPropertyChanged("SecondColumnWidth")
+            OnPropertyChanged("ThirdColumnWidth")
         End Set
     End Property
     Private _ShowTree As Boolean = False
@@ -83,6 +86,7 @@ Public Class SearchControllerVM
         Set(ByVal Value As Boolean)
             _ShowTree = Value
             OnPropertyChanged("ShowTree")
+            OnPropertyChanged("TreeUI")
         End Set
     End Property
     Property ShowMap() As Boolean = False
@@ -136,12 +140,12 @@ Public Class SearchControllerVM
         Try
             If Not String.IsNullOrEmpty(CurrentSearch.SearchShortName) Then
                 ''they have clicked save as so save to a new file
-                CurrentSurvey.SurveyFile = XmlDataFile.SurveyFolder & CurrentSearch.SearchShortName
+                CurrentSurvey.SurveyFile = XmlDataFile.SurveyFolder & CurrentSearch.SearchShortName & ".xml"
             Else
                 Dim strSubject As String = ""
                 ' The file is named after the site if every tree shares one, "Various" if the
                 ' sites differ, and just the date if there are no trees. For example, trees all
-                ' from "Oak Park" give "Oak Park ddMMyyyy", using today's day, month and
+                ' from "Oak Park" give "Oak Park ddMMyyyy.xml", using today's day, month and
                 ' four-digit year with no separators.
                 For Each t In CurrentSurvey.Trees
                     If strSubject = "" Then
@@ -151,7 +155,7 @@ Public Class SearchControllerVM
                         Exit For
                     End If
                 Next
-                CurrentSurvey.SurveyFile = XmlDataFile.SurveyFolder & strSubject & " " & Today.ToString("ddMMyyyy")
+                CurrentSurvey.SurveyFile = XmlDataFile.SurveyFolder & strSubject & " " & Today.ToString("ddMMyyyy") & ".xml"
             End If
 
             XmlDataFile.SaveSurveyToFile(CurrentSurvey, True)
