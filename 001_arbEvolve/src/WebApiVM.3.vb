@@ -9,7 +9,7 @@ Partial Public Class WebApiVM
 #Region "Synchronise"
 
     ''' <summary>
-    ''' Fetches the site from the web service and rebuilds it with all its surveys and trees. Use
+    ''' Fetches the site from the web service and rebuilds it with all its surveys, areas and trees. Use
     ''' the returned site, because the parameter is reassigned.
     ''' </summary>
     Public Async Function GetSite(site As Site) As Task(Of Site)
@@ -20,6 +20,10 @@ Partial Public Class WebApiVM
             Dim survey As Survey = DBC_Survey.SetAPIModel(iSurvey)
             survey.SetSite(site) ' links site.surveys and survey.site
             survey.IsSynchronised = True
+        Next
+        'areas
+        For Each iArea As webApi.Area In apiSite.areas
+            site.Areas.Add(DBC_Area.SetAPIModel(iArea))
         Next
         'trees
         For Each iTree As webApi.Tree In apiSite.trees

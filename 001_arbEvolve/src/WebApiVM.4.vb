@@ -57,6 +57,7 @@ Partial Public Class WebApiVM
         End If
       Next
       Dim area = survey.Site.Areas(0)
+      If area.AreaGUID.GetValueOrDefault = Guid.Empty Then area.AreaGUID = Guid.NewGuid
       Dim areaModel = area.GetAPIModel
       siteModel.areas.Add(areaModel)
 
@@ -248,6 +249,8 @@ Partial Public Class WebApiVM
         .SynchronisationErrors = msg
       End If
       DBC_Site.SetAPIModel(result, .Site)
+      ' The area takes its id from the reply, so the next upload updates the same area.
+      If result.areas.Count > 0 Then DBC_Area.SetAPIModel(result.areas(0), area)
 
       ' A site new to the reference list is added and the static data is saved.
       If .Site IsNot Nothing AndAlso ref.Sites.ItemByID(.Site.ID) Is Nothing Then
