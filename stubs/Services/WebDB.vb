@@ -1,8 +1,7 @@
 ' Stand-in for the Rallatec WebDB WCF service (basic HTTP binding, SOAP 1.1) at the mivoNor_RallatecWebDB_WebDB address:
-' keeps the issues and help articles it is sent in webdb.xml in the data folder and answers from them.
+' lists the issues held in webdb.xml in the data folder, keeps there the help articles it is sent and searches them.
 Imports System.IO
 Imports System.Net
-Imports System.Xml
 
 Module WebDB
     Private ReadOnly T As XNamespace = "http://tempuri.org/"
@@ -12,43 +11,17 @@ Module WebDB
         Dim op = SoapOperation(c)
         Dim arg = Function(n As String) If(op.Element(T + n)?.Value, "")
         Dim file = Path.Combine(Data, "webdb.xml")
-        Dim db = If(IO.File.Exists(file), XElement.Load(file), New XElement("WebDB", New XElement(A + "Issues"), New XElement(A + "Users"), New XElement("Help")))
-        Dim issues = db.Element(A + "Issues"), users = db.Element(A + "Users"), help = db.Element("Help")
+        Dim db = If(IO.File.Exists(file), XElement.Load(file), New XElement("WebDB", New XElement(A + "Issues"), New XElement("Help")))
+        Dim issues = db.Element(A + "Issues"), help = db.Element("Help")
         Dim result As Object = Nothing
         Select Case op.Name.LocalName
-            Case "PostIssue"
-                Dim u = users.Elements.FirstOrDefault(Function(x) x.Element(A + "UserName").Value = arg("user"))
-                If u Is Nothing Then
-                    u = New XElement(A + "SERallatecIssueUser", New XElement(A + "IssueUserID", users.Elements.Count + 1), New XElement(A + "UserName", arg("user")))
-                    users.Add(u)
-                End If
-                Dim posted = op.Element(T + "issue")
-                Dim id = CInt(If(posted?.Element(A + "IssueID")?.Value, "0"))
-                Dim issue = issues.Elements.FirstOrDefault(Function(x) id > 0 AndAlso CInt(x.Element(A + "IssueID")) = id)
-                If issue Is Nothing Then
-                    id = issues.Elements.Count + 1
-                    issue = New XElement(A + "SERallatecIssue", New XElement(A + "IssueID", id), New XElement(A + "IssuePriorityID", 0), New XElement(A + "IssueStatusID", 0),
-                                         New XElement(A + "Tags"), New XElement(A + "Title", arg("title")), New XElement(A + "Updates"))
-                    issues.Add(issue)
-                End If
-                issue.Element(A + "Updates").Add(New XElement(A + "SERallatecIssueUpdate", New XElement(A + "Body", If(posted?.Element(A + "Body")?.Value, "")), New XElement(A + "IssueID", id),
-                                                              u.Element(A + "IssueUserID"), New XElement(A + "UpdateDate", XmlConvert.ToString(Now, XmlDateTimeSerializationMode.Local))))
-                result = issue.Elements
-            Case "ListIssues", "ListIssues2"
-                result = {New XElement(A + "Issues", issues.Elements), New XElement(A + "Priorities"), New XElement(A + "Statuses"), New XElement(A + "Users", users.Elements)}
-            Case "UnReadIssues", "UnReadIssues2"
-                Dim since = XmlConvert.ToDateTime(arg("sinceDate"), XmlDateTimeSerializationMode.Utc)
-                result = issues.Elements.Where(Function(i) i.Descendants(A + "UpdateDate").Any(Function(d) XmlConvert.ToDateTime(d.Value, XmlDateTimeSerializationMode.Utc) > since))
+            Case "ListIssues"
+                result = New XElement(A + "Issues", issues.Elements)
             Case "PostHelp"
                 help.Add(New XElement("Article", New XAttribute("ArticleID", help.Elements.Count + 1), New XAttribute("ArticleTitle", arg("articleTitle")), arg("articleBody")))
             Case "SearchHelp"
                 Dim words = arg("search").ToLower.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
                 result = HelpSet(help.Elements.Where(Function(h) words.All(Function(w) (h.@ArticleTitle & " " & h.Value).ToLower.Contains(w))))
-            Case "GetHelp"
-                result = HelpSet(help.Elements.Where(Function(h) h.@ArticleID = arg("articleKey") OrElse String.Equals(h.@ArticleTitle, arg("articleKey"), StringComparison.OrdinalIgnoreCase)))
-            Case "TipOfTheDay"
-                Dim tip = If(help.Elements.FirstOrDefault(Function(h) CInt(h.@ArticleID) > CInt(arg("articleID"))), help.Elements.FirstOrDefault)
-                result = HelpSet(If(tip Is Nothing, New XElement() {}, {tip}))
             Case Else
                 SendFault(c, op.Name.LocalName & " is not provided by this service")
                 Return

@@ -65,10 +65,8 @@ Public Class ServicesTests
     End Sub
 
     <Fact>
-    Public Sub IssueLogListsPostedIssues()
-        Dim client As New RallatecWebDB.WebDBClient(New ServiceModel.BasicHttpBinding, New ServiceModel.EndpointAddress(ServicesFixture.Address & "WebDB.svc"))
-        client.PostIssue("Map does not zoom", "surveyor", New RallatecWebDB.SERallatecIssueUpdate With {.Body = "Zoom to tree does nothing"})
-        client.Close()
+    Public Sub IssueLogListsTheIssuesHeld()
+        File.WriteAllText(Path.Combine(services.Data, "webdb.xml"), "<WebDB><Issues xmlns=""http://schemas.datacontract.org/2004/07/Rallatec.wcf""><SERallatecIssue><IssueID>1</IssueID><Title>Map does not zoom</Title></SERallatecIssue></Issues><Help /></WebDB>")
         SEWeb.Issues.LoadIssues("arbEvolve")
         Assert.Contains(SEWeb.Issues.List, Function(i) i.Issue.Title = "Map does not zoom")
     End Sub
