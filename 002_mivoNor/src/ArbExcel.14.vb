@@ -14,7 +14,8 @@ Partial Public Class ArbExcel
                 xl.WriteSurveyFields(wkbk, Nothing, survey)
 
                 Dim trees = (From t In survey.Trees Where Not t.IsNonTree AndAlso (Not worksOnly OrElse t.TreeWorks.Count > 0) Order By t.SortKeyUnique(sortByType, 0)).ToList
-                Dim row As Integer = 0
+                ' Row 0 is the template's own heading row (GetOutputFirstRow), so trees start below it.
+                Dim row As Integer = 1
                 For i = 0 To trees.Count - 1
                     Dim t = trees(i)
                     status("Exporting tree " & t.TreeNoExport & " (" & (i + 1) & " of " & trees.Count & ")")
