@@ -131,11 +131,11 @@ Partial Public Class ArbExcel
               Not (p.NamedRange.EndsWith("_LIST") And key = "*")) AndAlso _
              Not (p.NamedRange.EndsWith("_COUNT") And key = "*") Then Continue For
           Dim f = p.RangeAddress
-          If p.NamedRange.Contains("_LIST_") Then
+          If p.NamedRange.Contains("_LIST_") OrElse (p.NamedRange.EndsWith("_LIST") And key = "*") Then
             Dim s = oc.ToString
             If s Is Nothing Then s = ""
             If Not f Is Nothing Then f.Range.Value = s.ToString
-          ElseIf p.NamedRange.Contains("_COUNT_") Then
+          ElseIf p.NamedRange.Contains("_COUNT_") OrElse (p.NamedRange.EndsWith("_COUNT") And key = "*") Then
             If Not f Is Nothing Then f.Range.Value = c
           End If
         Next
