@@ -979,14 +979,15 @@ Public Class ACExcel
     ''' <summary>
     ''' Drops a trailing "ID" and then splits camel case. "CustomerID" gives "Customer",
     ''' "LetterType" gives "Letter Type", "VATNumber" gives "VAT Number", and "ID" alone gives "".
-    ''' Names containing a space are returned after the "ID" step only.
+    ''' Names containing a space are already English and are returned as they are, so "Tree ID"
+    ''' stays "Tree ID".
     ''' </summary>
     Public Overloads Shared Function ColumnNameEnglish(ByVal columnName As String) As String
 
+        If columnName.Contains(" ") Then Return columnName
         If columnName.EndsWith("ID") Then
             columnName = Left(columnName, columnName.Length - 2)
         End If
-        If columnName.Contains(" ") Then Return columnName
         Dim sb As New Text.StringBuilder
         Dim lastC As String = ""
         Dim chars As Char() = columnName.ToCharArray
