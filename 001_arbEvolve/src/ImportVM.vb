@@ -173,7 +173,7 @@ Public Class ImportVM
                         If Not si.tree.TreeSurveys.Contains(si.tree.CurrentTreeSurvey) Then si.tree.TreeSurveys.Add(si.tree.CurrentTreeSurvey)
 
                         ' Tree details
-                        If Not si.ImportColumn({"Tree No", "Ref", "Reference", "No.", "No#"}, "TreeNoExport") Then si.tree.NextTreeNoCommand.Execute(Nothing)
+                        If Not si.ImportColumn({"Tree No", "Ref", "Reference", "No.", "No#", "Tree ID"}, "TreeNoExport") Then si.tree.NextTreeNoCommand.Execute(Nothing)
                         si.ImportColumn({"Tag No.", "Tag_Number", "Tag No"}, "TagNo")
                         ' Both columns write TreeReference, so when both hold values "Other
                         ' Reference" wins.
