@@ -54,5 +54,7 @@ Public Class ExcelExportTests
         Assert.Equal("Customer", ACExcel.ColumnNameEnglish("CustomerID"))
         Assert.Equal("VAT Number", ACExcel.ColumnNameEnglish("VATNumber"))
         Assert.Equal("Address2", ACExcel.ColumnNameEnglish("Address2"))
+        ' Tree.ToTable's "Tree ID" column is already English; merge fields name it so.
+        Assert.Equal("Tree ID", ACExcel.ColumnNameEnglish("Tree ID"))
     End Sub
 End Class
