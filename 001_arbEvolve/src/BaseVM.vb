@@ -1088,8 +1088,7 @@ Public Class BaseVM
 
         Public Overrides Property MapDisplayStyle As mivoNor.DisplayStyles
             Get
-                ' The style is stored as the enum name. Enum.Parse throws on empty or unknown
-                ' text.
+                ' The style is stored as the enum name; App.config makes Standard the default.
                 Return [Enum].Parse(GetType(mivoNor.DisplayStyles), My.Settings.MapDisplayStyle)
             End Get
             Set(value As mivoNor.DisplayStyles)
