@@ -430,9 +430,11 @@ Partial Public Class aEDrawing
     Private Sub DrawingUtility_WorkCompleted(sender As Object, e As EventArgs) Handles esModel.WorkCompleted
         Try
             ' Any background work that completes on the model triggers a reload. Errors are logged
-            ' rather than rethrown from the event handler. A finished read of a new map file marks
-            ' it loaded, sets the area bounds and completes the load through DrawingLoaded.
+            ' rather than rethrown from the event handler. A finished read of a new map file puts
+            ' its entities into the model, marks it loaded, sets the area bounds and completes the
+            ' load through DrawingLoaded.
             If mapFileLoaded <> MapFileName Then
+                If TypeOf sender Is Translators.ReadAutodesk Then DirectCast(sender, Translators.ReadAutodesk).AddToScene(esModel)
                 mapFileLoaded = MapFileName
                 Dim loadedArea = GetArea(esModel.Entities)
                 SetAreaBounds(loadedArea)

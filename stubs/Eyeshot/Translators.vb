@@ -1,10 +1,19 @@
 ' Stand-in for the devDept Eyeshot CAD control (which can't be had here): the DWG translators. They are
-' handed to Model.StartWork/DoWork, which can't read or write DWG here, so no file is read or written.
+' handed to Model.StartWork/DoWork, which can't read or write DWG here, so no file is read or written
+' and a finished read hands the model no entities.
 
 Namespace devDept.Eyeshot.Translators
 
     Public Class ReadAutodesk
+        ''' <summary>What the read found: nothing, as DWG can't be read here.</summary>
+        Public ReadOnly Property Entities As New List(Of devDept.Eyeshot.Entities.Entity)
+
         Public Sub New(fileName As String, options As Object, option1 As Boolean, option2 As Boolean)
+        End Sub
+
+        ''' <summary>Hands a finished read's entities to the model.</summary>
+        Public Sub AddToScene(model As Model)
+            model.Entities.AddRange(Entities)
         End Sub
     End Class
 
