@@ -109,11 +109,13 @@ Partial Public Class MainControllerVM
     End Sub
     Private Sub AutoShowMap(show As Boolean)
         If show Then
+            ' Woodland, hedge and group outlines, and objects drawn through their points, take
+            ' several clicks; anything else is placed by one.
+            Map.IsPointMode = _currentTree Is Nothing OrElse Not (_currentTree.IsWoodlandOrHedge OrElse _currentTree.IsMultiPoint)
             ShowMap = True
             If My.Settings.AutoHideTreeToPlot Then
                 ShowTreeEdit = False
                 autoHiding = True
-                Map.IsPointMode = Map.IsPointMode
             End If
         Else
             If autoHiding And Not Map.ShowPlotting Then
