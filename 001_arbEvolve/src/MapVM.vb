@@ -290,7 +290,8 @@ Public Class MapVM
 
     Private _SaveToFileName As String
     ''' <summary>
-    ''' Setting this makes the drawing save itself to the file, then set SavedToFileName.
+    ''' Setting this makes the drawing save itself to the file once its plan has loaded, then set
+    ''' SavedToFileName.
     ''' </summary>
     Public Property SaveToFileName As String
         Get
@@ -310,6 +311,7 @@ Public Class MapVM
         Set(value As String)
             _SavedToFileName = value
             OnPropertyChanged("SavedToFileName")
+            If value > "" Then EH.MsgBox("The drawing has been exported to '" & value & "'", MessageBoxImage.Information)
         End Set
     End Property
 
@@ -326,7 +328,6 @@ Public Class MapVM
         CADVersion = If(fd.FilterIndex = 2, "2010", "2018")
         SavedToFileName = Nothing
         SaveToFileName = fd.FileName
-        If SavedToFileName = fd.FileName Then EH.MsgBox("The drawing has been exported to '" & fd.FileName & "'", MessageBoxImage.Information)
     End Sub
 #End Region
 

@@ -311,6 +311,8 @@ Partial Public Class aEDrawing
         PlotHereIAm()
         DoApplyGrey()
         Testing.Test("Complete")
+        ' Without a plan no trees are plotted, so a waiting save runs now.
+        If Not isDrawingLoaded Then SaveAfterLoading()
 
         Dim NeedToSetMillimetres = False
         ' With no loaded area, the unit and size warnings below are skipped.

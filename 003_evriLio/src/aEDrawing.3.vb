@@ -439,6 +439,9 @@ Partial Public Class aEDrawing
 
 
                 Case "SaveToFileName"
+                    ' The save waits for the plan to load and its trees to be plotted;
+                    ' SaveAfterLoading runs it then.
+                    If Not isViewportLoaded OrElse (isDrawingLoaded AndAlso treesWaitingForLoading) Then saveWaitingForLoading = True : Exit Select
 
                     ' Properties are read by name through reflection. A missing property throws,
                     ' and the Catch below logs it.
@@ -494,6 +497,15 @@ Partial Public Class aEDrawing
         End Try
     End Sub
 
+
+    ''' <summary>
+    ''' Runs a save the view model asked for while the plan was loading.
+    ''' </summary>
+    Private Sub SaveAfterLoading()
+        If Not saveWaitingForLoading Then Exit Sub
+        saveWaitingForLoading = False
+        ViewModel_PropertyChanged(ViewModel, New System.ComponentModel.PropertyChangedEventArgs("SaveToFileName"))
+    End Sub
 
     ''' <summary>
     ''' The collection of trees maps those held in the ViewModel

@@ -171,6 +171,7 @@ Partial Public Class aEDrawing
         End Try
 
         treesWaitingForLoading = False
+        SaveAfterLoading()
         sw.Stop()
         EH.DebugLog($"Plot trees {sw.ElapsedMilliseconds}")
     End Sub

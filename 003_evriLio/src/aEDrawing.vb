@@ -38,13 +38,18 @@ Partial Public Class aEDrawing
         End Get
         Set(value As INotifyPropertyChanged)
             ' Assigning the same instance again keeps the loaded flags and Trees. A new view model
-            ' resets them, so its trees must be set again through SetTrees.
+            ' resets them, so its trees must be set again through SetTrees, and a save it asked for
+            ' before this drawing had it (ExportToDWG builds the map and exports at once) waits for
+            ' the load too.
             If _ViewModel Is value Then Exit Property
             _ViewModel = value
             isDrawingLoaded = False
             isViewportLoaded = False
             ViewModelHelper.ViewModel = value
             Trees = Nothing
+            treesWaitingForLoading = True
+            Dim piSave = value?.GetType.GetProperty("SaveToFileName")
+            saveWaitingForLoading = piSave IsNot Nothing AndAlso CStr(piSave.GetValue(value)) > ""
         End Set
     End Property
     Private isControlLoaded As Boolean
@@ -181,6 +186,7 @@ Partial Public Class aEDrawing
     Private Layer_Grid As String
 
     Private treesWaitingForLoading As Boolean
+    Private saveWaitingForLoading As Boolean
 #End Region
 
 #Region "esModel"
