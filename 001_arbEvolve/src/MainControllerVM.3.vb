@@ -358,13 +358,13 @@ Partial Public Class MainControllerVM
 	Public ReadOnly Property ShowGPSToTrackButton As Boolean
 		Get
 			' Static local in an instance member, so this is one flag per instance. The settings
-			' handlers below exist only after this property has been read once.
+			' handlers below exist once this property has been read, as the map's GPS buttons do.
 			Static AddedHandler As Boolean = False
 			If AddedHandler = False Then
 				AddedHandler = True
 				AddHandler Me.Settings.PropertyChanged, Sub(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
 															If e.PropertyName = "UseGPSToPlot" Then OnPropertyChanged("ShowGPSToTrackButton")
-															If e.PropertyName = "GPSComPort" Then If _Map IsNot Nothing Then _Map.InitialiseGPS()
+															If e.PropertyName = "GPSComPort" OrElse e.PropertyName = "UseGPSToPlot" Then If _Map IsNot Nothing Then _Map.InitialiseGPS()
 															If e.PropertyName = "MapOnRight" Then
 																OnPropertyChanged("LeftUI")
 																OnPropertyChanged("CentreUI")

@@ -265,13 +265,39 @@ Public Class MapVM
     Public Sub PickPoint(x As Double, y As Double, outOfRange As Boolean)
         If CurrentSurvey Is Nothing OrElse CurrentSurvey.CurrentTree Is Nothing Then Exit Sub
         If outOfRange AndAlso EH.MsgBox("The point is outside the plan area. Do you want to use it?", MessageBoxButton.YesNo, MessageBoxImage.Question) <> MessageBoxResult.Yes Then Exit Sub
+        Dim location = NewLocation()
+        location.LocationX = x
+        location.LocationY = y
+        LocationPlaced()
+    End Sub
+
+    ''' <summary>
+    ''' While plotting, places the current tree, or the next point of its outline, at the last GPS
+    ''' fix: the grid position in plan units, with the fix's latitude, longitude and height.
+    ''' </summary>
+    Public Sub PickGPSPoint()
+        If Not ShowPlotting OrElse CurrentSurvey Is Nothing OrElse CurrentSurvey.CurrentTree Is Nothing OrElse GPSLocation Is Nothing Then Exit Sub
+        Dim scale As Double = If(IsMillimetres, 1000, 1)
+        NewLocation().SetLocation(New Point3D(GPSLocation.X * scale, GPSLocation.Y * scale), gpsFix)
+        LocationPlaced()
+        CurrentSurvey.CurrentTree.InitialiseWhat3WordsAsync()
+    End Sub
+
+    Public Property PlotGPSCommand As New RelayCommand(AddressOf PickGPSPoint)
+
+    ''' <summary>
+    ''' A point replaces the current tree's locations, or is added to an outline's.
+    ''' </summary>
+    Private Function NewLocation() As TreeLocation
         Dim tree = CurrentSurvey.CurrentTree
         If IsPointMode Then tree.Locations.Clear()
         Dim location As New TreeLocation(tree)
         tree.Locations.Add(location)
-        location.LocationX = x
-        location.LocationY = y
-        tree.SaveTreeTrigger()
+        Return location
+    End Function
+
+    Private Sub LocationPlaced()
+        CurrentSurvey.CurrentTree.SaveTreeTrigger()
         If IsPointMode Then ShowPlotting = False
     End Sub
 #End Region
@@ -333,10 +359,16 @@ Public Class MapVM
 
 #Region "GPS"
     Private WithEvents gps As GPSReceiver
+    Private WithEvents winGps As ACLocation
+    ''' <summary>
+    ''' The last fix in WGS84: latitude, longitude and height.
+    ''' </summary>
+    Private gpsFix As Point3D
 
     ''' <summary>
     ''' Starts reading the GPS receiver named in the settings when GPS is in use; a changed port or
-    ''' baud rate closes the open one first.
+    ''' baud rate closes the open one first. The port list's "Windows Location Sensor" is the
+    ''' Windows location service.
     ''' </summary>
     Public Sub InitialiseGPS()
         Try
@@ -345,6 +377,10 @@ Public Class MapVM
                 gps.InitialiseGPS()
             End If
             If Not Settings.UseGPSToPlot Then Exit Sub
+            If Settings.GPSComPort = aESettings.WINDOWS_LOCATION Then
+                If winGps Is Nothing Then winGps = New ACLocation
+                Exit Sub
+            End If
             If gps.SettingsChanged Then gps.CloseGPS()
             gps.OpenGPS()
         Catch ex As Exception
@@ -361,7 +397,13 @@ Public Class MapVM
     End Sub
 
     Private Sub gps_PositionChanged(sender As Object, e As EventArgs) Handles gps.PositionChanged
+        gpsFix = New Point3D(gps.LatitudeWGS84, gps.LongitudeWGS84, gps.EllipsoidHeight)
         GPSLocation = New Point3D(gps.Easting, gps.Northing)
+    End Sub
+
+    Private Sub winGps_PositionChanged(sender As Object, e As EventArgs) Handles winGps.PositionChanged
+        gpsFix = New Point3D(winGps.Latitude, winGps.Longitude)
+        GPSLocation = New Point3D(winGps.Easting, winGps.Northing)
     End Sub
 
     Private _GPSMessage As String

@@ -62,7 +62,8 @@ Partial Public Class aEDrawing
         End If
         'Ok.  Let's see if we've got a coordinate and if so, where is it?
         Try
-            Dim gpsPoint = New Point3D(GPSLocation.X, GPSLocation.Y)
+            ' The fix is in metres, so a millimetre plan takes it scaled.
+            Dim gpsPoint = New Point3D(GPSLocation.X * ScaleAdjustment, GPSLocation.Y * ScaleAdjustment)
             ' Positions outside the plan are only rejected when an area exists. Without one, any
             ' fix is drawn.
             If gpsPoint.X > MaximumX And hasArea Then Return False
