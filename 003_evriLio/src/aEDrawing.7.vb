@@ -83,7 +83,11 @@ Partial Public Class aEDrawing
             Dim radius As Double = 3 * ScaleAdjustment
             circleHIA = New Circle(drawingPlane, drawingPlane.Origin, radius)
 
-            Dim drawCircle As New Action(Sub() esModel.Entities.Add(circleHIA, System.Drawing.Color.Blue))
+            ' While tracking, the view follows the position too.
+            Dim drawCircle As New Action(Sub()
+                                             esModel.Entities.Add(circleHIA, System.Drawing.Color.Blue)
+                                             CentreHereIAm(gpsPoint.X - OriginOffset.X, gpsPoint.Y - OriginOffset.Y)
+                                         End Sub)
             ' Invoke blocks until the circle is added on the UI thread, so the Invalidate below
             ' includes it.
             System.Windows.Application.Current.Dispatcher.Invoke(drawCircle)
