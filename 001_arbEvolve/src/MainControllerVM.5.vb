@@ -78,7 +78,19 @@ Partial Public Class MainControllerVM
     Private Sub ExportToDWG()
         Try
             If _currentTree IsNot Nothing Then _currentTree.IsSelected = False
-            If MapUI Is Nothing Then LoadMapUI() : ShowMap = True
+            If MapUI Is Nothing Then
+                ' A map built here exports once its drawing has the view model; the drawing then
+                ' waits for the plan to load and its trees to be plotted before it saves.
+                LoadMapUI()
+                Dim exportWhenBound As DependencyPropertyChangedEventHandler = Nothing
+                exportWhenBound = Sub(sender, e)
+                                      RemoveHandler _mapUI.DataContextChanged, exportWhenBound
+                                      ExportToDWG()
+                                  End Sub
+                AddHandler _mapUI.DataContextChanged, exportWhenBound
+                ShowMap = True
+                Exit Sub
+            End If
             Map.ExportToDXF()
         Catch ex As Exception
             EH.Log(ex)

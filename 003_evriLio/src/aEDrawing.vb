@@ -38,9 +38,7 @@ Partial Public Class aEDrawing
         End Get
         Set(value As INotifyPropertyChanged)
             ' Assigning the same instance again keeps the loaded flags and Trees. A new view model
-            ' resets them, so its trees must be set again through SetTrees, and a save it asked for
-            ' before this drawing had it (ExportToDWG builds the map and exports at once) waits for
-            ' the load too.
+            ' resets them, so its trees wait to be set again through SetTrees.
             If _ViewModel Is value Then Exit Property
             _ViewModel = value
             isDrawingLoaded = False
@@ -48,8 +46,6 @@ Partial Public Class aEDrawing
             ViewModelHelper.ViewModel = value
             Trees = Nothing
             treesWaitingForLoading = True
-            Dim piSave = value?.GetType.GetProperty("SaveToFileName")
-            saveWaitingForLoading = piSave IsNot Nothing AndAlso CStr(piSave.GetValue(value)) > ""
         End Set
     End Property
     Private isControlLoaded As Boolean
