@@ -78,7 +78,19 @@ Partial Public Class MainControllerVM
     Private Sub ExportToDWG()
         Try
             If _currentTree IsNot Nothing Then _currentTree.IsSelected = False
-            If MapUI Is Nothing Then LoadMapUI() : ShowMap = True
+            If MapUI Is Nothing Then
+                ' A map built here exports once its drawing has the view model; the drawing then
+                ' waits for the plan to load and its trees to be plotted before it saves.
+                LoadMapUI()
+                Dim exportWhenBound As DependencyPropertyChangedEventHandler = Nothing
+                exportWhenBound = Sub(sender, e)
+                                      RemoveHandler _mapUI.DataContextChanged, exportWhenBound
+                                      ExportToDWG()
+                                  End Sub
+                AddHandler _mapUI.DataContextChanged, exportWhenBound
+                ShowMap = True
+                Exit Sub
+            End If
             Map.ExportToDXF()
         Catch ex As Exception
             EH.Log(ex)
@@ -109,11 +121,13 @@ Partial Public Class MainControllerVM
     End Sub
     Private Sub AutoShowMap(show As Boolean)
         If show Then
+            ' Woodland, hedge and group outlines, and objects drawn through their points, take
+            ' several clicks; anything else is placed by one.
+            Map.IsPointMode = _currentTree Is Nothing OrElse Not (_currentTree.IsWoodlandOrHedge OrElse _currentTree.IsMultiPoint)
             ShowMap = True
             If My.Settings.AutoHideTreeToPlot Then
                 ShowTreeEdit = False
                 autoHiding = True
-                Map.IsPointMode = Map.IsPointMode
             End If
         Else
             If autoHiding And Not Map.ShowPlotting Then

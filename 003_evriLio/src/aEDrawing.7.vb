@@ -62,7 +62,8 @@ Partial Public Class aEDrawing
         End If
         'Ok.  Let's see if we've got a coordinate and if so, where is it?
         Try
-            Dim gpsPoint = New Point3D(GPSLocation.X, GPSLocation.Y)
+            ' The fix is in metres, so a millimetre plan takes it scaled.
+            Dim gpsPoint = New Point3D(GPSLocation.X * ScaleAdjustment, GPSLocation.Y * ScaleAdjustment)
             ' Positions outside the plan are only rejected when an area exists. Without one, any
             ' fix is drawn.
             If gpsPoint.X > MaximumX And hasArea Then Return False
@@ -82,7 +83,11 @@ Partial Public Class aEDrawing
             Dim radius As Double = 3 * ScaleAdjustment
             circleHIA = New Circle(drawingPlane, drawingPlane.Origin, radius)
 
-            Dim drawCircle As New Action(Sub() esModel.Entities.Add(circleHIA, System.Drawing.Color.Blue))
+            ' While tracking, the view follows the position too.
+            Dim drawCircle As New Action(Sub()
+                                             esModel.Entities.Add(circleHIA, System.Drawing.Color.Blue)
+                                             CentreHereIAm(gpsPoint.X - OriginOffset.X, gpsPoint.Y - OriginOffset.Y)
+                                         End Sub)
             ' Invoke blocks until the circle is added on the UI thread, so the Invalidate below
             ' includes it.
             System.Windows.Application.Current.Dispatcher.Invoke(drawCircle)
@@ -171,6 +176,7 @@ Partial Public Class aEDrawing
         End Try
 
         treesWaitingForLoading = False
+        SaveAfterLoading()
         sw.Stop()
         EH.DebugLog($"Plot trees {sw.ElapsedMilliseconds}")
     End Sub
