@@ -286,11 +286,17 @@ Public Class MapVM
     Public Property PlotGPSCommand As New RelayCommand(AddressOf PickGPSPoint)
 
     ''' <summary>
-    ''' A point replaces the current tree's locations, or is added to an outline's.
+    ''' A point replaces the current tree's locations, or is added to an outline's. Replaced
+    ''' locations go to LocationsToDelete, so the save removes them from the survey file.
     ''' </summary>
     Private Function NewLocation() As TreeLocation
         Dim tree = CurrentSurvey.CurrentTree
-        If IsPointMode Then tree.Locations.Clear()
+        If IsPointMode Then
+            For Each old In tree.Locations
+                tree.LocationsToDelete.Add(old)
+            Next
+            tree.Locations.Clear()
+        End If
         Dim location As New TreeLocation(tree)
         tree.Locations.Add(location)
         Return location

@@ -70,6 +70,7 @@ Partial Public Class WebApiVM
 
                 For Each dbTree In dbarea.trees
                     Dim tree = DBC_Tree.SetAPIModel(dbTree)
+                    tree.Initialise()
                     ' The tree stays flagged as loading until its species, locations, surveys and
                     ' works are all attached; the flag is cleared only after the tree-survey loop.
                     tree.IsLoading = True

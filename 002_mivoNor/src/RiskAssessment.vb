@@ -88,8 +88,8 @@ Public Class RiskAssessment
         End Get
     End Property
     ''' <summary>
-    ''' Both "H1" and "H" count as headings: always complete, never written by SaveToNode, and an
-    ''' "H1" ends the range an HA answer is copied over.
+    ''' Both "H1" and "H" count as headings: always complete, never written by SaveToNode, and a
+    ''' heading ends the range an HA answer is copied over.
     ''' </summary>
     Public ReadOnly Property IsH1 As Boolean
         Get
@@ -313,7 +313,12 @@ Public Class RiskAssessment
         End Sub
 
         ''' <summary>
-        ''' When an HA answer changes, it is copied to every following item up to the next H1;
+        ''' Raised for every changed answer, so the tree or tree survey holding these answers is marked
+        ''' changed and saved.
+        ''' </summary>
+        Public Event AnswerChanged As EventHandler
+        ''' <summary>
+        ''' When an HA answer changes, it is copied to every following item up to the next heading;
         ''' earlier items are not touched. Each copy raises PropertyChanged and comes back into this
         ''' handler.
         ''' </summary>
@@ -329,15 +334,16 @@ Public Class RiskAssessment
                             reached = True
                             Continue For
                         End If
-                        If reached And item.HandS.QuestionType.QuestionType = "H1" Then
+                        If reached And item.IsH1 Then
                             reached = False
-                            Return
+                            Exit For
                         End If
                         If reached Then item.IsChecked = assessment.IsChecked
                     Next
 
                 End If
                 OnPropertyChanged("summary")
+                RaiseEvent AnswerChanged(Me, EventArgs.Empty)
             Catch ex As Exception
                 ' Exceptions are logged and not rethrown, so the property setter that raised the
                 ' event still completes.

@@ -30,7 +30,7 @@ Partial Public Class Tree
 	Private _IsFilteredOut As Boolean
 	Private _TreeNos As TreeNumber.Collection
 	Private _TreeNosForDiameter As TreeNumber.Collection
-	Private _TreeDataInput As RiskAssessment.Collection
+	Private WithEvents _TreeDataInput As RiskAssessment.Collection
 	Private _plots As List(Of TreePlot)
 	Private WithEvents _TreeSpecies As TreeSpecies.Collection
 	Private _Ownership As IQItem.ReferenceValue(Of Ownership)
@@ -114,6 +114,7 @@ Partial Public Class Tree
 		_Ownership = New IQItem.ReferenceValue(Of Ownership)(Me, aEStatic.ArbStaticData.Ownerships, "OwnershipID")
 		_TreeAttributes = New TreeAttribute.Collection(Me)
 		_Locations = New TreeLocation.Collection(Me)
+		_LocationsToDelete = New TreeLocation.Collection(Me)
 		_Entities = New EyeShotEntity.Collection()
 		ReferenceEntities = New Dictionary(Of Entity, LocationPoint)()
 		TextLeaders = New Dictionary(Of Double, Leader)()

@@ -533,6 +533,9 @@ Partial Public Class Tree
       _TreeDataInput = value
     End Set
   End Property
+  Private Sub _TreeDataInput_AnswerChanged(sender As Object, e As EventArgs) Handles _TreeDataInput.AnswerChanged
+    OnPropertyChanged("TreeDataInput")
+  End Sub
   Public ReadOnly Property TreeGroups As Tree.Collection
     Get
       Dim l As New Tree.Collection

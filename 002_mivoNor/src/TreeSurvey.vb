@@ -1931,7 +1931,7 @@ Partial Public Class TreeSurvey
 
 #Region "Survey definition"
 
-    Private _SurveyDataInput As RiskAssessment.Collection
+    Private WithEvents _SurveyDataInput As RiskAssessment.Collection
     Public Property SurveyDataInput As RiskAssessment.Collection
         Get
             ' Built once, from the survey type's definition, on the first read. If SurveyType is
@@ -1951,6 +1951,9 @@ Partial Public Class TreeSurvey
             _SurveyDataInput = value
         End Set
     End Property
+    Private Sub _SurveyDataInput_AnswerChanged(sender As Object, e As EventArgs) Handles _SurveyDataInput.AnswerChanged
+        OnPropertyChanged("SurveyDataInput")
+    End Sub
 
     Private _RiskFailure As New ReferenceValue(Of FailurePotential)(Me, ArbStaticData.FailurePotentials, "FailurePotentialID")
     Public Property RiskFailure() As FailurePotential

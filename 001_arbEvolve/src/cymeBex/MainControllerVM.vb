@@ -377,6 +377,9 @@ Partial Public Class MainControllerVM
             Select Case e.PropertyName
                 Case "HandS"
                     SetView()
+                Case "IsReadOnly"
+                    ' Skipping the risk assessment opens the survey read-only, on its tree list.
+                    If CurrentSurvey.IsReadOnly Then SetView()
                 Case "CurrentTree"
                     SetCurrentTree()
                 Case "SurveyType"
