@@ -190,6 +190,8 @@ Partial Public Class MainControllerVM
 			' Raised before GPS initialisation so the map control binds to the new MapVM first.
 			OnPropertyChanged("Map")
 			_Map.InitialiseGPS()
+			' Turning GPS on, or changing its port, in Setup starts it on this map whenever it is done.
+			AddHandler Settings.PropertyChanged, Sub(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs) If e.PropertyName = "GPSComPort" OrElse e.PropertyName = "UseGPSToPlot" Then _Map.InitialiseGPS()
 		End If
 	End Sub
 
@@ -367,7 +369,6 @@ Partial Public Class MainControllerVM
 				AddedHandler = True
 				AddHandler Me.Settings.PropertyChanged, Sub(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
 															If e.PropertyName = "UseGPSToPlot" Then OnPropertyChanged("ShowGPSToTrackButton")
-															If e.PropertyName = "GPSComPort" OrElse e.PropertyName = "UseGPSToPlot" Then If _Map IsNot Nothing Then _Map.InitialiseGPS()
 															If e.PropertyName = "MapOnRight" Then
 																OnPropertyChanged("LeftUI")
 																OnPropertyChanged("CentreUI")

@@ -316,8 +316,8 @@ Public Class MapVM
 
     Private _SaveToFileName As String
     ''' <summary>
-    ''' Setting this makes the drawing save itself to the file once its plan has loaded, then set
-    ''' SavedToFileName.
+    ''' Setting this makes the drawing save itself to the file once its plan, if it has one, has
+    ''' loaded, then set SavedToFileName.
     ''' </summary>
     Public Property SaveToFileName As String
         Get

@@ -440,8 +440,8 @@ Partial Public Class aEDrawing
 
                 Case "SaveToFileName"
                     ' The save waits for the plan to load and its trees to be plotted;
-                    ' SaveAfterLoading runs it then.
-                    If Not isViewportLoaded OrElse (isDrawingLoaded AndAlso treesWaitingForLoading) Then saveWaitingForLoading = True : Exit Select
+                    ' SaveAfterLoading runs it then. With no plan to load it runs at once.
+                    If (Not isViewportLoaded AndAlso MapFileName <> "") OrElse (isDrawingLoaded AndAlso treesWaitingForLoading) Then saveWaitingForLoading = True : Exit Select
 
                     ' Properties are read by name through reflection. A missing property throws,
                     ' and the Catch below logs it.
