@@ -479,12 +479,14 @@ Public Class ImportVM
 
         For Each dr As DataRow In dt.Rows
             If Not IsEmpty(dr) Then
-                Dim newTree As New Tree
+                Dim newTree As Tree
                 ' A survey holding a single empty tree has that tree reused rather than left
                 ' behind.
                 If MainControllerVM.ViewModel.CurrentSurvey.Trees.Count = 1 AndAlso MainControllerVM.ViewModel.CurrentSurvey.Trees(0).IsEmpty Then
                     ' Initial import where tree was empty
                     newTree = MainControllerVM.ViewModel.CurrentSurvey.Trees(0)
+                Else
+                    newTree = MainControllerVM.ViewModel.CurrentSurvey.GetNewTree(False)
                 End If
 
                 ' Tree ID such as "G12" sets a group and tree number 12. "H" is checked last, so

@@ -471,8 +471,10 @@ Partial Public Class MainControllerVM
         End Get
     End Property
     Private Sub LoadReports(folder As String, reports As Report.Collection)
-        Dim watcher As New FileSystemWatcher With {.Path = folder, .NotifyFilter = IO.NotifyFilters.FileName, .EnableRaisingEvents = True}
-        AddHandler watcher.Created, New FileSystemEventHandler(AddressOf ReportTemplate_Created)
+        If Not reportWatchers.ContainsKey(folder) Then
+            reportWatchers(folder) = New FileSystemWatcher With {.Path = folder, .NotifyFilter = IO.NotifyFilters.FileName, .EnableRaisingEvents = True}
+            AddHandler reportWatchers(folder).Created, New FileSystemEventHandler(AddressOf ReportTemplate_Created)
+        End If
         For Each File In Directory.GetFiles(folder)
             ' Names starting with "~" are Office lock or temporary files, not templates.
             If Path.GetFileName(File).StartsWith("~") Then Continue For

@@ -24,6 +24,8 @@ Partial Public Class MainControllerVM
     Private Sub ReportTemplate_Created(sender As Object, e As FileSystemEventArgs)
         Try
             If Not File.Exists(e.FullPath) Then Exit Sub
+            ' Names starting with "~" are Office lock or temporary files, not templates.
+            If Path.GetFileName(e.FullPath).StartsWith("~") Then Exit Sub
             Dim filename As String = e.FullPath
             Select Case Path.GetExtension(filename).ToLower
                 Case ".doc", ".docx", ".dot", ".dotx", ".xls", ".xlsx", ".xlt", ".xltx", ".xlsm", ".xltm"

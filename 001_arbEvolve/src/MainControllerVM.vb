@@ -235,6 +235,8 @@ Partial Public Class MainControllerVM
     ''' set. Handlers that change bound collections or UI must go through the dispatcher.
     ''' </summary>
     Friend WithEvents fw As FileSystemWatcher
+    ''' <summary>One watcher per report template folder, made by the first LoadReports of the folder.</summary>
+    Private reportWatchers As New Dictionary(Of String, FileSystemWatcher)
     Private ibwLoadSurveys As TimedBackgroundWorker
     Private tbwRefreshSurveys As TimedBackgroundWorker
     Private refreshSurveys As Survey.Collection

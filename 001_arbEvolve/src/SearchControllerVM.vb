@@ -319,6 +319,8 @@ Public Class SearchControllerVM
                     Next
                 End With
                 _searches = d.Searches
+                ' Reports come before IsSqlConnected, which shows the reports tab whose charts read them.
+                MainControllerVM.ViewModel.Reports = d.Reports
                 LogProgress("LoadSearches.IsSqlConnected")
 
                 MainControllerVM.ViewModel.IsSqlConnected = True
@@ -327,7 +329,6 @@ Public Class SearchControllerVM
                 OnPropertyChanged("Searches")
                 OnPropertyChanged("IsSqlConnected")
 
-                MainControllerVM.ViewModel.Reports = d.Reports
                 aEStatic.ArbStaticData.SearchFields = d.SearchFields
                 MainControllerVM.ViewModel.WebSurveys = d.Sites
 
