@@ -71,7 +71,7 @@ Partial Public Class WebApiVM
         siteModel.trees.Add(treeModel)
 
         For Each treeSpecies In tree.Species
-          If treeSpecies.TreeSpeciesGUID = Guid.Empty Then treeSpecies.TreeSpeciesGUID = Guid.NewGuid()
+          If treeSpecies.TreeSpeciesGUID.GetValueOrDefault = Guid.Empty Then treeSpecies.TreeSpeciesGUID = Guid.NewGuid()
           treeSpecies.SpeciesID = treeSpecies.Species.ID
           If EH.IsAccordPC Then
             If treeSpecies.SpeciesID = 0 Then Stop
@@ -81,11 +81,11 @@ Partial Public Class WebApiVM
           treeModel.treeSpecies.Add(treeSpecies.GetAPIModel)
         Next
         For Each treeLocation In tree.Locations
-          If treeLocation.TreeLocationGUID = Guid.Empty Then treeLocation.TreeLocationGUID = Guid.NewGuid()
+          If treeLocation.TreeLocationGUID.GetValueOrDefault = Guid.Empty Then treeLocation.TreeLocationGUID = Guid.NewGuid()
           treeModel.treeLocations.Add(treeLocation.GetAPIModel)
         Next
         For Each treeAttribute In tree.TreeAttributes
-          If treeAttribute.TreeAttributeGUID = Guid.Empty Then treeAttribute.TreeAttributeGUID = Guid.NewGuid()
+          If treeAttribute.TreeAttributeGUID.GetValueOrDefault = Guid.Empty Then treeAttribute.TreeAttributeGUID = Guid.NewGuid()
           treeModel.treeAttributes.Add(treeAttribute.GetAPIModel)
         Next
         For Each treeSurvey In tree.TreeSurveys
@@ -99,31 +99,31 @@ Partial Public Class WebApiVM
           For Each trunk In treeSurvey.Trunks
             ' Zero diameters are not sent.
             If trunk.Diameter = 0 Then Continue For
-            If trunk.TreeTrunkGUID = Guid.Empty Then trunk.TreeTrunkGUID = Guid.NewGuid
+            If trunk.TreeTrunkGUID.GetValueOrDefault = Guid.Empty Then trunk.TreeTrunkGUID = Guid.NewGuid
             treeSurveyModel.trunks.Add(trunk.GetAPIModel)
           Next
           For Each height In treeSurvey.Heights
             ' Zero heights are not sent.
             If height.Height = 0 Then Continue For
-            If height.TreeHeightGUID = Guid.Empty Then height.TreeHeightGUID = Guid.NewGuid
+            If height.TreeHeightGUID.GetValueOrDefault = Guid.Empty Then height.TreeHeightGUID = Guid.NewGuid
             treeSurveyModel.heights.Add(height.GetAPIModel)
           Next
           For Each comment In treeSurvey.Comments
-            If comment.TreeCommentGUID = Guid.Empty Then comment.TreeCommentGUID = Guid.NewGuid
+            If comment.TreeCommentGUID.GetValueOrDefault = Guid.Empty Then comment.TreeCommentGUID = Guid.NewGuid
             treeSurveyModel.comments.Add(comment.GetAPIModel)
           Next
           For Each rComment In treeSurvey.RiskComments
-            If rComment.TreeCommentGUID = Guid.Empty Then rComment.TreeCommentGUID = Guid.NewGuid
+            If rComment.TreeCommentGUID.GetValueOrDefault = Guid.Empty Then rComment.TreeCommentGUID = Guid.NewGuid
             Dim riskComment = ConvertToRiskComment(rComment)
             treeSurveyModel.riskComments.Add(riskComment)
           Next
           For Each ipComment In treeSurvey.InspectionComments
-            If ipComment.TreeCommentGUID = Guid.Empty Then ipComment.TreeCommentGUID = Guid.NewGuid
+            If ipComment.TreeCommentGUID.GetValueOrDefault = Guid.Empty Then ipComment.TreeCommentGUID = Guid.NewGuid
             Dim inspectionComment = ConvertToInspectionComment(ipComment)
             treeSurveyModel.inspectionComments.Add(inspectionComment)
           Next
           For Each photo In treeSurvey.Photos
-            If photo.TreePhotoGUID = Guid.Empty Then photo.TreePhotoGUID = Guid.NewGuid
+            If photo.TreePhotoGUID.GetValueOrDefault = Guid.Empty Then photo.TreePhotoGUID = Guid.NewGuid
             treeSurveyModel.photos.Add(photo.GetAPIModel)
           Next
           For Each pestAndDisease In treeSurvey.PestAndDiseases
@@ -132,8 +132,8 @@ Partial Public Class WebApiVM
           Next
         Next
         For Each treeWork In tree.TreeWorks
-          If treeWork.TreeWorkGUID = Guid.Empty Then treeWork.TreeWorkGUID = Guid.NewGuid
-          Dim x = treeWork.TreeSurveyGUID = Guid.Empty
+          If treeWork.TreeWorkGUID.GetValueOrDefault = Guid.Empty Then treeWork.TreeWorkGUID = Guid.NewGuid
+          Dim x = treeWork.TreeSurveyGUID.GetValueOrDefault = Guid.Empty
           If treeWork.SurveyGUID <> Guid.Empty AndAlso x Then
             For Each ts In tree.TreeSurveys
               If ts.SurveyGUID = treeWork.SurveyGUID Then
@@ -142,10 +142,10 @@ Partial Public Class WebApiVM
               End If
             Next
           End If
-          If treeWork.TreeSurveyGUID = Guid.Empty Then treeWork.TreeSurveyGUID = tree.CurrentTreeSurvey.TreeSurveyGUID
+          If treeWork.TreeSurveyGUID.GetValueOrDefault = Guid.Empty Then treeWork.TreeSurveyGUID = tree.CurrentTreeSurvey.TreeSurveyGUID
           Dim workModel = treeWork.GetAPIModel
           For Each workComment In treeWork.Comments
-            If workComment.TreeCommentGUID = Guid.Empty Then workComment.TreeCommentGUID = Guid.NewGuid
+            If workComment.TreeCommentGUID.GetValueOrDefault = Guid.Empty Then workComment.TreeCommentGUID = Guid.NewGuid
             Dim wkCommentModel = ConvertToWorkComment(workComment)
             workModel.comments.Add(wkCommentModel)
           Next

@@ -191,12 +191,15 @@ Module WebApi
         Next
     End Sub
 
-    ''' <summary>Copies the posted values; lists are merged, each child row taking the parent's id as its parent key (e.g. treeID).</summary>
+    ''' <summary>Copies the posted values; lists are merged, each child row taking the parent's id as its parent key (e.g. treeID).
+    ''' A tree's species and a tree survey's (or work's) heights, trunks and comments are kept as sent, in place of those held
+    ''' (the reference data, with no GUID of its own, keeps merging its comments).</summary>
     Private Sub MergeRow(s As JObject, p As JObject)
         Dim own = p.Properties.FirstOrDefault(Function(x) x.Name.EndsWith("GUID"))?.Name
         For Each x In p.Properties.ToList
             If x.Name = "user" OrElse x.Name = "respone" Then Continue For
             If TypeOf x.Value Is JArray Then
+                If own IsNot Nothing AndAlso {"treeSpecies", "heights", "trunks", "comments"}.Contains(x.Name) Then s(x.Name) = New JArray
                 MergeList(Arr(s, x.Name), x.Value, x.Name, If(own Is Nothing, Nothing, own.Substring(0, own.Length - 4) & "ID"), p("id"))
             ElseIf Not TypeOf s(x.Name) Is JArray Then
                 s(x.Name) = x.Value.DeepClone

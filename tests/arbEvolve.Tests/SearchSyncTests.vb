@@ -75,4 +75,27 @@ Partial Public Class ServicesTests
         Dim area = Assert.Single(stored.areas)
         Assert.All(stored.trees, Sub(t) Assert.Equal(area.id, t.areaID))
     End Sub
+
+    <Fact>
+    Public Sub TreeSurveySynchronisedTwiceKeepsEachRowOnce()
+        Dim site = OakPark()
+        Dim tree = site.trees(0), treeSurveyGUID = Guid.NewGuid
+        For Each pass In {1, 2}
+            ' The survey file keeps no GUIDs of these rows, so PostSurvey sends them under new ones each time.
+            tree.treeSpecies(0).treeSpeciesGUID = Guid.NewGuid
+            Dim treeSurvey As New webApi.TreeSurvey With {.treeSurveyGUID = treeSurveyGUID}
+            treeSurvey.heights.Add(New webApi.TreeHeight With {.height = 12, .treeHeightGUID = Guid.NewGuid})
+            treeSurvey.trunks.Add(New webApi.TreeTrunk With {.diameter = 40, .treeTrunkGUID = Guid.NewGuid})
+            treeSurvey.comments.Add(New webApi.TreeComment With {.comment = "Deadwood", .treeCommentGUID = Guid.NewGuid})
+            tree.treeSurveys.Clear()
+            tree.treeSurveys.Add(treeSurvey)
+            site.id = Post("api/inspection", site, "TWICE").id
+        Next
+        Dim stored = Post("api/site", New webApi.DataGet With {.id = site.id}, "TWICE").site.trees.Single(Function(t) t.treeNo = 1)
+        Assert.Equal(3, Assert.Single(stored.treeSpecies).speciesID)
+        Dim held = Assert.Single(stored.treeSurveys)
+        Assert.Equal(12.0, Assert.Single(held.heights).height)
+        Assert.Equal(40, Assert.Single(held.trunks).diameter)
+        Assert.Equal("Deadwood", Assert.Single(held.comments).comment)
+    End Sub
 End Class

@@ -162,7 +162,10 @@ Partial Public Class WebApiVM
             ' For work comments the shared TreeSurveyID field carries the work ID;
             ' ConvertToComment maps it back the same way.
             apiComment.treeWorkID = .treeSurveyID
+            apiComment.treeNo = .treeNo
+            apiComment.commentID = .commentID
             apiComment.comment = .comment
+            apiComment.commentTypeID = .commentTypeID
         End With
         Return apiComment
     End Function
@@ -200,7 +203,10 @@ Partial Public Class WebApiVM
             DirectCast(comment, DBC_TreeComment).ID = .ID
             DirectCast(comment, DBC_TreeComment).TreeCommentGUID = .TreeWorkCommentGUID
             DirectCast(comment, DBC_TreeComment).TreeSurveyID = .TreeWorkID
+            DirectCast(comment, DBC_TreeComment).TreeNo = .TreeNo
+            DirectCast(comment, DBC_TreeComment).CommentID = .CommentID
             DirectCast(comment, DBC_TreeComment).Comment = .Comment
+            DirectCast(comment, DBC_TreeComment).CommentTypeID = .CommentTypeID
         End With
         Return comment
     End Function

@@ -561,6 +561,9 @@ Inherits TreeSurveyItem
         itm.WorkOptionID = api.workOptionID
         itm.WorkSubOption1ID = api.workSubOption1ID
         itm.WorkSubOption2ID = api.workSubOption2ID
+        ' The Work and WorkOption setters build the option and sub-option lookups from these IDs.
+        itm.Work = itm.Work
+        itm.WorkOption = itm.WorkOption
         itm.WorkDistance = api.workDistance
         itm.EstimatedTimeHours = api.estimatedTimeHours
         itm.EstimatedCost = api.estimatedCost
