@@ -94,8 +94,20 @@ Public Class TreeBespokeInput
                 ui.SetBinding(CheckedListBoxUI.ItemsSourceProperty, ItemsPath)
                 Return ui
             Case Inputs.TPOApplications, Inputs.Works
-                Dim ui As New TreeItemListUI With {.WrapDisplay = WrapDisplay}
+                ' An item is edited, and the collection's NewItem entered, through the item's own
+                ' form; Add starts the next one.
+                Dim form As Type = If(Input = Inputs.Works, GetType(TreeWorkUI), GetType(TPOApplicationUI))
+                Dim ui As New TreeItemListUI With {.WrapDisplay = WrapDisplay, .CanEdit = True, .Edit = New DataTemplate With {.VisualTree = New FrameworkElementFactory(form)}}
                 ui.SetBinding(TreeItemListUI.ItemsSourceProperty, ItemsPath)
+                Dim entry As New DockPanel
+                Dim add As New Button With {.Content = "Add"}
+                add.SetBinding(Button.CommandProperty, ItemsPath & ".AddItemCommand")
+                DockPanel.SetDock(add, Dock.Right)
+                entry.Children.Add(add)
+                Dim newItem As New ContentPresenter With {.ContentTemplate = ui.Edit}
+                newItem.SetBinding(ContentPresenter.ContentProperty, ItemsPath & ".NewItem")
+                entry.Children.Add(newItem)
+                ui.Footer = entry
                 Return ui
             Case Inputs.Category
                 Return BindCombo(New ComboBox, "CurrentTreeSurvey.Category", "CurrentTreeSurvey.Categories")
