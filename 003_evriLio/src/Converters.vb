@@ -31,6 +31,20 @@ Public Class BoolToVisibilityConverter
 End Class
 
 ''' <summary>
+''' A tree survey's risk comments of the comment type whose key is the parameter, which a binding
+''' path can't pass to RiskCommentsByType.
+''' </summary>
+Public Class RiskCommentsByTypeConverter
+    Implements IValueConverter
+    Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
+        Return If(value Is Nothing, Nothing, CType(value, mivoNor.TreeSurvey).RiskCommentsByType(parameter))
+    End Function
+    Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
+        Return Binding.DoNothing
+    End Function
+End Class
+
+''' <summary>
 ''' Named only as the type of WidthToAdjConverter's instance; nothing converts through it.
 ''' </summary>
 Public Class DateToStringConverter

@@ -127,10 +127,11 @@ Public Class TestTreeInput
         })
         ' Adds one comment input per tree-area comment type, so the count follows static data. No
         ' types means no inputs. All of them share FieldKeys.RiskComments and differ only by
-        ' path: a type with key K binds to CurrentTreeSurvey.RiskCommentsByType[K].Summary.
+        ' type: a type with key K shows and adds the tree's CurrentTreeSurvey.RiskCommentsByType(K).
         For Each ct In ArbStaticData.CommentTypes.ByArea(Comment.CommentAreas.General)
             inputs.Add(New TreeBespokeInput($"CurrentTreeSurvey.RiskCommentsByType[{ct.Key}].Summary", FieldKeys.RiskComments) With {
                 .Input = TreeBespokeInput.Inputs.Comments,
+                .CommentTypeKey = ct.Key,
                 .ShowTreesOnly = True,
                 .Label = ct.Description,
                 .IsFullWidth = True

@@ -36,6 +36,10 @@ Public Class TreeBespokeInput
         TreePlanted
     End Enum
     Public Property Input As Inputs
+    ''' <summary>
+    ''' For a typed risk comments input, the key of its comment type.
+    ''' </summary>
+    Public Property CommentTypeKey As String
     Public Sub New(dataProperty As String, requiredName As FieldKeys)
         MyBase.New(dataProperty, requiredName)
     End Sub
@@ -83,7 +87,11 @@ Public Class TreeBespokeInput
                 Return ui
             Case Inputs.Comments
                 Dim ui As New TreeCommentsUI
-                ui.SetBinding(TreeCommentsUI.CommentsProperty, ItemsPath)
+                If CommentTypeKey Is Nothing Then
+                    ui.SetBinding(TreeCommentsUI.CommentsProperty, ItemsPath)
+                Else
+                    ui.SetBinding(TreeCommentsUI.CommentsProperty, New Binding("CurrentTreeSurvey") With {.Converter = New RiskCommentsByTypeConverter, .ConverterParameter = CommentTypeKey})
+                End If
                 Return ui
             Case Inputs.DataInput
                 Dim ui As New QuestionsUI
