@@ -116,7 +116,7 @@ Public Class SearchControllerVM
         End Set
     End Property
 
-    Private _survey As Survey = New Survey(True) With {.SurveyTypeID = 0}
+    Private WithEvents _survey As Survey = New Survey(True) With {.SurveyTypeID = 0}
     ReadOnly Property CurrentSurvey() As Survey
         Get
             Return _survey
@@ -213,6 +213,24 @@ Public Class SearchControllerVM
             Return _TreeUI
         End Get
     End Property
+
+    ''' <summary>
+    ''' The search view's own tree inputs, which TreeUI lists from its DataContext, each pointed at
+    ''' the picked tree whenever it is read.
+    ''' </summary>
+    Private _TreeInputs As List(Of TreeInput)
+    ReadOnly Property TreeInputs() As List(Of TreeInput)
+        Get
+            If _TreeInputs Is Nothing Then _TreeInputs = TestTreeInput.GetTreeInputs(BaseDialogVM.OwnerWindow)
+            For Each ip In _TreeInputs
+                ip.Tree = CurrentSurvey.CurrentTree
+            Next
+            Return _TreeInputs
+        End Get
+    End Property
+    Private Sub _survey_PropertyChanged(sender As Object, e As ComponentModel.PropertyChangedEventArgs) Handles _survey.PropertyChanged
+        If e.PropertyName = "CurrentTree" Then OnPropertyChanged("TreeInputs")
+    End Sub
 
     Property Map() As MapVM
 
