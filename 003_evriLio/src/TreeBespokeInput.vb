@@ -36,6 +36,10 @@ Public Class TreeBespokeInput
         TreePlanted
     End Enum
     Public Property Input As Inputs
+    ''' <summary>
+    ''' For a typed risk comments input, the key of its comment type.
+    ''' </summary>
+    Public Property CommentTypeKey As String
     Public Sub New(dataProperty As String, requiredName As FieldKeys)
         MyBase.New(dataProperty, requiredName)
     End Sub
@@ -83,7 +87,11 @@ Public Class TreeBespokeInput
                 Return ui
             Case Inputs.Comments
                 Dim ui As New TreeCommentsUI
-                ui.SetBinding(TreeCommentsUI.CommentsProperty, ItemsPath)
+                If CommentTypeKey Is Nothing Then
+                    ui.SetBinding(TreeCommentsUI.CommentsProperty, ItemsPath)
+                Else
+                    ui.SetBinding(TreeCommentsUI.CommentsProperty, New Binding("CurrentTreeSurvey") With {.Converter = New RiskCommentsByTypeConverter, .ConverterParameter = CommentTypeKey})
+                End If
                 Return ui
             Case Inputs.DataInput
                 Dim ui As New QuestionsUI
@@ -94,8 +102,20 @@ Public Class TreeBespokeInput
                 ui.SetBinding(CheckedListBoxUI.ItemsSourceProperty, ItemsPath)
                 Return ui
             Case Inputs.TPOApplications, Inputs.Works
-                Dim ui As New TreeItemListUI With {.WrapDisplay = WrapDisplay}
+                ' An item is edited, and the collection's NewItem entered, through the item's own
+                ' form; Add starts the next one.
+                Dim form As Type = If(Input = Inputs.Works, GetType(TreeWorkUI), GetType(TPOApplicationUI))
+                Dim ui As New TreeItemListUI With {.WrapDisplay = WrapDisplay, .CanEdit = True, .Edit = New DataTemplate With {.VisualTree = New FrameworkElementFactory(form)}}
                 ui.SetBinding(TreeItemListUI.ItemsSourceProperty, ItemsPath)
+                Dim entry As New DockPanel
+                Dim add As New Button With {.Content = "Add"}
+                add.SetBinding(Button.CommandProperty, ItemsPath & ".AddItemCommand")
+                DockPanel.SetDock(add, Dock.Right)
+                entry.Children.Add(add)
+                Dim newItem As New ContentPresenter With {.ContentTemplate = ui.Edit}
+                newItem.SetBinding(ContentPresenter.ContentProperty, ItemsPath & ".NewItem")
+                entry.Children.Add(newItem)
+                ui.Footer = entry
                 Return ui
             Case Inputs.Category
                 Return BindCombo(New ComboBox, "CurrentTreeSurvey.Category", "CurrentTreeSurvey.Categories")
