@@ -440,8 +440,10 @@ Partial Public Class aEDrawing
 
                 Case "SaveToFileName"
                     ' The save waits for the plan to load and its trees to be plotted;
-                    ' SaveAfterLoading runs it then. With no plan to load it runs at once.
+                    ' SaveAfterLoading runs it then. With no plan to load, the survey's trees are
+                    ' drawn on the empty model and exported at once.
                     If (Not isViewportLoaded AndAlso MapFileName <> "") OrElse (isDrawingLoaded AndAlso treesWaitingForLoading) Then saveWaitingForLoading = True : Exit Select
+                    If MapFileName = "" Then SetTrees("SaveToFileName") : PlotTrees(Trees)
 
                     ' Properties are read by name through reflection. A missing property throws,
                     ' and the Catch below logs it.

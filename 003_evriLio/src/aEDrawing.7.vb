@@ -131,8 +131,9 @@ Partial Public Class aEDrawing
         Dim sw As New Stopwatch
         sw.Start()
         If Not layersInitialised Then InitialiseLayers()
-        If Not isViewportLoaded Then Exit Sub 'Drawings placeTree function called
-        If Not isDrawingLoaded Then Exit Sub
+        ' Without a plan, trees are drawn only for an export (SaveToFileName).
+        If MapFileName <> "" AndAlso Not isViewportLoaded Then Exit Sub 'Drawings placeTree function called
+        If MapFileName <> "" AndAlso Not isDrawingLoaded Then Exit Sub
         'Functions called from within Plottree need to talk about Tree.PlotSize rather than tree.Groupadjust or tree.GroupAdjust as Plottree juggles the stem plot and sets groupadjust to tree radius in each entity
         Dim zoomFactor As Double
         zoomFactor = ScaleAdjustment
