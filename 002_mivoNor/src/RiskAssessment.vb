@@ -88,8 +88,8 @@ Public Class RiskAssessment
         End Get
     End Property
     ''' <summary>
-    ''' Both "H1" and "H" count as headings: always complete, never written by SaveToNode, and a
-    ''' heading ends the range an HA answer is copied over.
+    ''' Both "H1" and "H" count as headings: always complete, never written by SaveToNode. These, or
+    ''' the next HA heading, end the range an HA answer is copied over.
     ''' </summary>
     Public ReadOnly Property IsH1 As Boolean
         Get
@@ -156,9 +156,13 @@ Public Class RiskAssessment
     ''' </summary>
     Public Sub ValidateData()
         IsFinished = True
+        ' These notifications refresh the error display only; they are not a changed answer.
+        isValidating = True
         OnPropertyChanged("IsChecked")
         OnPropertyChanged("Value")
+        isValidating = False
     End Sub
+    Private isValidating As Boolean
     Public Property IsFinished As Boolean
 
     Public Property OwnerAssessment As RiskAssessment
@@ -325,6 +329,7 @@ Public Class RiskAssessment
         Private Sub AssessmentChanged(sender As Object, e As PropertyChangedEventArgs)
             Try
                 Dim assessment As RiskAssessment = sender
+                If assessment.isValidating Then Return
                 If assessment.HandS.QuestionType.QuestionType = "HA" Then 'Propagate changes to any subs
 
                     Dim reached As Boolean = False
@@ -334,7 +339,7 @@ Public Class RiskAssessment
                             reached = True
                             Continue For
                         End If
-                        If reached And item.IsH1 Then
+                        If reached And (item.IsH1 Or item.IsHA) Then
                             reached = False
                             Exit For
                         End If
