@@ -26,12 +26,21 @@ Partial Public Class Tree
         End Get
     End Property
 
-    Private _TPOApplications As TPOApplication.Collection
+    Private WithEvents _TPOApplications As TPOApplication.Collection
     Public ReadOnly Property TPOApplications As TPOApplication.Collection
         Get
             Return _TPOApplications
         End Get
     End Property
+    Private Sub _TPOApplications_CollectionChanged(sender As Object, e As NotifyCollectionChangedEventArgs) Handles _TPOApplications.CollectionChanged
+        ' An added application, and each later change to it, marks the tree changed so it is saved.
+        If e.NewItems IsNot Nothing Then
+            For Each item As TPOApplication In e.NewItems
+                AddHandler item.PropertyChanged, Sub(s, a) If a.PropertyName <> "IsEditMode" Then OnPropertyChanged("TPOApplications")
+            Next
+        End If
+        OnPropertyChanged("TPOApplications")
+    End Sub
 
     Public ReadOnly Property TPOReferences As String()
         Get
@@ -518,6 +527,12 @@ Partial Public Class Tree
     End Property
 
     Private Sub TreeAttributes_CollectionChanged(sender As Object, e As NotifyCollectionChangedEventArgs) Handles _TreeAttributes.CollectionChanged
+        ' An attribute changed in its row marks the tree changed as an added one does.
+        If e.NewItems IsNot Nothing Then
+            For Each item As TreeAttribute In e.NewItems
+                AddHandler item.PropertyChanged, Sub(s, a) If a.PropertyName = "AttributeID" Then OnPropertyChanged("TreeAttributesSummary")
+            Next
+        End If
         OnPropertyChanged("TreeAttributesSummary")
     End Sub
 
