@@ -468,7 +468,7 @@ Public Class ImportVM
 
         Dim dtDate = MainControllerVM.ViewModel.CurrentSurvey.SurveyDate
         ' With no survey date, the file's creation time is used.
-        If dtDate = Nothing Then
+        If dtDate Is Nothing Then
             ' Ask if survey date should be in the file date
             MainControllerVM.ViewModel.CurrentSurvey.SurveyDate = File.GetCreationTime(fileName)
         End If

@@ -91,7 +91,7 @@ Partial Public Class WebApiVM
         For Each treeSurvey In tree.TreeSurveys
           If treeSurvey.TreeSurveyGUID = Guid.Empty Then treeSurvey.TreeSurveyGUID = Guid.NewGuid()
           treeSurvey.TreeGUID = tree.TreeGUID
-          If treeSurvey.SurveyGUID = Guid.Empty Then treeSurvey.SurveyGUID = treeSurvey.Survey.SurveyGUID
+          If treeSurvey.SurveyGUID.GetValueOrDefault = Guid.Empty Then treeSurvey.SurveyGUID = treeSurvey.Survey.SurveyGUID
           Dim treeSurveyModel = treeSurvey.GetAPIModel
           treeSurveyModel.isSaved = False
           If treeSurveyModel.treeSurveyGUID = Guid.Empty Then treeSurveyModel.treeSurveyGUID = Guid.NewGuid

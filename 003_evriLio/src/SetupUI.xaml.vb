@@ -50,4 +50,11 @@ Public Class SetupUI
         e.Accepted = TypeOf e.Item Is FileSettingItem
     End Sub
 
+    ''' <summary>
+    ''' The Settings tab also lists the settings picked from a list.
+    ''' </summary>
+    Private Sub DropdownSettings_Filter(sender As Object, e As System.Windows.Data.FilterEventArgs)
+        e.Accepted = TypeOf e.Item Is DropdownSettingItem
+    End Sub
+
 End Class
