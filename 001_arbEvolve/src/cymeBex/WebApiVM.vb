@@ -138,7 +138,10 @@ Partial Public Class WebApiVM
             ' The GUID comes from the local comment, not from the API model.
             apiComment.treeSurveyInspectionCommentGUID = DirectCast(comment, DBC_TreeComment).TreeCommentGUID
             apiComment.treeSurveyID = .treeSurveyID
+            apiComment.treeNo = .treeNo
+            apiComment.commentID = .commentID
             apiComment.comment = .comment
+            apiComment.commentTypeID = .commentTypeID
         End With
         Return apiComment
     End Function
@@ -149,7 +152,10 @@ Partial Public Class WebApiVM
             apiComment.id = .id
             apiComment.treeSurveyRiskCommentGUID = DirectCast(comment, DBC_TreeComment).TreeCommentGUID
             apiComment.treeSurveyID = .treeSurveyID
+            apiComment.treeNo = .treeNo
+            apiComment.commentID = .commentID
             apiComment.comment = .comment
+            apiComment.commentTypeID = .commentTypeID
         End With
         Return apiComment
     End Function
@@ -178,7 +184,10 @@ Partial Public Class WebApiVM
             DirectCast(comment, DBC_TreeComment).ID = .ID
             DirectCast(comment, DBC_TreeComment).TreeCommentGUID = .TreeSurveyInspectionCommentGUID
             DirectCast(comment, DBC_TreeComment).TreeSurveyID = .TreeSurveyID
+            DirectCast(comment, DBC_TreeComment).TreeNo = .TreeNo
+            DirectCast(comment, DBC_TreeComment).CommentID = .CommentID
             DirectCast(comment, DBC_TreeComment).Comment = .Comment
+            DirectCast(comment, DBC_TreeComment).CommentTypeID = .CommentTypeID
         End With
 
         Return comment
@@ -190,7 +199,10 @@ Partial Public Class WebApiVM
             DirectCast(comment, DBC_TreeComment).ID = .ID
             DirectCast(comment, DBC_TreeComment).TreeCommentGUID = .TreeSurveyRiskCommentGUID
             DirectCast(comment, DBC_TreeComment).TreeSurveyID = .TreeSurveyID
+            DirectCast(comment, DBC_TreeComment).TreeNo = .TreeNo
+            DirectCast(comment, DBC_TreeComment).CommentID = .CommentID
             DirectCast(comment, DBC_TreeComment).Comment = .Comment
+            DirectCast(comment, DBC_TreeComment).CommentTypeID = .CommentTypeID
         End With
         Return comment
     End Function
