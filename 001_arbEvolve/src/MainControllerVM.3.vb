@@ -129,9 +129,17 @@ Partial Public Class MainControllerVM
 		_TreeInputs.Refilled()
 	End Sub
 
+	''' <summary>
+	''' A field's level changed (Setup's Fields tab): the open survey type's levels are read again
+	''' before its inputs are reset; with no survey open, opening one reads them.
+	''' </summary>
 	Private Sub TreeInputsReset(sender As Object, e As EventArgs)
-		TimedBackgroundWorker.RunTaskAsync("TreeInputsReset", Nothing, AddressOf TreeInputsReset,
-			2000)
+		TimedBackgroundWorker.RunTaskAsync("TreeInputsReset", Nothing,
+			Sub()
+				If CurrentSurvey Is Nothing Then Exit Sub
+				ArbStaticData.Fields.ReLoad(CurrentSurvey.SurveyType)
+				TreeInputsReset()
+			End Sub, 2000)
 	End Sub
 
 #End Region

@@ -618,7 +618,7 @@ Public Class Field
 				If Not found Then
 					' FieldDefinition is assigned first so FieldKeyID is already known when
 					' ShortName is set, and the ShortName setter then skips the key lookup.
-					Dim newF As New Field With {.FieldDefinition = k, .FieldKey = k.Key, .ShortName = k.Key, .FieldSort = k.ID}
+					Dim newF As New Field With {.FieldDefinition = k, .FieldKey = k.Key, .ShortName = k.Key, .FieldDescription = k.Description, .FieldSort = k.ID}
 					Me.Add(newF)
 					hasMadeChanges = True
 				End If

@@ -205,11 +205,13 @@ Public MustInherit Class IQItem
 
         ''' <summary>
         ''' A view of its own for one drop-down (the default view is shared): deleted static items
-        ''' are left out unless it is the one already chosen.
+        ''' are left out unless it is the one already chosen. A drop-down follows its view's current
+        ''' item, so the view starts on the chosen item, or on none when nothing is chosen.
         ''' </summary>
         Public Function GetView(existing As T) As ICollectionView
             Dim v As New ListCollectionView(Me)
             v.Filter = Function(o) o Is existing OrElse Not (TypeOf o Is IQStaticItem AndAlso CType(o, IQStaticItem).IsDeleted)
+            v.MoveCurrentTo(existing)
             Return v
         End Function
         Default Public Overloads ReadOnly Property Item(existing As T) As ICollectionView

@@ -141,9 +141,11 @@ Public Class RiskAssessment
     Private WithEvents VisibilityParent As RiskAssessment
 
     ''' <summary>
-    ''' Any change on the parent re-raises IsVisible so bound controls hide or show this question.
+    ''' Any change on the parent re-raises IsVisible so bound controls hide or show this question;
+    ''' the parent's validation changes no answer, so it raises none.
     ''' </summary>
     Private Sub VisibilityParent_PropertyChanged(sender As Object, e As PropertyChangedEventArgs) Handles VisibilityParent.PropertyChanged
+        If VisibilityParent.isValidating Then Return
         OnPropertyChanged("IsVisible")
     End Sub
 

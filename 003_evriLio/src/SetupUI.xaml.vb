@@ -57,4 +57,22 @@ Public Class SetupUI
         e.Accepted = TypeOf e.Item Is DropdownSettingItem
     End Sub
 
+    ''' <summary>
+    ''' The Fields tab has a column per survey type (SurveyCount, headed by its SurveyDescription);
+    ''' each cell picks the field's level for it (Field.Required(i)) from the field's RequiredFields.
+    ''' </summary>
+    Private Sub FieldsGrid_DataContextChanged(sender As Object, e As DependencyPropertyChangedEventArgs) Handles FieldsGrid.DataContextChanged
+        Dim fields As Field.Collection = TryCast(e.NewValue, Field.Collection)
+        If fields Is Nothing Then Exit Sub
+        While FieldsGrid.Columns.Count > 1
+            FieldsGrid.Columns.RemoveAt(1)
+        End While
+        For i As Integer = 0 To fields.SurveyCount - 1
+            Dim combo As New FrameworkElementFactory(GetType(ComboBox))
+            combo.SetBinding(ComboBox.ItemsSourceProperty, New System.Windows.Data.Binding("RequiredFields"))
+            combo.SetBinding(ComboBox.SelectedItemProperty, New System.Windows.Data.Binding("[" & i & "]"))
+            FieldsGrid.Columns.Add(New DataGridTemplateColumn With {.Header = fields.SurveyDescription(i), .CellTemplate = New DataTemplate With {.VisualTree = combo}})
+        Next
+    End Sub
+
 End Class

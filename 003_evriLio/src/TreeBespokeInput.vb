@@ -97,15 +97,16 @@ Public Class TreeBespokeInput
                 Dim ui As New QuestionsUI
                 ui.SetBinding(QuestionsUI.QuestionsProperty, ItemsPath)
                 Return ui
-            Case Inputs.Attributes, Inputs.PestAndDisease
-                Dim ui As New CheckedListBoxUI
-                ui.SetBinding(CheckedListBoxUI.ItemsSourceProperty, ItemsPath)
-                Return ui
-            Case Inputs.TPOApplications, Inputs.Works
+            Case Inputs.TPOApplications, Inputs.Works, Inputs.Attributes, Inputs.PestAndDisease
                 ' An item is edited, and the collection's NewItem entered, through the item's own
-                ' form; Add starts the next one.
-                Dim form As Type = If(Input = Inputs.Works, GetType(TreeWorkUI), GetType(TPOApplicationUI))
-                Dim ui As New TreeItemListUI With {.WrapDisplay = WrapDisplay, .CanEdit = True, .Edit = New DataTemplate With {.VisualTree = New FrameworkElementFactory(form)}}
+                ' form (an attribute or a pest: its DropdownValue picked from its DropdownValues);
+                ' Add starts the next one.
+                Dim form As New FrameworkElementFactory(If(Input = Inputs.Works, GetType(TreeWorkUI), If(Input = Inputs.TPOApplications, GetType(TPOApplicationUI), GetType(ComboBox))))
+                If form.Type Is GetType(ComboBox) Then
+                    form.SetBinding(ItemsControl.ItemsSourceProperty, New Binding("DropdownValues"))
+                    form.SetBinding(Selector.SelectedItemProperty, New Binding("DropdownValue"))
+                End If
+                Dim ui As New TreeItemListUI With {.WrapDisplay = WrapDisplay, .CanEdit = True, .Edit = New DataTemplate With {.VisualTree = form}}
                 ui.SetBinding(TreeItemListUI.ItemsSourceProperty, ItemsPath)
                 Dim entry As New DockPanel
                 Dim add As New Button With {.Content = "Add"}
