@@ -234,6 +234,7 @@ Public Class ImportVM
                         si.ImportComment({"Pruning history"}, Comment.CommentAreas.General)
                         si.ImportComment({"P+D", "P&D"}, Comment.CommentAreas.General)
                         si.ImportComment({"Survey Notes"}, Comment.CommentAreas.Inspection)
+                        si.ImportComment({"Risk Comments"}, Comment.CommentAreas.Risk)
 
                         si.ImportColumn({"Target"}, "Target")
                         si.ImportColumn(Of GroundCover)({"Ground Cover", "Soil Conditions"}, "CurrentTreeSurvey.GroundCover", ArbStaticData.GroundCovers)
@@ -749,14 +750,14 @@ Public Class ImportVM
                         target = "InspectionComments"
                         If s > "" Then
                             Me.tree.CurrentTreeSurvey.InspectionComments.Clear()
-                            Me.tree.CurrentTreeSurvey.InspectionComments.Add(New TreeComment(Me.tree.CurrentTreeSurvey) With {.Comment = s})
+                            Me.tree.CurrentTreeSurvey.InspectionComments.Add(New TreeComment(Me.tree.CurrentTreeSurvey) With {.Comment = s, .Area = Comment.CommentAreas.Inspection})
                         End If
                     Case Comment.CommentAreas.Risk
                         Dim s = TranslateValue("RiskComments", column)
                         target = "RiskComments"
                         If s > "" Then
                             Me.tree.CurrentTreeSurvey.RiskComments.Clear()
-                            Me.tree.CurrentTreeSurvey.RiskComments.Add(New TreeComment(Me.tree.CurrentTreeSurvey) With {.Comment = s})
+                            Me.tree.CurrentTreeSurvey.RiskComments.Add(New TreeComment(Me.tree.CurrentTreeSurvey) With {.Comment = s, .Area = Comment.CommentAreas.Risk, .CommentType = ArbStaticData.CommentTypes.ByArea(Comment.CommentAreas.Risk).First})
                         End If
                 End Select
             Catch ex As Exception

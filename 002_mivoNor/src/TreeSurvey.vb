@@ -2793,6 +2793,7 @@ Partial Public Class TreeSurvey
                     newComment.CommentID = i.CommentID
                     newComment.Comment = i.Comment
                     newComment.CommentTypeID = i.CommentTypeID
+                    newComment.Area = i.Area
                     .RiskComments.Add(newComment)
 
                 Next
@@ -2805,6 +2806,7 @@ Partial Public Class TreeSurvey
                     newComment.CommentID = i.CommentID
                     newComment.Comment = i.Comment
                     newComment.CommentTypeID = i.CommentTypeID
+                    newComment.Area = i.Area
                     .InspectionComments.Add(newComment)
 
                 Next

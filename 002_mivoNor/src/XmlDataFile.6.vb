@@ -37,6 +37,7 @@ Partial Public Class XmlDataFile
                              GetAttribute(c, "Desc") > "" Then
                 Dim ss As WorkSubOption = LoadWorkSubOption(c)
                 GetID(ss, c)
+                ss.SubOptionIndex = 2
                 so.SubOptions2.Add(ss)
               End If
             Next

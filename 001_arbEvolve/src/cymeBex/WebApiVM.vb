@@ -179,7 +179,7 @@ Partial Public Class WebApiVM
 #End Region
 #Region "Carry out matching after post of tree comment"
     Private Function ConvertToComment(apiComment As webApi.TreeSurveyInspectionComment, treeSurvey As TreeSurvey) As TreeComment
-        Dim comment As New TreeComment(treeSurvey)
+        Dim comment As New TreeComment(treeSurvey) With {.Area = mivoNor.Comment.CommentAreas.Inspection}
         With DBC_TreeSurveyInspectionComment.SetAPIModel(apiComment, treeSurvey)
             DirectCast(comment, DBC_TreeComment).ID = .ID
             DirectCast(comment, DBC_TreeComment).TreeCommentGUID = .TreeSurveyInspectionCommentGUID
@@ -194,7 +194,7 @@ Partial Public Class WebApiVM
     End Function
 
     Private Function ConvertToComment(apiComment As webApi.TreeSurveyRiskComment, treeSurvey As TreeSurvey) As TreeComment
-        Dim comment As New TreeComment(treeSurvey)
+        Dim comment As New TreeComment(treeSurvey) With {.Area = mivoNor.Comment.CommentAreas.Risk}
         With DBC_TreeSurveyRiskComment.SetAPIModel(apiComment, treeSurvey)
             DirectCast(comment, DBC_TreeComment).ID = .ID
             DirectCast(comment, DBC_TreeComment).TreeCommentGUID = .TreeSurveyRiskCommentGUID
@@ -210,7 +210,7 @@ Partial Public Class WebApiVM
 
     Private Function ConvertToComment(apiComment As webApi.TreeWorkComment, treeWork As TreeWork) As TreeComment
         ' Work comments are attached to the survey that owns the work.
-        Dim comment As New TreeComment(treeWork.TreeSurvey)
+        Dim comment As New TreeComment(treeWork.TreeSurvey) With {.Area = mivoNor.Comment.CommentAreas.Works}
         With DBC_TreeWorkComment.SetAPIModel(apiComment, treeWork)
             DirectCast(comment, DBC_TreeComment).ID = .ID
             DirectCast(comment, DBC_TreeComment).TreeCommentGUID = .TreeWorkCommentGUID
