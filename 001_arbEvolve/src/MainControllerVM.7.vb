@@ -206,6 +206,8 @@ Partial Public Class MainControllerVM
                             ' so all of it is written into this survey's file.
                             tm.xmlNode = Nothing
                             For Each ts As TreeSurvey In tm.TreeSurveys
+                                ' The merged survey's record becomes this survey's.
+                                If ts.Survey Is ss1.Item Then ts.Survey = CurrentSurvey
                                 ts.xmlNode = Nothing
                                 ClearXmlNodes(ts.Photos, ts.RiskComments, ts.InspectionComments, ts.PestAndDiseases)
                             Next
@@ -213,7 +215,7 @@ Partial Public Class MainControllerVM
                             For Each work As TreeWork In tm.TreeWorks
                                 ClearXmlNodes(work.Comments)
                             Next
-                            Call CurrentSurvey.Trees.Add(tm)
+                            CurrentSurvey.TreesAdd(tm)
                             CountAdded += 1
                         Else
                             ' Tree already in this survey

@@ -458,7 +458,7 @@ Partial Public Class XmlDataFile
 
     If Value Is Nothing Then
       SetAttribute(nd, Name, "")
-    ElseIf Value = Nothing Then
+    ElseIf Value.Value = Nothing Then
       SetAttribute(nd, Name, "")
     ElseIf Value <> Value.Value.Date Then
       SetAttribute(nd, Name, Value.Value.ToString("dd-MMM-yyyy HH:mm:ss"))

@@ -103,8 +103,8 @@ Public Class TreeBespokeInput
                 ' Add starts the next one.
                 Dim form As New FrameworkElementFactory(If(Input = Inputs.Works, GetType(TreeWorkUI), If(Input = Inputs.TPOApplications, GetType(TPOApplicationUI), GetType(ComboBox))))
                 If form.Type Is GetType(ComboBox) Then
-                    form.SetBinding(ItemsControl.ItemsSourceProperty, New Binding("DropdownValues"))
                     form.SetBinding(Selector.SelectedItemProperty, New Binding("DropdownValue"))
+                    form.SetBinding(ItemsControl.ItemsSourceProperty, New Binding("DropdownValues"))
                 End If
                 Dim ui As New TreeItemListUI With {.WrapDisplay = WrapDisplay, .CanEdit = True, .Edit = New DataTemplate With {.VisualTree = form}}
                 ui.SetBinding(TreeItemListUI.ItemsSourceProperty, ItemsPath)
