@@ -757,7 +757,7 @@ Public Class ImportVM
                         target = "RiskComments"
                         If s > "" Then
                             Me.tree.CurrentTreeSurvey.RiskComments.Clear()
-                            Me.tree.CurrentTreeSurvey.RiskComments.Add(New TreeComment(Me.tree.CurrentTreeSurvey) With {.Comment = s, .Area = Comment.CommentAreas.Risk, .CommentType = ArbStaticData.CommentTypes.ByArea(Comment.CommentAreas.Risk).First})
+                            Me.tree.CurrentTreeSurvey.RiskComments.Add(New TreeComment(Me.tree.CurrentTreeSurvey) With {.Comment = s, .Area = Comment.CommentAreas.Risk, .CommentType = ArbStaticData.CommentTypes.ByArea(Comment.CommentAreas.General).FirstOrDefault})
                         End If
                 End Select
             Catch ex As Exception

@@ -376,7 +376,7 @@ Partial Public Class XmlDataFile
 
         'GUID added V1.21 200304
         If item.Survey.SurveyGUID = Guid.Empty Then item.Survey.SurveyGUID = Guid.NewGuid
-        SetAttribute(node, "SurveyGUID", item.SurveyGUID)
+        SetAttribute(node, "SurveyGUID", item.Survey.SurveyGUID)
         SetAttribute(node, "IsSynchronised", item.IsSynchronised)
 
         If item.WorkOption IsNot Nothing Then SetAttribute(node, "Opt", item.WorkOption)
