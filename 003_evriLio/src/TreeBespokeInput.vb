@@ -104,7 +104,9 @@ Public Class TreeBespokeInput
                 Dim form As New FrameworkElementFactory(If(Input = Inputs.Works, GetType(TreeWorkUI), If(Input = Inputs.TPOApplications, GetType(TPOApplicationUI), GetType(ComboBox))))
                 If form.Type Is GetType(ComboBox) Then
                     form.SetBinding(Selector.SelectedItemProperty, New Binding("DropdownValue"))
-                    form.SetBinding(ItemsControl.ItemsSourceProperty, New Binding("DropdownValues"))
+                    ' The list is given directly (every item's DropdownValues), so a DataContext cleared
+                    ' for a moment on a tree change clears the selection only, not the chosen value.
+                    form.SetValue(ItemsControl.ItemsSourceProperty, If(Input = Inputs.Attributes, CObj(aEStatic.ArbStaticData.Attributes), aEStatic.ArbStaticData.PestAndDiseases))
                 End If
                 Dim ui As New TreeItemListUI With {.WrapDisplay = WrapDisplay, .CanEdit = True, .Edit = New DataTemplate With {.VisualTree = form}}
                 ui.SetBinding(TreeItemListUI.ItemsSourceProperty, ItemsPath)
