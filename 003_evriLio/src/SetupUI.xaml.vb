@@ -69,8 +69,8 @@ Public Class SetupUI
         End While
         For i As Integer = 0 To fields.SurveyCount - 1
             Dim combo As New FrameworkElementFactory(GetType(ComboBox))
-            combo.SetBinding(ComboBox.SelectedItemProperty, New System.Windows.Data.Binding("[" & i & "]"))
             combo.SetBinding(ComboBox.ItemsSourceProperty, New System.Windows.Data.Binding("RequiredFields"))
+            combo.SetBinding(ComboBox.SelectedItemProperty, New System.Windows.Data.Binding("[" & i & "]"))
             FieldsGrid.Columns.Add(New DataGridTemplateColumn With {.Header = fields.SurveyDescription(i), .CellTemplate = New DataTemplate With {.VisualTree = combo}})
         Next
     End Sub
