@@ -183,7 +183,7 @@ Public Class ACExcel
         ' On Word 12 or later the save name gets "x", for example "Letters.doc" becomes
         ' "Letters.docx". If Word's default save format is "Doc", trailing x's are trimmed off
         ' again.
-        If isWord2011 And saveAsFileName.ToLower.EndsWith("x") = False Then saveAsFileName &= "x"
+        If isWord2011 And saveAsFileName > "" And saveAsFileName.ToLower.EndsWith("x") = False Then saveAsFileName &= "x"
         If isWord2011 And wordApp.DefaultSaveFormat = "Doc" Then saveAsFileName = saveAsFileName.TrimEnd("x")
 
         Dim doc As Object = Nothing
@@ -408,9 +408,10 @@ Public Class ACExcel
                                     Dim thisColumn As String = "[" & column.ColumnName & "]"
                                     If thisColumn = wkst.Cells(iRow, iCol).value Then
                                         Dim from As Integer = 0
+                                        to1 = 0
                                         For Each row As DataRow In dt.Rows
 
-                                            If from > 0 And from < to1 Then
+                                            If from > 0 And from > to1 Then
                                                 to1 = from
                                                 wkst.Cells(iRow + from, iCol).Rows.Insert()
                                             End If
@@ -844,7 +845,7 @@ Public Class ACExcel
                 ElseIf TypeOf (dr(nCell - 1)) Is Byte() Then
                     lines(nrow - 2, nCell - 1) = ""
                 ElseIf TypeOf (dr(nCell - 1)) Is String Then
-                    Dim newRange As String = Nz(dr(nCell - 1), "").Replace(vbCrLf, vbLf).Replace("""", """""")
+                    Dim newRange As String = Nz(dr(nCell - 1), "").Replace(vbCrLf, vbLf)
                     If is2007 = False Then
                         If newRange.Length > 900 Then
                             newRange = newRange.Substring(0, 900) & "..."
