@@ -32,6 +32,7 @@ Public Class Application
                 End If
             Next
             ' Wrapping keeps the original exception and its stack as InnerException in the log.
+            RecentErrors.Add(New RecentError With {.Exception = e.Exception})
             Dim ex As New ApplicationException("Unhandled exception", e.Exception)
             EH.Log(ex)
             e.Handled = True
