@@ -1280,6 +1280,7 @@ Public Class BaseVM
                 If value < 0.000001 Then value = 0.000001
                 If value > 10 Then value = 10
                 My.Settings.CADCurveTolerance = value
+                My.Settings.Save()
                 OnPropertyChanged()
             End Set
         End Property
