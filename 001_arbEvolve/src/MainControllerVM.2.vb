@@ -287,14 +287,20 @@ Partial Public Class MainControllerVM
             _SearchSurveysFromLocation = value
             OnPropertyChanged("SearchSurveysFromLocation")
             ' The expected form is "X / Y", for example "12 / 34" giving X = 12 and Y = 34.
-            ' Parts after the second are ignored. CDbl uses the current culture and throws on
-            ' text that is not a number.
+            ' Parts after the second are ignored. Numbers are read in the current culture, and
+            ' text that is not a pair of numbers clears both coordinates.
             If Not String.IsNullOrWhiteSpace(SearchSurveysFromLocation) AndAlso SearchSurveysFromLocation.Contains("/") Then
                 Dim itms As String() = SearchSurveysFromLocation.Split("/"c)
+                Dim x As Double, y As Double
                 ' Each coordinate setter also triggers a refresh, so one edit can trigger it
                 ' three times.
-                SearchSurveysFromLocationX = CDbl(itms(0).Trim)
-                SearchSurveysFromLocationY = CDbl(itms(1).Trim)
+                If Double.TryParse(itms(0).Trim, x) AndAlso Double.TryParse(itms(1).Trim, y) Then
+                    SearchSurveysFromLocationX = x
+                    SearchSurveysFromLocationY = y
+                Else
+                    SearchSurveysFromLocationX = Nothing
+                    SearchSurveysFromLocationY = Nothing
+                End If
             Else
                 SearchSurveysFromLocationX = Nothing
                 SearchSurveysFromLocationY = Nothing
@@ -339,8 +345,14 @@ Partial Public Class MainControllerVM
             OnPropertyChanged("SearchSurveysToLocation")
             If Not String.IsNullOrEmpty(SearchSurveysToLocation) AndAlso SearchSurveysToLocation.Contains("/") Then
                 Dim itms As String() = SearchSurveysToLocation.Split("/"c)
-                SearchSurveysToLocationX = CDbl(itms(0).Trim)
-                SearchSurveysToLocationY = CDbl(itms(1).Trim)
+                Dim x As Double, y As Double
+                If Double.TryParse(itms(0).Trim, x) AndAlso Double.TryParse(itms(1).Trim, y) Then
+                    SearchSurveysToLocationX = x
+                    SearchSurveysToLocationY = y
+                Else
+                    SearchSurveysToLocationX = Nothing
+                    SearchSurveysToLocationY = Nothing
+                End If
             Else
                 SearchSurveysToLocationX = Nothing
                 SearchSurveysToLocationY = Nothing
