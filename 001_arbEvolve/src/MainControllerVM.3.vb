@@ -80,9 +80,9 @@ Partial Public Class MainControllerVM
 				' zero.
 				For Each fld As Field In ArbStaticData.Fields
 					For Each fk As FieldKeys In Item.RequiredNames
-						If fk = fld.FieldKeyID Then
-							' CurrentSurvey must be set here whenever an input names a known
-							' field.
+						If fk = fld.FieldKeyID AndAlso CurrentSurvey IsNot Nothing Then
+							' Labels and sort orders come from the open survey's type, so they
+							' are skipped while no survey is open.
 							Dim SurveyTypeFld As SurveyTypeField = fld.SurveyTypeField(CurrentSurvey.SurveyType)
 							If String.IsNullOrEmpty(SurveyTypeFld.Label) Then
 								Item.UserLabel = ""
