@@ -308,7 +308,7 @@ Partial Public Class MainControllerVM
                 File.Copy(PrevFolder & f, CurrentFolder & f)
             Next
             EH.MsgBox("The application could not update. Please try later.", MessageBoxImage.Information)
-            Process.Start(PrevFolder & "arbEvolve.exe")
+            Process.Start(CurrentFolder & "arbEvolve.exe")
             End
         End Try
     End Sub
