@@ -355,7 +355,12 @@ Public Class MainWindow
                                                   End Sub)
                     Else
                         Me.Dispatcher.BeginInvoke(Sub()
-                                                      Me.Title = "arbEvolve - Arboricultural Survey: " & ViewModel.CurrentSurvey.JobNo & " " & ViewModel.CurrentSurvey.SurveyorInitials
+                                                      Dim cs = ViewModel.CurrentSurvey
+                                                      If cs Is Nothing Then
+                                                          Me.Title = "arbEvolve - Arboricultural Survey"
+                                                      Else
+                                                          Me.Title = "arbEvolve - Arboricultural Survey: " & cs.JobNo & " " & cs.SurveyorInitials
+                                                      End If
                                                   End Sub)
                     End If
             End Select
