@@ -190,7 +190,7 @@ Partial Public Class MainControllerVM
             ' update, then returns; the update callback calls Initialise again, and with called =
             ' 1 the rest of the setup runs.
             Static called As Integer = 0
-            If EH.RunningMultipleInstances Then
+            If called = 0 AndAlso EH.RunningMultipleInstances Then
                 If MsgBox("You are already running arbEvolve." & vbCrLf &
                                                 "If you start another copy then you may lose changes you make." & vbCrLf &
                                                 "Do you want to continue?", vbYesNo + MsgBoxStyle.DefaultButton2 + MsgBoxStyle.Exclamation) = vbNo Then
