@@ -301,7 +301,7 @@ Public Class SearchControllerVM
 
             If ShowMap Then
             End If
-            OnPropertyChanged("SecondColumnWidth")
+            OnPropertyChanged("ThirdColumnWidth")
         End Set
     End Property
     ''' <summary>
