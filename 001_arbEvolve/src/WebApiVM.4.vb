@@ -174,6 +174,7 @@ Partial Public Class WebApiVM
       Dim largeTreeTransfer As New List(Of webApi.Tree)
       Dim result As webApi.Site
       Dim bError As Boolean
+      Dim bBatchFailed As Boolean
       Dim msg As String
       ' More than 200 trees are sent in batches of 100, each post carrying the site, surveys and
       ' area again. With 250 trees, batches go at 100 and 200 and the last 50 go in the final
@@ -215,6 +216,7 @@ Partial Public Class WebApiVM
             Else
               ' A Nothing result stops batching. The final post then carries whatever is still in
               ' siteModel.trees.
+              bBatchFailed = True
               Exit For
             End If
             siteModel.trees.Clear()
@@ -282,7 +284,7 @@ Partial Public Class WebApiVM
 
       If EH.IsAccordPC AndAlso .Trees Is Nothing Then Stop
 
-      Dim bOK As Boolean = True
+      Dim bOK As Boolean = Not bBatchFailed
       For Each tree In .Trees
         ' IsLoading stays on while server values are written back, then returns to its prior value
         ' rather than False.
@@ -395,7 +397,7 @@ Partial Public Class WebApiVM
         Next
         tree.IsLoading = wasLoading
       Next
-      ' True only if every returned tree, tree survey and work was saved.
+      ' True only if every batch was posted and every returned tree, tree survey and work was saved.
       .IsSynchronised = bOK
       If Not bulkUpload Or True Then XmlDataFile.SaveSurveyToFile(survey, True)
       Return survey
