@@ -731,11 +731,11 @@ Public Class arbDBStatic
                     End If
                 Next
                 ' When checking, any difference in count fails. When fixing with too many rows,
-                ' every reference row that no template claimed is flagged deleted.
+                ' every counted row that no template claimed is flagged deleted.
                 If mCnt <> Count And fixData = False Then Return False
                 If mCnt > Count Then
                     If fixData Then
-                        For Each r As T In ReferenceData
+                        For Each r As T In mItems
                             Dim ok As Boolean = False
                             For Each tt As ISATraqItem(Of T) In Me
                                 If tt.Reference Is r Then ok = True
