@@ -88,7 +88,7 @@ Partial Public Class ArbExcel
                                                                              For Each xxx In Me.Col
                                                                                  If xxx.NamedRangeName = _NamedRangeName OrElse
                                                                                  xxx.NamedRangeName.EndsWith("!" & _NamedRangeName) Then
-                                                                                     _Parent.Names(_NamedRangeName).Delete
+                                                                                     xxx.ob.Delete
                                                                                      DeletedRanges.Add(xxx)
                                                                                  End If
                                                                              Next
@@ -96,10 +96,16 @@ Partial Public Class ArbExcel
                                                                              For Each xxx In DeletedRanges
                                                                                  If xxx.NamedRangeName = _NamedRangeName OrElse
                                                                                  xxx.NamedRangeName.EndsWith("!" & _NamedRangeName) Then
-                                                                                     xxx.wkst.Names.Add(xxx.NamedRangeName, xxx.RefersToName)
+                                                                                     Dim baseName As String = xxx.NamedRangeName.Substring(xxx.NamedRangeName.LastIndexOf("!") + 1)
                                                                                      ' Re-reads the new Name object, so scope, address
                                                                                      ' and the other fields reflect the swap.
-                                                                                     xxx.Initialise(xxx.wkst.Names(_NamedRangeName))
+                                                                                     If xxx.IsWorkbookScope Then
+                                                                                         xxx.wkst.Names.Add(baseName, xxx.RefersToName)
+                                                                                         xxx.Initialise(xxx.wkst.Names(baseName))
+                                                                                     Else
+                                                                                         xxx.wkst.Parent.Names.Add(baseName, xxx.RefersToName)
+                                                                                         xxx.Initialise(xxx.wkst.Parent.Names(baseName))
+                                                                                     End If
                                                                                  End If
                                                                              Next
 
