@@ -8,10 +8,11 @@ Partial Public Class ArbExcel
         ''' placeholder in all six header and footer sections of every sheet.
         ''' </summary>
         Private Sub WriteSurveyToWorkbook(field As wsColumns.OutputColumn, wkbk As Object, value As Object)
+            Dim original As Object = value
             For Each rangeAddress As wsColumns.OutputColumn.RangeOutput In field.RangeOutputs
                 If Not rangeAddress.IsNotSingleOutput Then
                     Dim range As NamedRange = rangeAddress.RangeAddress
-                    If value Is Nothing Then value = ""
+                    value = If(original, "")
                     If range IsNot Nothing Then range.Range.Value = value.ToString
                     If TypeOf value Is Date Then
                         ' A date cell is written a second time with the Date itself so the cell
@@ -90,7 +91,7 @@ Partial Public Class ArbExcel
             ' UseDefault is resolved here so the Latin check below compares against a real option.
             If useLatin = Species.ExportOptions.UseDefault Then useLatin = Settings.ExportOption
             If treeItem.Species.Count = 0 OrElse treeItem.SpeciesSummary = "" Then
-                If Columns.Species.Exists Then _
+                If speciesColumn.Exists Then _
                     speciesColumn.SetValue(row, Function() "")
             Else
                 Dim bCompactHasNumber As Boolean
@@ -126,12 +127,12 @@ Partial Public Class ArbExcel
                             Else
                                 summary = ""
                             End If
-                            summary = summary & (Tree.TreeIDToString(spec.TreeNo, "") & " " & spec.Species.GetSpeciesName(useLatin)).Trim
-                            If useLatin = Species.ExportOptions.CommandAndLatin Then
+                            summary = summary & (Tree.TreeIDToString(spec.TreeNo, "") & " " & If(spec.Species IsNot Nothing, spec.Species.GetSpeciesName(useLatin), "")).Trim
+                            If useLatin = Species.ExportOptions.CommandAndLatin AndAlso spec.Species IsNot Nothing Then
                                 ' Offsets are taken before any "(xN)" suffix is added. For a
                                 ' summary of length 30 with a Latin name of length 12, the values
-                                ' are 17 and 28.
-                                italicStarts.Add(New XlItalics With {.FromPoint = Len(summary) - Len(spec.Species.SpeciesLatin) - 1, .ToPoint = Len(summary) - 2})
+                                ' are 18 and 12.
+                                italicStarts.Add(New XlItalics With {.FromPoint = Len(summary) - Len(spec.Species.SpeciesLatin), .ToPoint = Len(spec.Species.SpeciesLatin)})
                             End If
 
                             ' Counts appear only when the tree has more than one species.
@@ -148,14 +149,14 @@ Partial Public Class ArbExcel
                 If Columns.UltimateHeight.Exists Then
                     ' Only the first species sets the height, and a height of zero or less leaves
                     ' the cell blank.
-                    If treeItem.Species(0).Species.UltimateHeight > 0 Then
+                    If treeItem.Species(0).Species IsNot Nothing AndAlso treeItem.Species(0).Species.UltimateHeight > 0 Then
                         Columns.UltimateHeight.SetValue(row, Function() treeItem.Species(0).Species.UltimateHeight)
                     Else
                         Columns.UltimateHeight.SetValue(row, Function() "")
                     End If
                 End If
                 If Columns.WaterDemand.Exists Then
-                    If treeItem.Species(0).Species.WaterDemandID > 0 Then
+                    If treeItem.Species(0).Species IsNot Nothing AndAlso treeItem.Species(0).Species.WaterDemandID > 0 Then
                         Columns.WaterDemand.SetValue(row, Function() treeItem.WaterDemand)
                     Else
                         Columns.WaterDemand.SetValue(row, Function() "")
