@@ -103,7 +103,7 @@ Partial Public Class ArbExcel
             Public RPARadius As New OutputColumn(FieldKeys.RPA, "RPARadius", Me.ExcelFields, "Root protection radius")
             Public RootPlateRadius As New OutputColumn(FieldKeys.RPA, "RootPlateRadius", Me.ExcelFields, "Root plate radius (dia. x 4)")
             Public RPAIncursionPct As New OutputColumn(FieldKeys.RPAIncursionPercentage, "RPAIncursionPct", Me.ExcelFields, "RPA incursion percent")
-            Public RPAIncursions As New OutputColumn(FieldKeys.RPAIncursions, "RPAIncursionPct", Me.ExcelFields, "RPA incursion details")
+            Public RPAIncursions As New OutputColumn(FieldKeys.RPAIncursions, "RPAIncursions", Me.ExcelFields, "RPA incursion details")
             Public GroupRPA As New OutputColumn(FieldKeys.GroupRPADistance, "GroupRPADistance", Me.ExcelFields, "The RPA distance specified for the group")
             Public CanopyArea As New OutputColumn(FieldKeys.RadialCrownSpread, "CanopyArea", Me.ExcelFields, "Canopy area (sqm)")
             Public CanopyRadius As New OutputColumn(FieldKeys.RadialCrownSpread, "CanopyRadius", Me.ExcelFields, "Average canopy radius")
