@@ -100,37 +100,44 @@ Partial Public Class ArbExcel
                   Dim namedRangeOutput As New OutputColumn.RangeOutput(key)
                   namedRangeOutput.Initialise(nm, op)
                   fld.RangeOutputs.Add(namedRangeOutput)
-
-                  If fld.IsDesignedForSingleOutput Then
-                    If namedRangeOutput.RangeAddress IsNot Nothing Then
-                      Dim count As Integer = 0
-                      ' This only sees multi-output ranges added from names enumerated earlier in
-                      ' wkbk.Names, so the result depends on the order of the workbook's names.
-                      For Each fd As OutputColumn In ExcelFields
-                        If Not fd.IsDesignedForSingleOutput Then
-                          For Each ro As OutputColumn.RangeOutput In fd.RangeOutputs
-                            If ro.RangeAddress IsNot Nothing Then
-                              ' Only ranges with a positive row on the same worksheet are counted.
-                              If namedRangeOutput.RangeAddress.wkst = ro.RangeAddress.wkst AndAlso
-                                ro.RangeAddress.Row > 0 AndAlso
-                                ro.RangeAddress.Row = namedRangeOutput.RangeAddress.Row Then
-                                count += 1
-                              End If
-                            End If
-                          Next
-                        End If
-                      Next
-                      ' A single-output range counts as part of a table row when at least two
-                      ' multi-output ranges sit on the same sheet and row.
-                      namedRangeOutput.IsNotSingleOutput = (count >= 2)
-                    End If
-                  End If
                 End If
               Next
             Catch ex As Exception
               EH.Log(New ApplicationException("Could not read Excel range '" & nmd.Name & "'", ex))
             End Try
 
+          Catch ex As Exception
+            If EH.IsAccordPC Then Debugger.Break()
+          End Try
+        Next
+
+        For Each fld As OutputColumn In ExcelFields
+          Try
+            If fld.IsDesignedForSingleOutput Then
+              For Each namedRangeOutput As OutputColumn.RangeOutput In fld.RangeOutputs
+                If namedRangeOutput.RangeAddress IsNot Nothing Then
+                  Dim count As Integer = 0
+                  ' This sees the multi-output ranges from all names in wkbk.Names.
+                  For Each fd As OutputColumn In ExcelFields
+                    If Not fd.IsDesignedForSingleOutput Then
+                      For Each ro As OutputColumn.RangeOutput In fd.RangeOutputs
+                        If ro.RangeAddress IsNot Nothing Then
+                          ' Only ranges with a positive row on the same worksheet are counted.
+                          If namedRangeOutput.RangeAddress.wkst = ro.RangeAddress.wkst AndAlso
+                            ro.RangeAddress.Row > 0 AndAlso
+                            ro.RangeAddress.Row = namedRangeOutput.RangeAddress.Row Then
+                            count += 1
+                          End If
+                        End If
+                      Next
+                    End If
+                  Next
+                  ' A single-output range counts as part of a table row when at least two
+                  ' multi-output ranges sit on the same sheet and row.
+                  namedRangeOutput.IsNotSingleOutput = (count >= 2)
+                End If
+              Next
+            End If
           Catch ex As Exception
             If EH.IsAccordPC Then Debugger.Break()
           End Try
@@ -152,7 +159,7 @@ Partial Public Class ArbExcel
                     ' "Z" (2 letters against 1) and "AC" beats "AB" at equal length.
                     If nr.LastColumn.Length < No.RangeAddress.ColumnLetter.Length Then
                       nr.LastColumn = No.RangeAddress.ColumnLetter
-                    ElseIf nr.LastColumn < No.RangeAddress.ColumnLetter Then
+                    ElseIf nr.LastColumn.Length = No.RangeAddress.ColumnLetter.Length AndAlso nr.LastColumn < No.RangeAddress.ColumnLetter Then
                       nr.LastColumn = No.RangeAddress.ColumnLetter
                     End If
                   End If
