@@ -81,10 +81,10 @@ Public Class Area
 
     Private Sub SaveMapFile()
         ' A scale of zero or less is left out, so the stored value is just the path.
-        If MapScaleFactor > 0 Then
-            MapFileName = MapFile & "|" & MapScaleFactor
+        If _mapScaleFactor > 0 Then
+            MapFileName = _mapFile & "|" & _mapScaleFactor
         Else
-            MapFileName = MapFile
+            MapFileName = _mapFile
         End If
     End Sub
 
@@ -94,6 +94,7 @@ Public Class Area
             Return _mapFile
         End Get
         Set(value As String)
+            If Not isLoading AndAlso _mapScaleFactor = -1 Then LoadMapFile()
             _mapFile = value
             If Not isLoading Then SaveMapFile()
             OnPropertyChanged("MapFile")
@@ -106,6 +107,7 @@ Public Class Area
             Return _mapScaleFactor
         End Get
         Set(value As Double)
+            If Not isLoading AndAlso _mapFile = "" Then LoadMapFile()
             _mapScaleFactor = value
             If Not isLoading Then SaveMapFile()
             OnPropertyChanged("MapScaleFactor")
@@ -127,7 +129,7 @@ Public Class Area
     End Sub
 
     Private Sub SaveImageFile()
-        ImageFileName = ImageFile
+        ImageFileName = _imageFile
     End Sub
 
     Public Property ImageFile As String
