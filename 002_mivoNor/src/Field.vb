@@ -38,6 +38,7 @@ Public Class Field
 			If value = "" AndAlso FieldKeyID <> 0 AndAlso AllKeys.ContainsKey(FieldKeyID) Then
 				value = AllKeys(FieldKeyID).Key
 			ElseIf FieldKeyID = FieldKeys.Unknown Then
+				FieldShortName = value
 				LookUpFieldKey()
 			End If
 			FieldShortName = value
@@ -472,13 +473,13 @@ Public Class Field
 			dv = Windows.Data.CollectionViewSource.GetDefaultView(Me)
 			' Short name and description are matched ignoring case, hyphens and spaces; notes
 			' ignore case only. "crown-break" matches "CrownBreakHeight". An empty search shows
-			' every item. Each item needs a non-null short name, description and notes.
+			' every item. Each item needs a non-null short name.
 			dv.Filter = Function(item As Object)
 							If String.IsNullOrEmpty(FieldSearch) Then Return True
 							Dim f As Field = item
 							If CleanSearch(f.FieldShortName).Contains(CleanSearch(FieldSearch)) Then Return True
-							If CleanSearch(f.FieldDescription).Contains(CleanSearch(FieldSearch)) Then Return True
-							If f.Notes.ToLower.Contains(FieldSearch.ToLower) Then Return True
+							If CleanSearch(If(f.FieldDescription, "")).Contains(CleanSearch(FieldSearch)) Then Return True
+							If AllKeys.ContainsKey(f.FieldKeyID) AndAlso f.Notes.ToLower.Contains(FieldSearch.ToLower) Then Return True
 							Return False
 						End Function
 			' GetDefaultView returns the same view for the same collection, so View is the
