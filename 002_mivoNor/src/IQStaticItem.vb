@@ -183,6 +183,7 @@ Public MustInherit Class IQStaticItem
                     ' A removed item loses its back-reference, so its sort commands no longer
                     ' change this list.
                     CType(o, T).ParentCollection = Nothing
+                    RemoveHandler CType(o, T).PropertyChanged, AddressOf OnItemPropertyChanged
                 Next
             End If
 
@@ -310,7 +311,7 @@ Public MustInherit Class IQStaticItem
                 ' locally created record take on the server record instead of being
                 ' duplicated.
                 Dim pi = apiItem.GetType.GetProperty(keyCheck)
-                Dim keyV = pi.GetValue(apiItem).ToString.ToUpper
+                Dim keyV = Convert.ToString(pi.GetValue(apiItem)).ToUpper
                 If String.IsNullOrWhiteSpace(keyV) = False Then
                     For Each rc In Me
                         If rc.ID = 0 AndAlso rc.Key.ToUpper = keyV Then
@@ -371,7 +372,7 @@ Public MustInherit Class IQStaticItem
             For Each itm In Me
                 ' A local record with no ID is matched by description, ignoring case, and then
                 ' takes the server ID.
-                If itm.ID = 0 And itm.Description.ToLower = newItem.Description.ToLower Then
+                If itm.ID = 0 AndAlso itm.Description.ToLower = newItem.Description.ToLower Then
                     itm.ID = newItem.ID
                     Return Merge(props, itm, newItem)
                 End If
