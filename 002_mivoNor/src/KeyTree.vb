@@ -30,7 +30,7 @@ Public Class KeyTree
         For Each tree In Survey.Trees
 
             Write("<Placemark>")
-            Write("<name>" & tree.TreeNoExport & "</name>")
+            Write("<name>" & System.Security.SecurityElement.Escape(tree.TreeNoExport) & "</name>")
             Write("<Point>")
             Write("<extrude>0</extrude>")
             Write("<altitudeMode>clampToGround</altitudeMode>")
@@ -45,7 +45,7 @@ Public Class KeyTree
                     ' KML wants longitude before latitude. Stored WGS84 values are used when
                     ' present; otherwise the OS grid values are converted.
                     If Not location.IsWGS84Set Then
-                        Dim ll = LatLonConversions.ConvertOSToLatLon(location.LocationX.Value, location.LocationY.Value)
+                        Dim ll = LatLonConversions.ConvertOSToLatLon(location.LocationX.GetValueOrDefault, location.LocationY.GetValueOrDefault)
                         coords &= ll.Longitude.ToString & "," & ll.Latitude.ToString
                     Else
                         coords &= (location.LongitudeWGS84).ToString & "," & location.LatitudeWGS84.ToString
@@ -173,7 +173,7 @@ Public Class KeyTree
         If String.IsNullOrEmpty(value) Then
             Write("<value/>")
         Else
-            Write("<value>" & value & "</value>")
+            Write("<value>" & System.Security.SecurityElement.Escape(value) & "</value>")
         End If
         Write("</Data>")
     End Sub
