@@ -47,7 +47,7 @@ Public Class RiskAssessmentQuestion
           Return
         End If
       Next
-      Stop
+      Throw New ArgumentException("Unknown question type: " & value, "value")
     End Set
   End Property
 
