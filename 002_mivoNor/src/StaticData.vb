@@ -371,11 +371,11 @@ Partial Public Class Species
                                   Return True
                               Else
                                   Dim Species As Species = item
-                                  ' While a search is set, both names must be non-Nothing. The
+                                  ' A Nothing name is treated as empty. The
                                   ' match is a case-insensitive substring on either name.
-                                  If Species.SpeciesEnglish.ToLower.Contains(SpeciesSearch.ToLower) Then
+                                  If If(Species.SpeciesEnglish, "").ToLower.Contains(SpeciesSearch.ToLower) Then
                                       Return True
-                                  ElseIf Species.SpeciesLatin.ToLower.Contains(SpeciesSearch.ToLower) Then
+                                  ElseIf If(Species.SpeciesLatin, "").ToLower.Contains(SpeciesSearch.ToLower) Then
                                       Return True
                                   Else
                                       Return False
@@ -408,9 +408,10 @@ Partial Public Class Species
             ' Nothing.
             If name = "" AndAlso latinName = "" Then Return Nothing
             For Each Species As Species In Me
-                ' Only name is matched, against both English and Latin. latinName is never
-                ' compared, so a call with a Latin name alone always adds a new species.
-                If name > "" AndAlso (Species.SpeciesEnglish.ToLower = name.ToLower OrElse Species.SpeciesLatin.ToLower = name.ToLower) Then Return Species
+                ' name is matched against both English and Latin. latinName is compared with the
+                ' Latin name only when name is blank. A Nothing name is treated as empty.
+                If name > "" AndAlso (If(Species.SpeciesEnglish, "").ToLower = name.ToLower OrElse If(Species.SpeciesLatin, "").ToLower = name.ToLower) Then Return Species
+                If name = "" AndAlso If(Species.SpeciesLatin, "").ToLower = latinName.ToLower Then Return Species
             Next
             ' A species that is not found is created and added to this collection, so this lookup
             ' changes the list.
