@@ -18,6 +18,8 @@ Public Class Survey
 #Region "Initialisation"
     Private Shared ReadOnly locker As Object = New Object
     Private isDisposed As Boolean
+    Private sitesChangedSource As System.Collections.Specialized.INotifyCollectionChanged
+    Private sitesChangedHandler As System.Collections.Specialized.NotifyCollectionChangedEventHandler
 
     Shared Sub New()
         IQItem.AddLink(New StackFrame, "Site", New String() {"Title"})
@@ -53,7 +55,7 @@ Public Class Survey
 
         _Site = New Site
         _Site.Surveys.Add(Me)
-        AddHandler ref.Sites.CollectionChanged, Sub(sender As Object, e As System.Collections.Specialized.NotifyCollectionChangedEventArgs)
+        sitesChangedHandler = Sub(sender As Object, e As System.Collections.Specialized.NotifyCollectionChangedEventArgs)
                                                     If e.NewItems IsNot Nothing Then
                                                         For Each addedSite As Site In e.NewItems
                                                             SitesInput.Add(addedSite.Clone)
@@ -72,6 +74,8 @@ Public Class Survey
                                                     Me.Sites.View.Refresh()
 
                                                 End Sub
+        sitesChangedSource = ref.Sites
+        AddHandler sitesChangedSource.CollectionChanged, sitesChangedHandler
         AddHandler IQItem.SqlConnectedChanged, AddressOf OnSqlConnectedChanged
         ' This is set before the file is loaded because the SurveyFile setter checks it.
         Initialised = True
@@ -92,6 +96,7 @@ Public Class Survey
     End Sub
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         RemoveHandler IQItem.SqlConnectedChanged, AddressOf OnSqlConnectedChanged
+        If sitesChangedSource IsNot Nothing Then RemoveHandler sitesChangedSource.CollectionChanged, sitesChangedHandler
         ' This assumes Initialise has run, since these holders are created there.
         _SurveyType.Dispose() : _SurveyType = Nothing
         _Surveyor.Dispose() : _Surveyor = Nothing
@@ -262,7 +267,7 @@ Public Class Survey
 
             Dim downloadFolder As String = XmlDataFile.SurveyFolder
             If Not downloadFolder.EndsWith("\") Then downloadFolder &= "\"
-            downloadFolder &= Me.Site.SiteName.Trim
+            downloadFolder &= If(Me.Site.SiteName, "").Trim
             Return downloadFolder & "\" & CleanFileName(baseName) & ".xml"
         End Get
     End Property
@@ -374,7 +379,7 @@ Public Class Survey
                 If Not folder.EndsWith("\") Then folder &= "\"
                 If SurveyDate.HasValue AndAlso SurveyDate <> Date.MinValue Then folder &= SurveyDate.Value.ToString("yyyyMMdd")
                 If JobNo > "" Then folder &= "_" & JobNo.Replace("\", "_").Replace("/", "_")
-                If Not String.IsNullOrEmpty(Me.Site.SiteName.Trim) Then folder &= "_" & Me.Site.SiteName.Trim
+                If Not String.IsNullOrWhiteSpace(Me.Site.SiteName) Then folder &= "_" & Me.Site.SiteName.Trim
             End If
             Return folder.Trim
 
@@ -933,6 +938,15 @@ Public Class Survey
     Private Sub DeleteSurvey()
         Try
             If EH.MsgBox("Do you want to delete this survey?", MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then Exit Sub
+            ' Backups are kept when a conflicted copy is deleted.
+            If Not IsConflictedCopy Then
+                Dim backupsPath As String = Path.GetDirectoryName(SurveyFile) & "\Backups"
+                If IO.Directory.Exists(backupsPath) Then
+                    For Each backupFile As String In IO.Directory.GetFiles(backupsPath, "*.20*")
+                        File.Delete(backupFile)
+                    Next
+                End If
+            End If
             If File.Exists(SurveyFile) Then
                 File.Delete(SurveyFile)
                 ' After the file is deleted, the Backups folder and then the survey folder are
@@ -948,12 +962,6 @@ Public Class Survey
                 If IO.Directory.GetFileSystemEntries(dirName).Length = 0 Then
                     IO.Directory.Delete(dirName)
                 End If
-            End If
-            ' Backups are kept when a conflicted copy is deleted.
-            If Not IsConflictedCopy Then
-                For Each backupFile As String In IO.Directory.GetFiles(BackupFolder, "*.20*")
-                    File.Delete(backupFile)
-                Next
             End If
             OnDelete(False)
             ' The survey list drops a survey when IsDeleted changes.
@@ -1646,7 +1654,7 @@ Public Class Survey
                 ' collection.
                 Tree_Changed(Nothing, New PropertyChangedEventArgs("HasErrors"))
             End If
-            CurrentTreeChanged(Nothing, Nothing)
+            If _TreesView IsNot Nothing Then CurrentTreeChanged(Nothing, Nothing)
             OnPropertyChanged("Trees")
 
             OnPropertyChanged("TreesView")
@@ -2109,7 +2117,7 @@ Public Class Survey
             IsMovingTree = True
             If Not IsReadOnly AndAlso _currentTree IsNot Nothing AndAlso _currentTree.HasErrors AndAlso _currentTree.IsEditMode Then
                 If EH.MsgBox("The current tree Is Not complete - do you want to open a different tree?", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.No Then
-                    Exit Sub
+                    Exit Try
                 Else
                     ' Answering Yes lets the incomplete tree be left without a second prompt
                     ' from CloseAndSetTree.
@@ -2164,9 +2172,9 @@ Public Class Survey
 
         Try
             IsMovingTree = True
-            If EH.MsgBox("Delete this tree?", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.No Then Exit Sub
+            If EH.MsgBox("Delete this tree?", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.No Then Exit Try
             Dim deletedTree As Tree = CurrentTree
-            If deletedTree Is Nothing Then Exit Sub
+            If deletedTree Is Nothing Then Exit Try
             ' The tree is marked deleted before removal, so CloseAndSetTree does not reset its
             ' edit state.
             deletedTree.IsDeleted = True
@@ -2237,7 +2245,7 @@ Public Class Survey
             ' through the prefix check even when trees are not numbered by type. After that,
             ' without NumberTreesByType, numbering runs on across prefixes.
             If arbDBStatic.Settings.NumberTreesByType Or number = -1 Then
-                If sortedTree.TreeNoPrefix <> prefix Then
+                If sortedTree.TreeNoPrefix <> prefix OrElse number = -1 Then
                     prefix = sortedTree.TreeNoPrefix
                     number = 0
                     ' With the offset, numbering starts so that the highest-numbered tree of
@@ -2271,7 +2279,7 @@ Public Class Survey
     End Sub
     Private Sub FindMissingTreesInDirectory(ByVal folderPath As String)
         For Each f In IO.Directory.GetFiles(folderPath, "*.*xml*")
-            If f = FileName Then Continue For
+            If String.Equals(f, SurveyFile, StringComparison.OrdinalIgnoreCase) Then Continue For
             FindMissingTreesInFile(f)
         Next
 
@@ -2319,6 +2327,7 @@ Public Class Survey
 
             End Using
         Catch ex As Exception
+            EH.Log(New ApplicationException("Could not load survey from '" & surveyFilePath & "'" & vbNewLine & ex.Message, ex))
             System.Diagnostics.Debugger.Break()
         End Try
     End Sub
@@ -2505,7 +2514,7 @@ Public Class Survey
         ' Only the first matching comment is removed. Both removal and addition save the
         ' comments and then the survey.
         For Each existingComment As SurveyComment In CustomComments
-            If existingComment.Comment = commentText Then
+            If existingComment.Comment.ToLower = commentText.ToLower Then
                 CustomComments.Remove(existingComment)
                 Exit For
             End If
@@ -2648,6 +2657,7 @@ Public Class Survey
         If SurveyFirstSaveAttempt.Value > Now.AddMinutes(-10) Then Exit Sub 'If the first save is WITHIN ten minutes do nothing
         If SurveyFileTimeStamp.HasValue AndAlso SurveyFileTimeStamp.Value > Now.AddMinutes(-10) Then Exit Sub 'If the first file access is within the last ten minutes do nothing
         If lastWarningDate > Now.AddMinutes(-2) Then Exit Sub
+        lastWarningDate = Now
         InstantBackgroundWorker.RunTaskAsync(Nothing, Sub(em As Exception)
                                                           MsgBox("The survey hasn't saved for more than 10 minutes." & vbNewLine & "Survey data may be lost. Restart cymeBex." & vbNewLine & "If the problem persists please contact cymeBex for support.", MsgBoxStyle.Critical, "cymeBex")
                                                       End Sub)
@@ -2872,7 +2882,7 @@ Public Class Survey
             For Each existing In Me
                 ' Surveys match by GUID, then by positive database ID, and finally by
                 ' reference.
-                If candidate.SurveyGUID = existing.SurveyGUID Then Return existing
+                If candidate.SurveyGUID <> Guid.Empty AndAlso candidate.SurveyGUID = existing.SurveyGUID Then Return existing
                 If candidate.ID = existing.ID AndAlso candidate.ID > 0 Then Return existing
             Next
             For Each existing In Me
