@@ -77,7 +77,7 @@ Public Class TestingClientFolders
             Case "RHSRosemoor" : Return New TestingClientFolders("P:\Dropbox\Society\GardenE\")
             Case "Elmbridge" : Return New TestingClientFolders("P:\Dropbox\Code\arbEvolve\Linx8B\Application\")
             Case "TandridgeDC" : Return New TestingClientFolders("P:\Vendor\arbEvolve - Documents\Clients\Client03\")
-            Case "Testing" : Return New TestingClientFolders("P:\Dropbox\Code\arbEvolve\Surveys\Surveys\20160511_Sample Road") With {.ArbStaticFile = "P:\Dropbox\Code\arbEvolve\arbEvolve\ArbMobile\arbDBStatic.xml"}
+            Case "Testing" : Return New TestingClientFolders("P:\Dropbox\Code\arbEvolve\Surveys\Surveys\20160511_Sample Road\") With {.ArbStaticFile = "P:\Dropbox\Code\arbEvolve\arbEvolve\ArbMobile\arbDBStatic.xml"}
             Case "CanaryWharf" : Return New TestingClientFolders("P:\Vendor\arbEvolve - Documents\Clients\Client04\")
         End Select
 
