@@ -408,7 +408,7 @@ Partial Public Class Tree
 		Get
 			' Navigation follows collection order, so these flags agree with PreviousSurvey2 and
 			' NextSurvey only while the collection stays in that order.
-			Return CurrentTreeSurvey IsNot TreeSurveys(0)
+			Return TreeSurveys.Count > 0 AndAlso CurrentTreeSurvey IsNot TreeSurveys(0)
 		End Get
 	End Property
 
@@ -446,7 +446,7 @@ Partial Public Class Tree
 
 	Public ReadOnly Property HasNext As Boolean
 		Get
-			Return CurrentTreeSurvey IsNot TreeSurveys(TreeSurveys.Count - 1)
+			Return TreeSurveys.Count > 0 AndAlso CurrentTreeSurvey IsNot TreeSurveys(TreeSurveys.Count - 1)
 		End Get
 	End Property
 
