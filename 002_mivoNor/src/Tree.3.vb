@@ -498,7 +498,9 @@ Partial Public Class Tree
   Public Property TreeGroup As Tree
     Get
       If GroupGUID = Guid.Empty Then Return Nothing
-      For Each g In TreeGroups
+      Dim groups = TreeGroups
+      If groups Is Nothing Then Return Nothing
+      For Each g In groups
         If g.TreeGUID = GroupGUID Then Return g
       Next
       Return Nothing
