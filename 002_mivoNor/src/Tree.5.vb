@@ -289,12 +289,12 @@ Partial Public Class Tree
     ''' </summary>
     Public Sub AddPhoto(img As System.Windows.Media.Imaging.BitmapSource)
 
-        Dim tphoto As New TreePhoto(CurrentSurvey.CurrentTree.CurrentTreeSurvey)
+        Dim tphoto As New TreePhoto(CurrentTreeSurvey)
         tphoto.Photo = img
         CurrentTreeSurvey.Photos.Add(tphoto)
 
         If CurrentSurvey.xmlDoc Is Nothing Then XmlDataFile.SaveSurveyToFile(CurrentSurvey, False)
-        XmlDataFile.SaveTree(CurrentSurvey, CurrentSurvey.CurrentTree, -1)
+        XmlDataFile.SaveTree(CurrentSurvey, Me, -1)
         XmlDataFile.Save(tphoto)
         XmlDataFile.SaveSurveyToFile(CurrentSurvey, False)
 
@@ -304,7 +304,7 @@ Partial Public Class Tree
     ''' Only creates the photo; nothing is added or saved.
     ''' </summary>
     Public Function AddPhoto() As TreePhoto
-        Dim tphoto As New TreePhoto(CurrentSurvey.CurrentTree.CurrentTreeSurvey)
+        Dim tphoto As New TreePhoto(CurrentTreeSurvey)
         Return tphoto
 
     End Function
@@ -313,7 +313,7 @@ Partial Public Class Tree
 
         CurrentTreeSurvey.Photos.Add(photo)
         If CurrentSurvey.xmlDoc Is Nothing Then XmlDataFile.SaveSurveyToFile(CurrentSurvey, False)
-        XmlDataFile.SaveTree(CurrentSurvey, CurrentSurvey.CurrentTree, -1)
+        XmlDataFile.SaveTree(CurrentSurvey, Me, -1)
         XmlDataFile.Save(photo)
         XmlDataFile.SaveSurveyToFile(CurrentSurvey, False)
 
@@ -780,7 +780,7 @@ Partial Public Class Tree
 
             For Each tl In Locations
                 If tl.IsXYNotSet = False Then
-                    lp.Add(New LocationPoint With {.Point = New System.Windows.Point(tl.LocationX.Value, tl.LocationY.Value), .Location = tl})
+                    lp.Add(New LocationPoint With {.Point = New System.Windows.Point(tl.LocationX.GetValueOrDefault, tl.LocationY.GetValueOrDefault), .Location = tl})
                 End If
             Next
             If IsNonTree = False OrElse TreeSubType.IsClosedShape Then
@@ -843,6 +843,7 @@ Partial Public Class Tree
                             'south locations
                             cLoc.Y = cLoc.Y - points(4).Y * scale
                         End If
+                        pr.Add(cLoc)
                     Next
                 End If
 
