@@ -71,8 +71,8 @@ Partial Public Class Tree
                             objThisTreeInput.DataProperty.EndsWith("." & BreakProperty) Then
                                 msg = ""
 
-                                ' msg is overwritten on each pass, so only the result for the last
-                                ' required name survives.
+                                ' The loop stops at the first required name that returns a message,
+                                ' so that message is kept.
                                 For Each requiredName In objThisTreeInput.RequiredNames
                                     Dim l_Value = objNewData.GetType.GetProperty(BreakProperty).GetValue(objNewData)
                                     Dim strValue = ""
@@ -83,6 +83,7 @@ Partial Public Class Tree
                                                     objThisTreeInput.Label.Replace(vbCrLf, " "),
                                                     strValue,
                                                     IsRemoved)
+                                    If msg > "" Then Exit For
 
                                 Next
 
@@ -208,11 +209,11 @@ Partial Public Class Tree
             _ValidationErrorsIncInspection = strBld.ToString
 
             ' Complete is set only when every step above has finished. If anything throws, the
-            ' empty Catch leaves the status at Processing, and Tree_PropertyChanged ignores
-            ' changes while it stays there.
+            ' Catch sets the status back to Pending so Tree_PropertyChanged handles later changes
+            ' without a failing run being repeated on every read of ValidationErrors.
             IsValidationDirty = ValidationStatus.Complete
         Catch
-
+            IsValidationDirty = ValidationStatus.Pending
         Finally
             isValidatingTree = False
         End Try
