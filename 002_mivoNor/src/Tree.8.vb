@@ -253,7 +253,7 @@ Partial Public Class Tree
             If keys(FieldKeys.TPO).IsVisible Then columns.Add(FieldKeys.TPO, "T", "TPO", GetType(Tree).GetProperty("TPO"))
             If keys(FieldKeys.TagNo).IsVisible Then columns.Add(FieldKeys.TagNo, "T", "Tag No", GetType(Tree).GetProperty("TagNo"))
 
-            If keys(FieldKeys.Comment).IsVisible Then columns.Add(FieldKeys.Comment, "V", "Comments", GetType(TreeSurvey).GetProperty("Comments.Summary"))
+            If keys(FieldKeys.Comment).IsVisible Then columns.Add(FieldKeys.Comment, "V", "Comments", GetType(TreeSurvey).GetProperty("CommentsSummary"))
 
             If keys(FieldKeys.RadialCrownSpread).IsVisible Then columns.Add(FieldKeys.RadialCrownSpread, "V", "Radial Crown Spread", GetType(TreeSurvey).GetProperty("RadialCrownSpread"))
             If keys(FieldKeys.CrownClearance).IsVisible Then columns.Add(FieldKeys.CrownClearance, "V", "Crown Clearance", GetType(TreeSurvey).GetProperty("CrownClearance"))
@@ -280,8 +280,8 @@ Partial Public Class Tree
             If keys(FieldKeys.EstimatedTimeHours).IsVisible Then columns.Add(FieldKeys.EstimatedTimeHours, "T", "WorkEstimate", GetType(Tree).GetProperty("WorksTotalEstimate"))
             If keys(FieldKeys.LastSurveyDate).IsVisible Then columns.Add(FieldKeys.LastSurveyDate, "T", "Surveyed", GetType(Tree).GetProperty("LastSurveyDate"))
 
-            If keys(FieldKeys.ReInspectionDate).IsVisible Then columns.Add(FieldKeys.ReInspectionDate, "T", "Re-Inspect", GetType(Tree).GetProperty("CurrentTreeSurvey.ReInspectionDate"))
-            If keys(FieldKeys.ReInspectionComments).IsVisible Then columns.Add(FieldKeys.ReInspectionComments, "T", "Inspection", GetType(Tree).GetProperty("CurrentTreeSurvey.InspectionComments"))
+            If keys(FieldKeys.ReInspectionDate).IsVisible Then columns.Add(FieldKeys.ReInspectionDate, "V", "Re-Inspect", GetType(TreeSurvey).GetProperty("ReInspectionDate"))
+            If keys(FieldKeys.ReInspectionComments).IsVisible Then columns.Add(FieldKeys.ReInspectionComments, "V", "Inspection", GetType(TreeSurvey).GetProperty("InspectionCommentsSummary"))
 
             If keys(FieldKeys.CAVATValue).IsVisible Then columns.Add(FieldKeys.CAVATValue, "V", "CAVATValue", GetType(TreeSurvey).GetProperty("CAVATValue"))
 
@@ -386,7 +386,9 @@ Partial Public Class Tree
                         ElseIf colType Is GetType(Integer) Then
                             newRow(col.Header) = col.GetValue(treeItem)
                         ElseIf colType Is GetType(Boolean) Then
-                            If CBool(col.GetValue(treeItem)) Then
+                            Dim boolVal = col.GetValue(treeItem)
+                            If IsDBNull(boolVal) Then
+                            ElseIf CBool(boolVal) Then
                                 newRow(col.Header) = "Yes"
                             Else
                                 newRow(col.Header) = "No"
@@ -434,7 +436,7 @@ Partial Public Class Tree
             End Sub
             ''' <summary>
             ''' Returns DBNull.Value in place of Nothing, so a null property gives an empty
-            ''' DataRow cell. Any failure while reading is caught and ends at the Return Nothing
+            ''' DataRow cell. Any failure while reading is caught and ends at the Return DBNull.Value
             ''' below, for example a "S" column on a tree with no Area, or a "V" column with no
             ''' CurrentTreeSurvey.
             ''' </summary>
@@ -458,7 +460,7 @@ Partial Public Class Tree
                     ' Getting property info from a tree, currentsurvey, SITE etc
                 End Try
 
-                Return Nothing
+                Return DBNull.Value
             End Function
         End Class
 #End Region
