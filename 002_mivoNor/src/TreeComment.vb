@@ -188,6 +188,7 @@ elda|elder"
         For Each str As String In kvpText.Split(vbCrLf.ToCharArray)
             If String.IsNullOrEmpty(str) Then Continue For
             Dim kvp() As String = str.Split("|")
+            If kvp.Length < 2 Then Continue For
             ' Keys and corrections are stored lower-case, and the first entry for a key wins.
             ' Capitals in a correction, such as "Reasonable", are therefore not kept; case comes
             ' only from the typed word.
@@ -307,7 +308,7 @@ elda|elder"
             For Each customComment As SurveyComment In Tree.CurrentTreeSurvey.Survey.CustomComments
                 ' Exit For stops the loop straight after Remove, so the changed collection is not
                 ' enumerated further.
-                If customComment.Comment = Me.Comment Then Tree.CurrentTreeSurvey.Survey.CustomComments.Remove(customComment) : Exit For
+                If customComment.Comment.ToLower = Me.Comment.ToLower Then Tree.CurrentTreeSurvey.Survey.CustomComments.Remove(customComment) : Exit For
             Next
             XmlDataFile.SaveCustomComments(Tree.CurrentTreeSurvey.Survey)
         Catch ex As Exception
@@ -431,6 +432,7 @@ elda|elder"
         End Property
 
         Private _allComments As Comment.Collection
+        Private _staticCommentsSubscribed As Boolean = False
 #Region "Public Properties"
         ''' <summary>
         ''' Built once and cached until the type filter changes or the static comment list changes.
@@ -461,10 +463,13 @@ elda|elder"
                     Next
                     ' Any change to the static comments drops the cache and triggers work that
                     ' raises ListComments.
-                    AddHandler ArbStaticData.Comments.CollectionChanged, Sub(sender As Object, e As EventArgs)
-                                                                             _allComments = Nothing
-                                                                             tbwCommentsChanged.TriggerWork()
-                                                                         End Sub
+                    If Not _staticCommentsSubscribed Then
+                        _staticCommentsSubscribed = True
+                        AddHandler ArbStaticData.Comments.CollectionChanged, Sub(sender As Object, e As EventArgs)
+                                                                                 _allComments = Nothing
+                                                                                 tbwCommentsChanged.TriggerWork()
+                                                                             End Sub
+                    End If
                 End If
                 Return _allComments
             End Get
@@ -497,8 +502,8 @@ elda|elder"
         Public ReadOnly Property ShowSearchBox As Boolean
             Get
                 Dim coms = ArbStaticData.Comments.CommentsByType(Nothing, Me.Area)
-                ' Only more than 25 comments bring up the search box.
-                Return coms.Count > 25
+                ' Only 25 or more comments bring up the search box.
+                Return coms.Count >= 25
             End Get
         End Property
 
@@ -536,18 +541,20 @@ elda|elder"
                 For Each treeComment1 As TreeComment In Me
                     ' A "#n " prefix is written only when both the comment's tree number and the
                     ' tree's TreeNo2 are non-zero.
+                    Dim strPrefix As String = ""
                     If treeComment1.TreeNo = 0 Or treeComment1.Tree.TreeNo2 = 0 Then
                         'Do nothing
                     Else
-                        strSummary.Append("#" & treeComment1.TreeNo & " ")
+                        strPrefix = "#" & treeComment1.TreeNo & " "
                     End If
                     If treeComment1.Comment = "" Then
+                        strSummary.Append(strPrefix)
                     ElseIf strSummary.Length > 0 AndAlso treeComment1.Comment.Length > 1 AndAlso Not treeComment1.Comment.Substring(1, 1) = treeComment1.Comment.Substring(1, 1).ToUpper Then
-                        strSummary.Append(" " & (treeComment1.Comment.Substring(0, 1).ToLower & treeComment1.Comment.Substring(1)).TrimEnd("."c) & ";")
+                        strSummary.Append(" " & strPrefix & (treeComment1.Comment.Substring(0, 1).ToLower & treeComment1.Comment.Substring(1)).TrimEnd("."c) & ";")
                     ElseIf strSummary.Length > 0 Then
-                        strSummary.Append(" " & treeComment1.Comment.TrimEnd(".".ToCharArray) & ";")
+                        strSummary.Append(" " & strPrefix & treeComment1.Comment.TrimEnd(".".ToCharArray) & ";")
                     Else
-                        strSummary.Append(treeComment1.Comment.TrimEnd(".".ToCharArray).Trim) : strSummary.Append(";")
+                        strSummary.Append(strPrefix & treeComment1.Comment.TrimEnd(".".ToCharArray).Trim) : strSummary.Append(";")
                     End If
                 Next
                 ' A stored summary sentence is added when each of its four criteria is either
