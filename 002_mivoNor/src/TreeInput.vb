@@ -210,6 +210,7 @@ Public MustInherit Class TreeInput
     If _DataItems IsNot Nothing Then _DataItems.DataContext = Me.Tree
     Me.OnPropertyChanged("Data")
     If Not piLabel Is Nothing Then Me.OnPropertyChanged("Label")
+    If Not piNotes Is Nothing Then Me.OnPropertyChanged("Notes")
   End Sub
   Public Property ShowTreesOnly As Boolean = True
 
