@@ -115,22 +115,13 @@ Public MustInherit Class TreeItemCollection(Of T As BaseItem)
         If e.OldItems IsNot Nothing Then
             For Each oldItem As T In e.OldItems
                 RemoveHandler oldItem.Delete, AddressOf ItemDeleted
+                RemoveHandler oldItem.PropertyChanged, AddressOf Item_EditModeChanged
             Next
         End If
         If e.NewItems IsNot Nothing Then
             For Each newItem As T In e.NewItems
                 AddHandler newItem.Delete, AddressOf ItemDeleted
-                AddHandler newItem.PropertyChanged, Sub(sender1 As Object, e1 As ComponentModel.PropertyChangedEventArgs)
-                                                        If e1.PropertyName <> "IsEditMode" Then Exit Sub
-                                                        If CType(sender1, T).IsEditMode = False Then Exit Sub
-                                                        For Each item As T In Me
-                                                            If item Is sender1 Then Continue For
-                                                            item.IsEditMode = False
-                                                        Next
-                                                        ' NewItem returns Nothing while an item is being
-                                                        ' edited, so its binding has to be refreshed.
-                                                        OnPropertyChanged("NewItem")
-                                                    End Sub
+                AddHandler newItem.PropertyChanged, AddressOf Item_EditModeChanged
 
             Next
         End If
@@ -143,6 +134,17 @@ Public MustInherit Class TreeItemCollection(Of T As BaseItem)
             HasMultipleRecords = False
         End If
 
+    End Sub
+    Private Sub Item_EditModeChanged(sender1 As Object, e1 As ComponentModel.PropertyChangedEventArgs)
+        If e1.PropertyName <> "IsEditMode" Then Exit Sub
+        If CType(sender1, T).IsEditMode = False Then Exit Sub
+        For Each item As T In Me
+            If item Is sender1 Then Continue For
+            item.IsEditMode = False
+        Next
+        ' NewItem returns Nothing while an item is being
+        ' edited, so its binding has to be refreshed.
+        OnPropertyChanged("NewItem")
     End Sub
     Protected Overridable ReadOnly Property IsGroupOfTrees As Boolean
         Get
