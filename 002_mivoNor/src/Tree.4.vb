@@ -621,10 +621,10 @@ Partial Public Class Tree
                 TriggerReplot()
             ElseIf e.PropertyName = "IsSelected" Then
                 ' Selecting a location moves the selection marker only when the tree has exactly
-                ' one plot and that location has coordinates. LocationX.Value and LocationY.Value
-                ' are read only after that check.
+                ' one plot and that location has coordinates. A coordinate that is not set is read
+                ' as 0.
                 If _plots.Count = 1 AndAlso Not (CType(sender, TreeLocation)).IsXYNotSet Then
-                    _plots.Item(0).SelectedLocation = New Windows.Point((CType(sender, TreeLocation)).LocationX.Value, (CType(sender, TreeLocation)).LocationY.Value)
+                    _plots.Item(0).SelectedLocation = New Windows.Point((CType(sender, TreeLocation)).LocationX.GetValueOrDefault, (CType(sender, TreeLocation)).LocationY.GetValueOrDefault)
                     TriggerReplot()
                 End If
             End If

@@ -139,7 +139,7 @@ Public Class TreeLocation
     Public Property Location As Point
         Get
             If IsXYNotSet Then Return New Point(0, 0)
-            Return New Point(LocationX.Value, LocationY.Value)
+            Return New Point(LocationX.GetValueOrDefault(), LocationY.GetValueOrDefault())
         End Get
         Set(value As Point)
             LocationX = value.X
@@ -150,13 +150,13 @@ Public Class TreeLocation
     Public ReadOnly Property OSGridRef As String
         Get
             ' Either coordinate missing gives an empty reference.
-            If Not LocationX.HasValue Or Not LocationY.HasValue Then Return ""
+            If Not LatitudeWGS84.HasValue Or Not LongitudeWGS84.HasValue Then Return ""
             Dim gp As String
             If osgConv Is Nothing Then osgConv = New NMEA2OSG
             ' GeoCoordinate throws for values outside latitude/longitude range; that and any
             ' conversion failure show as #Value.
             Try
-                Dim g As New GeoCoordinate(LocationX.Value, LocationY.Value)
+                Dim g As New GeoCoordinate(LatitudeWGS84.Value, LongitudeWGS84.Value)
                 gp = osgConv.ParseNMEAToOSGB(g).OSGB
             Catch ex As Exception
                 gp = "#Value"
@@ -193,7 +193,7 @@ Public Class TreeLocation
         ' Typed text is kept while it still parses to the stored number, so "2.50" stays as typed
         ' for 2.5; text that is not numeric, or that parses to a different value, is replaced by
         ' the number's own string.
-        If stringValue <> "." AndAlso Not IsNumeric(stringValue) OrElse CDbl(stringValue) <> numericValue Then stringValue = numericValue.ToString
+        If stringValue <> "." AndAlso (Not IsNumeric(stringValue) OrElse CDbl(stringValue) <> numericValue) Then stringValue = numericValue.ToString
         Return stringValue.ToString
     End Function
 
@@ -201,7 +201,7 @@ Public Class TreeLocation
         If point Is Nothing Then Return ""
         If stringValue = "" AndAlso Not numericValue.HasValue Then Return ""
         If stringValue = "" AndAlso numericValue = 0 Then Return ""
-        If stringValue <> "." AndAlso Not IsNumeric(stringValue) AndAlso numericValue.HasValue OrElse CDbl(stringValue) <> numericValue Then stringValue = numericValue.ToString
+        If stringValue <> "." AndAlso (Not IsNumeric(stringValue) AndAlso numericValue.HasValue OrElse IsNumeric(stringValue) AndAlso CDbl(stringValue) <> numericValue) Then stringValue = numericValue.ToString
         Return stringValue.ToString
     End Function
 
@@ -250,11 +250,11 @@ Public Class TreeLocation
             ' 412345.5 gives "412,345.5".
             If TreeNo > 0 AndAlso Tree.IsGroupOfTrees Then
                 If IsXYSet Then
-                    Return "#" & CStr(TreeNo) & " E:" & LocationX.Value.ToString("#,##0.0######") & ", N:" & LocationY.Value.ToString("#,##0.0######")
+                    Return "#" & CStr(TreeNo) & " E:" & LocationX.GetValueOrDefault().ToString("#,##0.0######") & ", N:" & LocationY.GetValueOrDefault().ToString("#,##0.0######")
                 End If
             Else
                 If IsXYSet Then
-                    Return "E:" & LocationX.Value.ToString("#,##0.0######") & ", N:" & LocationY.Value.ToString("#,##0.0######")
+                    Return "E:" & LocationX.GetValueOrDefault().ToString("#,##0.0######") & ", N:" & LocationY.GetValueOrDefault().ToString("#,##0.0######")
                 End If
             End If
             Dim sb As New System.Text.StringBuilder()
