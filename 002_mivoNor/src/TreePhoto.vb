@@ -207,8 +207,10 @@ Public Class TreePhoto
         End If
         Dim fstream As FileStream = New FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.Read)
         Dim decoder As JpegBitmapDecoder = New JpegBitmapDecoder(fstream,
-                BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.Default)
+                BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.OnLoad)
         Dim bmpres As BitmapSource = decoder.Frames(0)
+        bmpres.Freeze()
+        fstream.Close()
         Return bmpres
     End Function
 
