@@ -345,7 +345,7 @@ Public Class TreeTrunk
                     Dim totalArea As Double = 0
                     For Each trunk In Me
                         If trunk.TreeNo = -2 Then
-                            collRadius.Insert(0, New RPACalculation(-2, trunk.Diameter))
+                            If treeLoop = CInt(TreeSurvey.Tree.TreeNo) Then collRadius.Insert(0, New RPACalculation(-2, trunk.Diameter))
                         ElseIf trunk.TreeNo = treeLoop Then
                             Dim noOfStems = trunk.NoOfStems
                             If noOfStems < 1 Then noOfStems = 1
@@ -570,6 +570,11 @@ Public Class TreeTrunk
             End Get
         End Property
         Private Sub Collection_CollectionChanged(sender As Object, e As Specialized.NotifyCollectionChangedEventArgs) Handles MyBase.CollectionChanged
+            If e.OldItems IsNot Nothing Then
+                For Each oldItem As TreeTrunk In e.OldItems
+                    RemoveHandler oldItem.PropertyChanged, AddressOf mu
+                Next
+            End If
             If e.NewItems IsNot Nothing Then
                 For Each newItem As TreeTrunk In e.NewItems
                     ' Trunks added to the list are hooked so that their edits refresh TrunkSummary
