@@ -11,7 +11,7 @@ Public Module Validation
     End Sub
 
     ''' <summary>
-    ''' Compares element by element over item1's length, and Nothing sorts before any array.
+    ''' Compares element by element, then by length, and Nothing sorts before any array.
     ''' </summary>
     Public Function CompareByteArray(item1 As Byte(), item2 As Byte()) As Integer
         ' negative if item1 is less, 0 if the same and positive if item1 is more than item2
@@ -21,10 +21,11 @@ Public Module Validation
         For i As Integer = 0 To item1.Length - 1
             ' The first differing byte decides the result, so {1,5} against {1,7} gives a negative
             ' value.
+            If i >= item2.Length Then Return 1
             Dim result As Integer = item1(i).CompareTo(item2(i))
             If result <> 0 Then Return result
         Next
-        Return 0
+        Return item1.Length.CompareTo(item2.Length)
     End Function
 
 End Module
