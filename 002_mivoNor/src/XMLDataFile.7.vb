@@ -445,7 +445,7 @@ Partial Public Class XmlDataFile
             ' For a list field, Criteria holds comma-separated IDs that are all parsed with
             ' CInt. For example "3,7" selects the items with ID 3 and 7. Otherwise the raw text
             ' goes to SearchCriteria.
-            For Each i As String In GetAttribute(node, "Criteria").Split(","c)
+            For Each i As String In GetAttribute(node, "Criteria").Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
                 For Each crit As Search.SearchCriteria.CriteriaItem In itm._SearchCriteriaList
                     If crit.Item.ID = CInt(i) Then crit.IsSelected = True
                 Next
