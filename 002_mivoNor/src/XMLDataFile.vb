@@ -159,8 +159,9 @@ Partial Public Class XmlDataFile
                 For Each c As Char In treeNoS
                     If IsNumeric(c) Or c = "." Then newVal &= c
                 Next
-                ' If no digit or dot remains, CDbl("") throws and the whole load fails.
-                _tree.TreeNo = CDbl(newVal)
+                ' If the digits and dots that remain do not form a number, TreeNo is left unset.
+                Dim parsedNo As Double
+                If Double.TryParse(newVal, parsedNo) Then _tree.TreeNo = parsedNo
             End If
             _tree.TreeNo2 = 0
         End If
