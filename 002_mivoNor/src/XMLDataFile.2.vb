@@ -273,7 +273,7 @@ Partial Public Class XmlDataFile
             ' added by area below.
             LoadComments(itm, itm.Comments, GetAttribute(node, XML_TREE_COMMENTS))
 
-            For Each commentNode As XmlNode In node.SelectNodes("Comment")
+            For Each commentNode As XmlNode In node.SelectNodes("Comment").Cast(Of XmlNode)().ToList()
                 Dim treeComment As New TreeComment(itm)
                 LoadComment(ref, commentNode, treeComment, errors)
                 ' Blank comments are removed from the document, not just skipped. Inspection and

@@ -287,7 +287,7 @@ Partial Public Class XmlDataFile
                     For Each ts As TreeSurvey In item.Tree.TreeSurveys
                         ' Both timestamps need at least six characters, because Substring throws
                         ' on shorter ones.
-                        If ts.TimeStamp.Substring(0, 6) = item.TimeStamp.Substring(0, 6) AndAlso ts.SurveyGUID.HasValue Then
+                        If ts.TimeStamp IsNot Nothing AndAlso item.TimeStamp IsNot Nothing AndAlso ts.TimeStamp.Length >= 6 AndAlso item.TimeStamp.Length >= 6 AndAlso ts.TimeStamp.Substring(0, 6) = item.TimeStamp.Substring(0, 6) AndAlso ts.SurveyGUID.HasValue Then
                             item.SurveyGUID = ts.SurveyGUID.Value
                             Exit For
                         End If
@@ -346,7 +346,7 @@ Partial Public Class XmlDataFile
             item.WorkStatus = GetAttribute(Of WorkStatus)(node, "WorkStatus", ref.WorkStatuses, ArbStaticData.WorkStatuses, errors, False)
 
             'Load comments
-            For Each commentNode As XmlNode In node.SelectNodes("Comment")
+            For Each commentNode As XmlNode In node.SelectNodes("Comment").Cast(Of XmlNode)().ToList()
                 Dim comment As New TreeComment(item.TreeSurvey)
                 XmlDataFile.LoadComment(ref, commentNode, comment, errors)
                 If String.IsNullOrEmpty(comment.Comment) Then
