@@ -38,7 +38,7 @@ Partial Public Class XmlDataFile
 
     ''' <summary>
     ''' This does nothing unless the reference is dirty. A failure inside the Try is logged, and the
-    ''' partly updated document is still written and the reference marked clean.
+    ''' document is not written and the reference stays dirty.
     ''' </summary>
     Public Shared Sub SaveStatic(ByVal ref As arbDBStatic)
 
@@ -152,12 +152,11 @@ Partial Public Class XmlDataFile
                 For Each n As XmlNode In f.xmlNode.ChildNodes
                     If colSurveys.Contains(GetAttribute(n, XML_SURVEY_TYPE)) = False Then
                         colRemove.Add(n)
-                    Else
+                    ElseIf colRemove.Contains(n) = False Then
                         For Each i2 As XmlNode In f.xmlNode.ChildNodes
                             If i2 IsNot n Then
-                                If "" & GetAttribute(n, XML_SURVEY_TYPE) = "" & GetAttribute(i2, XML_SURVEY_TYPE) Then
+                                If "" & GetAttribute(n, XML_SURVEY_TYPE) = "" & GetAttribute(i2, XML_SURVEY_TYPE) AndAlso colRemove.Contains(i2) = False Then
                                     colRemove.Add(i2)
-                                    Exit For
                                 End If
                             End If
                         Next
@@ -252,13 +251,13 @@ Partial Public Class XmlDataFile
 
             SaveWorks(doc, ref)
 
+            doc.Save(ref.ArbStaticFile)
+
+            ref.IsDirty = False
+
         Catch ex As Exception
             EH.Log(ex)
         End Try
-
-        doc.Save(ref.ArbStaticFile)
-
-        ref.IsDirty = False
 
         isSaving = False
     End Sub
