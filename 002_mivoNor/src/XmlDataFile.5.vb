@@ -460,7 +460,7 @@ Partial Public Class XmlDataFile
         itm.IsConservationArea = GetAttributeBooleanNull(node, "IsConservationArea")
         itm.MapFileName = GetAttribute(node, "MapFile")
         itm.ImageFileName = GetAttribute(node, "ImageFile")
-        itm.AreaGUID = GetAttributeGuid(node, "GUID")
+        If GetAttributeGuid(node, "GUID") <> Guid.Empty Then itm.AreaGUID = GetAttributeGuid(node, "GUID")
         itm.TS = GetAttributeTS(node)
 
         Return itm
