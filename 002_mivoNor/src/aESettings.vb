@@ -2042,10 +2042,13 @@ Partial Public MustInherit Class aESettings
         End Get
     End Property
 
-    Public ReadOnly Property CompassPointJoin As String
+    Public Property CompassPointJoin As String
         Get
             Return _CompassPointJoin("CompassPointJoin")
         End Get
+        Set(value As String)
+            _CompassPointJoin("CompassPointJoin") = value
+        End Set
     End Property
     Private ReadOnly _CompassPointJoin As New SettingValueString(Me, "")
 
@@ -2208,10 +2211,17 @@ Partial Public MustInherit Class aESettings
         Get
             Dim ans As New List(Of String)
             ans.Add(WINDOWS_LOCATION)
-            Dim wmiSearcher As New ManagementObjectSearcher("root\cimv2", "SELECT * FROM Win32_PnPEntity WHERE ConfigManagerErrorCode = 0")
-            For Each item As ManagementObject In wmiSearcher.Get
-                If item("Caption") IsNot Nothing AndAlso item("Caption").ToString.Contains("(COM") Then ans.Add(item("Caption").ToString)
-            Next
+            Using wmiSearcher As New ManagementObjectSearcher("root\cimv2", "SELECT * FROM Win32_PnPEntity WHERE ConfigManagerErrorCode = 0")
+                Using results As ManagementObjectCollection = wmiSearcher.Get
+                    For Each item As ManagementObject In results
+                        Try
+                            If item("Caption") IsNot Nothing AndAlso item("Caption").ToString.Contains("(COM") Then ans.Add(item("Caption").ToString)
+                        Finally
+                            item.Dispose()
+                        End Try
+                    Next
+                End Using
+            End Using
             Return ans.ToArray
         End Get
     End Property
