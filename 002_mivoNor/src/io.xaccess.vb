@@ -76,14 +76,14 @@ Partial Public Class XmlDataFile
             For Each nField As XmlNode In aField.xmlNode.ChildNodes.Cast(Of XmlNode)().ToList()
                 If nField.Name = XML_SURVEY_TYPE Then
                     Dim field_SurveyType As String = GetAttribute(nField, XML_SURVEY_TYPE)
-                    ' isFound stays True only when no SurveyTypeField on this field has the node's
-                    ' survey type, and in that case the node is removed from the XML. Only the
-                    ' first node for a survey type is bound to its SurveyTypeField, since later
-                    ' ones find xmlNode already set.
+                    ' isFound stays True when no SurveyTypeField on this field has the node's
+                    ' survey type, or when that SurveyTypeField is already bound to another node of
+                    ' this field, and in that case the node is removed from the XML. Only the first
+                    ' node for a survey type is bound to its SurveyTypeField.
                     Dim isFound As Boolean = True
                     For Each aSurveyTypeField As SurveyTypeField In aField.Field_SurveyTypeFields
                         If field_SurveyType = aSurveyTypeField.SurveyType.Key Then
-                            isFound = False
+                            isFound = aSurveyTypeField.xmlNode IsNot Nothing AndAlso aSurveyTypeField.xmlNode IsNot nField AndAlso aSurveyTypeField.xmlNode.ParentNode Is aField.xmlNode
                             If aSurveyTypeField.xmlNode Is Nothing Then
                                 aSurveyTypeField.xmlNode = nField
                                 aSurveyTypeField.RequiredFieldID = GetAttributeInteger(nField, "RequiredFieldID")
@@ -315,8 +315,8 @@ Partial Public Class XmlDataFile
         XmlDataFile.LoadStatic(Of TargetArea)([ref], myXML, [ref].TargetAreas)
         If [ref].TargetAreas.Count = 0 Then
             [ref].TargetAreas.Add(New TargetArea With {.TargetArea = "Car park", .TargetAreaCategories = "School;Golf course;Church"})
-            [ref].TargetAreas.Add(New TargetArea With {.TargetArea = "Paths", .TargetAreaCategories = "School;Gold course;Church"})
-            [ref].TargetAreas.Add(New TargetArea With {.TargetArea = "Public footpath", .TargetAreaCategories = "Gold course;Church"})
+            [ref].TargetAreas.Add(New TargetArea With {.TargetArea = "Paths", .TargetAreaCategories = "School;Golf course;Church"})
+            [ref].TargetAreas.Add(New TargetArea With {.TargetArea = "Public footpath", .TargetAreaCategories = "Golf course;Church"})
             [ref].TargetAreas.Add(New TargetArea With {.TargetArea = "Playground", .TargetAreaCategories = "School"})
             [ref].TargetAreas.Add(New TargetArea With {.TargetArea = "Seating area", .TargetAreaCategories = "School"})
             [ref].TargetAreas.Add(New TargetArea With {.TargetArea = "Classroom", .TargetAreaCategories = "School"})
