@@ -300,11 +300,12 @@ Public Class KeyboardUI
                         ' caret one place right.
                         If Me.GetValue(IsEnterEnabledProperty) Then
                             txt.SelectedText = vbNewLine
-                            txt.SelectionStart += letter.Length
+                            txt.SelectionStart += vbNewLine.Length
+                            txt.SelectionLength = 0
+                        Else
+                            txt.SelectionStart += 1
                             txt.SelectionLength = 0
                         End If
-                        txt.SelectionStart += 1
-                        txt.SelectionLength = 0
                     ElseIf letter = "del" Then
                         'delete key
                         Dim start As Integer = txt.SelectionStart
