@@ -111,6 +111,10 @@ Public Class TreeComboBoxInput
                                              If Survey.IsMovingTree Then Exit Sub
                                              If Not aESettings.Settings.AutoTab Then Exit Sub
                                              If Not aESettings.Settings.AutoTabTemp Then Exit Sub
+                                             If Not ctl.IsKeyboardFocusWithin Then Exit Sub
+                                             If TypeOf ctl.DataContext Is Tree Then
+                                                 If Not DirectCast(ctl.DataContext, Tree).IsEditMode Then Exit Sub
+                                             End If
                                              ' Clearing ActiveControl makes the following
                                              ' DropDownClosed exit early, so focus moves only once
                                              ' per choice.
