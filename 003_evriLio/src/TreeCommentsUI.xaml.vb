@@ -33,6 +33,8 @@ Public Class TreeCommentsUI
         End Set
     End Property
 
+    Private commentsHandler As PropertyChangedEventHandler
+
     ''' <summary>
     ''' A null value exits without subscribing. Any other value must implement
     ''' INotifyPropertyChanged, or the cast throws. Each change of ListComments scrolls the bottom
@@ -40,11 +42,18 @@ Public Class TreeCommentsUI
     ''' </summary>
     Public Shared Sub CommentsChanged(obj As DependencyObject, e As DependencyPropertyChangedEventArgs)
         Dim commentsControl As TreeCommentsUI = CType(obj, TreeCommentsUI)
+        Dim oldComments As INotifyPropertyChanged = TryCast(e.OldValue, INotifyPropertyChanged)
+        If oldComments IsNot Nothing AndAlso commentsControl.commentsHandler IsNot Nothing Then
+            RemoveHandler oldComments.PropertyChanged, commentsControl.commentsHandler
+        End If
+        commentsControl.commentsHandler = Nothing
         If commentsControl.Comments Is Nothing Then Exit Sub
-        AddHandler CType(commentsControl.Comments, INotifyPropertyChanged).PropertyChanged,
+        Dim handler As PropertyChangedEventHandler =
             Sub(sender1 As Object, e1 As PropertyChangedEventArgs)
                 If e1.PropertyName = "ListComments" Then commentsControl.BottomCommentsBorder.BringIntoView()
             End Sub
+        AddHandler CType(commentsControl.Comments, INotifyPropertyChanged).PropertyChanged, handler
+        commentsControl.commentsHandler = handler
     End Sub
 
     Public Property NoItemsMessage As Object
