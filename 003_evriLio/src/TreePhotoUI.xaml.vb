@@ -86,6 +86,7 @@ Public Class TreePhotoUI
             'reset the  use camera
             currentTree.UseCamera = False
           Catch ex As Exception
+            EH.Log(ex)
           End Try
         End Using
       Catch ex As Exception
@@ -122,6 +123,7 @@ Public Class TreePhotoUI
 
       ' The new instance is bound to the chosen device's Id and becomes the source for both
       ' preview and capture.
+      _mediaCapture.Dispose()
       _mediaCapture = New MediaCapture
       Await _mediaCapture.InitializeAsync(New MediaCaptureInitializationSettings With {.VideoDeviceId = currentCamera.Id})
       _captureElement.Source = _mediaCapture

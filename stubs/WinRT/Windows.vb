@@ -60,6 +60,8 @@ Namespace Windows.Media.Capture
     ''' There is no camera, so every operation fails and the stream never starts.
     ''' </summary>
     Public Class MediaCapture
+        Implements IDisposable
+
         Public ReadOnly Property CameraStreamState As Global.Windows.Media.Devices.CameraStreamState
 
         Public Function InitializeAsync(settings As MediaCaptureInitializationSettings) As Task
@@ -77,6 +79,10 @@ Namespace Windows.Media.Capture
         Public Function CapturePhotoToStreamAsync(type As Global.Windows.Media.MediaProperties.ImageEncodingProperties, stream As Global.Windows.Storage.Streams.IRandomAccessStream) As Task
             Return NoCamera()
         End Function
+
+        ' No camera is ever opened, so there is nothing to release.
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
 
         Private Shared Function NoCamera() As Task
             Return Task.FromException(New InvalidOperationException("No camera: the Windows camera API is a stand-in here."))
