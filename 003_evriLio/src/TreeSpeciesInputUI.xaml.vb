@@ -31,7 +31,7 @@ Partial Public Class TreeSpeciesInputUI
 
     Private Sub TreeSpeciesInputUI_DataContextChanged(sender As Object, e As DependencyPropertyChangedEventArgs) Handles Me.DataContextChanged
 
-        If Me.DataContext Is Nothing Then Return
+        If Me.DataContext Is Nothing Then VM = Nothing : Return
 
         ' WithEvents moves the handler: assigning VM detaches the previous view model and attaches
         ' the new one. A context without INotifyPropertyChanged sets VM to Nothing and stops the
