@@ -79,9 +79,9 @@ Partial Public Class TreeUI
         Dim img As Image = TryCast(sender, Image)
         Dim dc As Object = img.DataContext
         ' Notes and Label are read by name, so any item type works if it has both properties.
-        ' ToString requires both values to be non-Nothing.
-        Dim Notestring As String = dc.GetType().GetProperty("Notes").GetValue(dc).ToString
-        Dim Titlestring As String = dc.GetType().GetProperty("Label").GetValue(dc).ToString
+        ' A value that is Nothing is shown as an empty string.
+        Dim Notestring As String = Convert.ToString(dc.GetType().GetProperty("Notes").GetValue(dc))
+        Dim Titlestring As String = Convert.ToString(dc.GetType().GetProperty("Label").GetValue(dc))
         MsgBox(Notestring, MessageBoxButton.OK, MessageBoxImage.Information, Titlestring)
     End Sub
 
