@@ -43,9 +43,3 @@ Public Class RiskCommentsByTypeConverter
         Return Binding.DoNothing
     End Function
 End Class
-
-''' <summary>
-''' Named only as the type of WidthToAdjConverter's instance; nothing converts through it.
-''' </summary>
-Public Class DateToStringConverter
-End Class

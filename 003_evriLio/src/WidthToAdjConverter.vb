@@ -7,7 +7,7 @@ Public Class WidthToAdjConverter
     Implements IValueConverter
 
 
-    Private Shared instance As DateToStringConverter
+    Private Shared instance As WidthToAdjConverter
 
     ''' <summary>
     ''' Returns 1 only for a Double width below 600, and 0 for zero or empty values. An Integer or
@@ -51,7 +51,7 @@ Public Class WidthToAdjConverter
 
     Public Function ProvideValue(ByVal serviceProvider As System.IServiceProvider) As Object
         If instance Is Nothing Then
-            instance = New DateToStringConverter
+            instance = New WidthToAdjConverter
         End If
         Return instance
     End Function
