@@ -7,7 +7,7 @@ Imports System.Windows
 <ValueConversion(GetType(Integer), GetType(Boolean))>
 Public Class WidthWrapConverter
     Implements IValueConverter
-    Private Shared instance As TrueToCollapsedConverter
+    Private Shared instance As WidthWrapConverter
 
     Public Function Convert(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.Convert
         Try
@@ -37,7 +37,7 @@ Public Class WidthWrapConverter
     Public Function ProvideValue(ByVal serviceProvider As IServiceProvider) As Object
 
         If instance Is Nothing Then
-            instance = New TrueToCollapsedConverter()
+            instance = New WidthWrapConverter()
         End If
 
         Return instance
