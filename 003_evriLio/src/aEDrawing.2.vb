@@ -154,7 +154,7 @@ Partial Public Class aEDrawing
             ' An entity is moved back only if its original corner was recorded and it has moved
             ' since. Unrecorded entities are left where they are.
             If dicOriginOffsets.ContainsKey(ent) AndAlso ent.BoxMin <> dicOriginOffsets(ent) Then
-                ent.Translate(-OriginOffset.X, -OriginOffset.Y, 0)
+                ent.Translate(OriginOffset.X, OriginOffset.Y, 0)
             End If
         Next
         ' Regen is needed so the translated geometry is redrawn.
@@ -375,12 +375,12 @@ Partial Public Class aEDrawing
     Public Sub TidyStems()
         Dim layName As String
         Dim total As Integer
+        total = esModel.Entities.Count
 
         Testing.Test("Tidy stems: Before = " & total)
         Dim points As New Dictionary(Of XYPoint, Entity)
-        ' The loop runs backwards so that removals do not shift entities not yet visited. Index 0
-        ' is never checked.
-        For i = esModel.Entities.Count - 1 To 1 Step -1
+        ' The loop runs backwards so that removals do not shift entities not yet visited.
+        For i = esModel.Entities.Count - 1 To 0 Step -1
             Dim ent = esModel.Entities(i)
             If ent.LayerName = "Trees" Then
                 ' Stems are matched on the top-right corner of their box. The highest-index entity
