@@ -251,6 +251,7 @@ Partial Public Class aEDrawing
                         movingTree = Nothing
                     Catch ex As Exception
                         ' For some reason the datacontext in esModel returns something else sometimes??
+                        movingTree = Nothing
                     End Try
                     Exit Sub
                 Else
@@ -263,6 +264,7 @@ Partial Public Class aEDrawing
                     ' Does it resolve to a single TreeNo?
                     movingGroupCanopy = Nothing
                     movingEntities.Clear()
+                    movingTreeText = False
                     ' Clicking a label drags every text entity of the same TreeNo together. A
                     ' canopy reference circle or region moves alone, along with its group canopy
                     ' location. Anything else moves the whole tree number apart from its text.
