@@ -262,11 +262,11 @@ Partial Public Class aEDrawing
             Dim dx As Double = (p2.X - p1.X) / l1.Length
             Dim dy As Double = (p2.Y - p1.Y) / l1.Length
 
-            For i As Double = 0 To Int(l1.Length) Step 0.5
+            For i As Double = 0 To Int(l1.Length) Step 0.5 * ScaleAdjustment
                 Dim pAt As New Point3D(p1.X + dx * i, p1.Y + dy * i)
-                Dim idX As Double = 0.5
-                If i <> CInt(i) Then
-                    idX = 0.25
+                Dim idX As Double = 0.5 * ScaleAdjustment
+                If i / ScaleAdjustment <> CInt(i / ScaleAdjustment) Then
+                    idX = 0.25 * ScaleAdjustment
                 End If
                 ' (dy, -dx) is perpendicular to the line, so every tick stands on the right-hand
                 ' side going from point A to point B.
@@ -430,6 +430,8 @@ Partial Public Class aEDrawing
             For Each lyr In EntityLayers.Keys
                 If SameColour(EntityLayers(lyr), System.Drawing.Color.White) Then
                     lyr.Color = System.Drawing.Color.LightGray
+                ElseIf SameColour(lyr.Color, System.Drawing.Color.White) Then
+                    lyr.Color = EntityLayers(lyr)
                 End If
             Next
         End If
