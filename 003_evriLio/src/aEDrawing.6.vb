@@ -239,7 +239,7 @@ Partial Public Class aEDrawing
         Dim o As Boolean = Settings.MapDisplayDeleted
 
         For Each currentTree In Trees
-            If currentTree.IsDeleted Or o Then
+            If Not currentTree.IsDeleted Or o Then
                 PlotTree(currentTree)
             Else
                 RemoveTree(currentTree)
@@ -254,7 +254,7 @@ Partial Public Class aEDrawing
         Dim o As Boolean = Not Settings.MapDisplayFilteredOnly
 
         For Each currentTree In Trees
-            If currentTree.IsFilteredOut Or o Then
+            If Not currentTree.IsFilteredOut Or o Then
                 PlotTree(currentTree)
             Else
                 RemoveTree(currentTree)
@@ -420,7 +420,7 @@ ApplyDefaultStyle:
             Layer_Species.DisplayCustomLayer(.MapDisplayStyle, False)
             Layer_Category.DisplayCustomLayer(.MapDisplayStyle, False)
 
-            Layer_CanopyHatchGroup.DisplayCustomLayer(Settings.MapDisplayStyle, Settings.MapDisplayHatching)
+            Layer_CanopyHatchGroup.DisplayCustomLayer(Settings.MapDisplayStyle, Settings.MapDisplayHatchingGroup)
             Layer_CanopyHatch.DisplayCustomLayer(Settings.MapDisplayStyle, Settings.MapDisplayHatching)
             Layer_Canopy.DisplayCustomLayer(Settings.MapDisplayStyle, Settings.MapDisplayCanopy)
             Layer_TrunkHatch.DisplayCustomLayer(Settings.MapDisplayStyle, Settings.MapDisplayTrunk)
