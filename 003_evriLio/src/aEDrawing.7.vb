@@ -485,8 +485,8 @@ Partial Public Class aEDrawing
                     For Each treeAttribute In tree.TreeAttributes
                         If treeAttribute.Attribute.Display Then
                             Dim circleRadius As Integer = 1
-                            ' The marker radius is 1, or 10000 in millimetre plans.
-                            If IsMillimetres Then circleRadius *= 10000
+                            ' The marker radius is 1, or 1000 in millimetre plans.
+                            If IsMillimetres Then circleRadius *= 1000
                             circle = New Circle(drawingPlane2, drawingPlane2.Origin, circleRadius)
                             AddEntity(tree, plot.TreeNo, circle, treeAttribute.Attribute.LayerName, False)
                         End If
@@ -542,7 +542,7 @@ Partial Public Class aEDrawing
                         ' The species line sits one line below at 1.2 times the font height.
                         Dim textPoint As New Point3D(textX, textY - (fontSizeZoom * 1.2))
                         'MM requires Leaders because no room under text
-                        drawingUtility.DrawText(textPoint, labelSpecied, fontSizeZoom, Layer_Species)
+                        drawingUtility.DrawText(textPoint, labelSpecied, speciesFontSizeZoom, Layer_Species)
                     End If
 
                     ' In VB, And binds tighter than Or. Setting 1 draws a leader only when the
