@@ -122,6 +122,7 @@ Partial Public Class aEDrawing
             Me.PropertyName = propertyName
             Me.Host = host
             Me._ViewModel = ViewModelHelper.ViewModel
+            If ViewModelHelper.ViewModel IsNot Nothing Then Me.piDataContextProperty = ViewModelHelper.ViewModel.GetType.GetProperty(propertyName)
             Me.piHostProperty = host.GetType.GetProperty(propertyName)
             If EH.IsAccordPC Then
                 If piHostProperty Is Nothing Then System.Diagnostics.Debugger.Break()
