@@ -293,7 +293,7 @@ Partial Public Class aEDrawing
     End Sub
 
     Private Sub ActionOnUI(action As Action)
-        Dispatcher.CurrentDispatcher.Invoke(Sub() action())
+        esModel.Dispatcher.Invoke(Sub() action())
     End Sub
 #End Region
 
