@@ -17,10 +17,12 @@ Public Class ToolbarUI
         If _propertyInfo Is Nothing Then Return
 
         Dim _survey = _propertyInfo.GetValue(Me.DataContext)
+        If _survey Is Nothing Then Return
 
         ' access CurrentTree
         _propertyInfo = _survey.GetType().GetProperty("CurrentTree")
         Dim _tree = _propertyInfo.GetValue(_survey)
+        If _tree Is Nothing Then Return
 
         ' toggle LockEditMode
         _propertyInfo = _tree.GetType().GetProperty("IsLockEditMode")
