@@ -31,9 +31,11 @@ Public Class TreeCommentUI
 
     Private Sub TreeCommentUI_DataContextChanged(sender As Object, e As System.Windows.DependencyPropertyChangedEventArgs) Handles Me.DataContextChanged
 
-        ' A cleared DataContext leaves vm on the previous object.
+        ' A cleared DataContext also clears vm, detaching it from the previous object.
         If Me.DataContext IsNot Nothing Then
             vm = TryCast(Me.DataContext, INotifyPropertyChanged)
+        Else
+            vm = Nothing
         End If
 
     End Sub
