@@ -1,7 +1,8 @@
 Imports System.ComponentModel
 
 ''' <summary>
-''' The data model's link from an item to an entry of a static list, by ID and by item.
+''' The data model: an item's link to an entry of a static list, by ID and by item; merging server
+''' items into a static list; timestamps.
 ''' </summary>
 Public Class DataModelTests
     <Fact>
@@ -24,5 +25,22 @@ Public Class DataModelTests
         setting.UserID = 1
         Assert.Same(ann, user("User"))
         Assert.Contains("User", changed)
+    End Sub
+
+    <Fact>
+    Public Sub ServerSettingWithoutKeyIsMerged()
+        ' The reference-data refresh matches settings by their key; one sent with no key is added.
+        Dim settings As New ArbEvolveSetting.Collection
+        settings.Merge({New webApi.ArbEvolveSetting With {.id = 5, .settingValue = "1"}}, AddressOf DBClasses.DBC_ArbEvolveSetting.SetAPIModel, False, "settingKey")
+        Assert.Equal(5, settings.Single().ID)
+    End Sub
+
+    <Fact>
+    Public Sub TimestampOfAnotherLengthIsTaken()
+        Dim value As New CulturalValue With {.TS = {1, 2}}
+        value.TS = {1}
+        Assert.Equal({CByte(1)}, value.TS)
+        value.TS = {1, 2}
+        Assert.Equal(2, value.TS.Length)
     End Sub
 End Class

@@ -21,7 +21,8 @@ Public Class ExcelExportTests
         Dim t As New DataTable
         t.Columns.Add("TreeNo", GetType(Integer))
         t.Columns.Add("TagNo", GetType(String))
-        t.Rows.Add(7, "00123")
+        t.Columns.Add("Notes", GetType(String))
+        t.Rows.Add(7, "00123", "Oak ""A""")
         Dim title = Guid.NewGuid.ToString("N").Substring(0, 8)
         Try
             ACExcel.MailMerge(t, New Report With {.ReportTitle = title}, ACExcel.MergeTos.DataFile, "", Nothing, Nothing, Nothing)
@@ -37,6 +38,7 @@ Public Class ExcelExportTests
                 Assert.Equal({"Tree No", "Tag No"}, ws.Row(1).Cells(1, 2).Select(Function(c) c.GetString()))
                 Assert.Equal(7.0, ws.Cell(2, 1).GetDouble())
                 Assert.Equal("00123", ws.Cell(2, 2).GetText())
+                Assert.Equal("Oak ""A""", ws.Cell(2, 3).GetText())
             End Using
         Finally
             File.Delete(saved)
