@@ -408,7 +408,6 @@ Partial Public Class XmlDataFile
         ' Every work gets a Works comment type with the same description unless one already
         ' exists. This is needed for the comment generation below.
         For Each oWork As Work In [ref].Works
-            'issue 2412
             Dim found As Boolean = False
             For Each oCT As CommentType In oCommentTypes
                 If oCT.CommentArea = "Works" AndAlso oCT.Description = oWork.Description Then
