@@ -174,17 +174,17 @@ Public Class ACExcel
             wordApp = CreateObject("Word.Application")
         End Try
         wordApp.Visible = True
-        Dim isWord2011 As Boolean = False
+        Dim isWord2007OrLater As Boolean = False
         Try
             ' The version read can fail, and is then ignored, which leaves the flag False.
-            If CDbl(wordApp.version) >= 12 Then isWord2011 = True
+            If CDbl(wordApp.version) >= 12 Then isWord2007OrLater = True
         Catch
         End Try
         ' On Word 12 or later the save name gets "x", for example "Letters.doc" becomes
         ' "Letters.docx". If Word's default save format is "Doc", trailing x's are trimmed off
         ' again.
-        If isWord2011 And saveAsFileName > "" And saveAsFileName.ToLower.EndsWith("x") = False Then saveAsFileName &= "x"
-        If isWord2011 And wordApp.DefaultSaveFormat = "Doc" Then saveAsFileName = saveAsFileName.TrimEnd("x")
+        If isWord2007OrLater And saveAsFileName > "" And saveAsFileName.ToLower.EndsWith("x") = False Then saveAsFileName &= "x"
+        If isWord2007OrLater And wordApp.DefaultSaveFormat = "Doc" Then saveAsFileName = saveAsFileName.TrimEnd("x")
 
         Dim doc As Object = Nothing
         ' With this setting on, the template opens read-write and every Close call saves it. With
@@ -453,10 +453,10 @@ Public Class ACExcel
     ''' A zero span gives "". Otherwise it gives time-of-day text, so whole days drop out: 1:30
     ''' gives "01:30" and 26 hours gives "02:00". A negative span cannot be added to Date.MinValue.
     ''' </summary>
-    Friend Function TimeSpanText(ByVal text As TimeSpan) As String
-        If text.TotalMinutes = 0 Then Return ""
+    Friend Function TimeSpanText(ByVal span As TimeSpan) As String
+        If span.TotalMinutes = 0 Then Return ""
         Dim d As Date = Nothing
-        d = d.Add(text)
+        d = d.Add(span)
         Return d.ToString("HH:mm")
     End Function
     ''' <summary>
@@ -697,7 +697,7 @@ Public Class ACExcel
             Exit Sub
         End If
         Dim xl As Object
-        Dim wkst As Object = Nothing
+        Dim wkbk As Object = Nothing
         Dim iCaluation As Integer
 
         Try
@@ -709,7 +709,7 @@ Public Class ACExcel
         Try
             xl.Application.ScreenUpdating = False
 
-            wkst = xl.Workbooks.Add
+            wkbk = xl.Workbooks.Add
 
             ' The calculation mode is saved and switched while filling. It is restored both here
             ' and in Finally, so an error does not leave it changed.
@@ -720,10 +720,10 @@ Public Class ACExcel
             Dim i As Integer = 0
             For Each o As DataTable In dts
                 i += 1
-                If i > wkst.Sheets.Count Then
-                    wkst.Sheets.Add(After:=wkst.Sheets(wkst.Sheets.Count))
+                If i > wkbk.Sheets.Count Then
+                    wkbk.Sheets.Add(After:=wkbk.Sheets(wkbk.Sheets.Count))
                 End If
-                Dim s As Object = wkst.Sheets(i)
+                Dim s As Object = wkbk.Sheets(i)
                 ' A rejected sheet name is ignored, and the sheet keeps Excel's default name.
                 Try
                     If sheetName = "" Then
@@ -738,10 +738,10 @@ Public Class ACExcel
             Next
             If Not criteria Is Nothing Then
                 i += 1
-                If i > wkst.Sheets.Count Then
-                    wkst.Sheets.Add(After:=wkst.Sheets(wkst.Sheets.Count))
+                If i > wkbk.Sheets.Count Then
+                    wkbk.Sheets.Add(After:=wkbk.Sheets(wkbk.Sheets.Count))
                 End If
-                Dim s As Object = wkst.Sheets(i)
+                Dim s As Object = wkbk.Sheets(i)
                 Dim t As Integer = 1
                 s.Cells(t, 1) = "Report Run:"
                 s.Cells(t, 2) = Now.ToString
@@ -755,7 +755,7 @@ Public Class ACExcel
                 s.Name = "Criteria"
                 s.Range("A:B").Columns.AutoFit()
             End If
-            wkst.Sheets(1).Select()
+            wkbk.Sheets(1).Select()
             If xl IsNot Nothing AndAlso xl.Application.Calculation <> iCaluation Then
                 xl.Application.Calculation = iCaluation
             End If
@@ -770,7 +770,7 @@ Public Class ACExcel
                 Catch
                 End Try
                 Try
-                    wkst.SaveAs(fileName)
+                    wkbk.SaveAs(fileName)
                 Catch ex As Exception
                     If IO.Directory.Exists(IO.Path.GetDirectoryName(fileName)) = False Then
                         Throw New ApplicationException("Could not save Excel data file to '" & fileName & "'. Check that the directory exists and that you have read/write access to it", ex)
@@ -787,7 +787,7 @@ Public Class ACExcel
                 xl.Application.Calculation = iCaluation
             End If
             If xl IsNot Nothing Then xl.Application.ScreenUpdating = True
-            If Not wkst Is Nothing AndAlso keepOpen = False Then wkst.Close()
+            If Not wkbk Is Nothing AndAlso keepOpen = False Then wkbk.Close()
             If Not xl Is Nothing Then xl.Visible = True
             ' Excel is quit only when a file was saved and keepOpen is False.
             If keepOpen = False And Not xl Is Nothing Then xl.Quit()
@@ -845,14 +845,14 @@ Public Class ACExcel
                 ElseIf TypeOf (dr(nCell - 1)) Is Byte() Then
                     lines(nrow - 2, nCell - 1) = ""
                 ElseIf TypeOf (dr(nCell - 1)) Is String Then
-                    Dim newRange As String = Nz(dr(nCell - 1), "").Replace(vbCrLf, vbLf)
+                    Dim cellText As String = Nz(dr(nCell - 1), "").Replace(vbCrLf, vbLf)
                     If is2007 = False Then
-                        If newRange.Length > 900 Then
-                            newRange = newRange.Substring(0, 900) & "..."
+                        If cellText.Length > 900 Then
+                            cellText = cellText.Substring(0, 900) & "..."
                             DataCutOff = True
                         End If
                     End If
-                    lines(nrow - 2, nCell - 1) = newRange
+                    lines(nrow - 2, nCell - 1) = cellText
                 ElseIf TypeOf (dr(nCell - 1)) Is Date Then
                     lines(nrow - 2, nCell - 1) = Nz(dr(nCell - 1), Date.MinValue)
                 ElseIf TypeOf (dr(nCell - 1)) Is TimeSpan Then
@@ -864,7 +864,7 @@ Public Class ACExcel
             sb.Append(vbCrLf)
         Next
 
-        Dim headerRowAddress As String = ""
+        Dim addressColumnRange As String = ""
         ' Name prefixes take priority over the data type. For example, "M_Total" gets a currency
         ' format with 2 decimals, and "P0_Rate" gets a whole-number percent. The column letter is
         ' taken from the cell address: "$C$1" split on "$" gives "C".
@@ -939,8 +939,8 @@ Public Class ACExcel
 
                 wkst.columns(columnRange).NumberFormat = "#,##0.00"
             ElseIf dt.Columns(nCol - 1).ColumnName = "Address" Then
-                headerRowAddress = wkst.Cells(1, nCol).Address.split("$")(1)
-                headerRowAddress &= ":" & headerRowAddress
+                addressColumnRange = wkst.Cells(1, nCol).Address.split("$")(1)
+                addressColumnRange &= ":" & addressColumnRange
             ElseIf dt.Columns(nCol - 1).DataType Is GetType(String) Then
                 Dim columnRange As String = wkst.Cells(1, nCol).Address.split("$")(1)
                 columnRange &= ":" & columnRange
@@ -959,7 +959,7 @@ Public Class ACExcel
 
         Dim endRange As Object = wkst.Columns("A:" & wkst.Cells(1, dt.Columns.Count).Address.split("$")(1))
         endRange.Columns.AutoFit()
-        If headerRowAddress > "" Then wkst.Range(headerRowAddress).ColumnWidth = 30
+        If addressColumnRange > "" Then wkst.Range(addressColumnRange).ColumnWidth = 30
         endRange.VerticalAlignment = -4160
 
         wkst.Select()

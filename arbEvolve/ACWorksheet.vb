@@ -1,6 +1,6 @@
 Imports System.Data.OleDb
 Public Class ACWorksheet
-    Public Shared Function ReadWorksheet(ByVal wkst As String, ByVal fileName As String) As DataTable
+    Public Shared Function ReadWorksheet(ByVal sheetName As String, ByVal fileName As String) As DataTable
         ReadWorksheet = New DataTable()
         Dim dataAdaptor As OleDbDataAdapter
         Dim connection As OleDbConnection
@@ -16,7 +16,7 @@ Public Class ACWorksheet
             End Select
             ' Brackets are stripped so the name cannot close the bracketed identifier, and the "$"
             ' suffix selects the whole sheet.
-            dataAdaptor = New OleDbDataAdapter("select * from [" & Replace(wkst, "]", "") & "$]", connection)
+            dataAdaptor = New OleDbDataAdapter("select * from [" & Replace(sheetName, "]", "") & "$]", connection)
             dataAdaptor.Fill(ReadWorksheet)
         Finally
             dataAdaptor = Nothing
@@ -24,13 +24,13 @@ Public Class ACWorksheet
             GC.Collect()
         End Try
     End Function
-    Public Sub Initialise(ByVal wkst As String, ByVal fileName As String)
-        InitialiseViaOleDB(wkst, fileName)
+    Public Sub Initialise(ByVal sheetName As String, ByVal fileName As String)
+        InitialiseViaOleDB(sheetName, fileName)
     End Sub
-    Private Sub InitialiseViaOleDB(ByVal wkst As String, ByVal fileName As String)
+    Private Sub InitialiseViaOleDB(ByVal sheetName As String, ByVal fileName As String)
         Dim rowNum As Integer = 0
         Dim dt As DataTable
-        dt = ReadWorksheet(wkst, fileName)
+        dt = ReadWorksheet(sheetName, fileName)
         rows.Clear()
         Dim data() As String
         Try

@@ -193,7 +193,7 @@ Public Class CheckFileDetail
                 webClient.DownloadFile(WWWZipFile, LocalFileName)
             End Using
             Using archive As IO.Compression.ZipArchive = IO.Compression.ZipFile.OpenRead(LocalFileName)
-                Dim anImage As String = LocalFile
+                Dim extractTarget As String = LocalFile
                 For Each entry As IO.Compression.ZipArchiveEntry In archive.Entries
                     Dim entryTarget As String = Nothing
                     If UseZipEntryNames OrElse String.IsNullOrEmpty(LocalFile) Then
@@ -206,11 +206,11 @@ Public Class CheckFileDetail
                             If UseZipEntryNames OrElse String.IsNullOrEmpty(LocalFile) Then
                                 Dim entryFileName As String = entryTarget
                                 If IO.File.Exists(entryFileName) Then IO.File.Delete(entryFileName)
-                                anImage = entryFileName
+                                extractTarget = entryFileName
                             ElseIf LocalFile.EndsWith("\") Then
                                 Dim entryFileName As String = entryTarget
                                 If IO.File.Exists(entryFileName) Then IO.File.Delete(entryFileName)
-                                anImage = entryFileName
+                                extractTarget = entryFileName
                             Else
                                 If IO.File.Exists(LocalFile) Then IO.File.Delete(LocalFile)
                             End If
@@ -222,10 +222,10 @@ Public Class CheckFileDetail
                                                        "Unable to update " & FileName, ex)
                     End Try
                     Try
-                        entry.ExtractToFile(anImage)
+                        entry.ExtractToFile(extractTarget)
                     Catch ex As Exception
                         Threading.Thread.Sleep(1000)
-                        entry.ExtractToFile(anImage)
+                        entry.ExtractToFile(extractTarget)
                     End Try
                 Next
             End Using

@@ -88,23 +88,23 @@ Public Class HelpArticleVM
     End Sub
 
     ''' <summary>
-    ''' SearchHelp() stores its results in bgwSearch. Articles is assigned from bgwSearch only in
+    ''' SearchHelp() stores its results in searchResults. Articles is assigned from searchResults only in
     ''' SearchHelp(ex).
     ''' </summary>
     Private tbwSearch As TimedBackgroundWorker = New TimedBackgroundWorker("HelpArticleVM.tbwSearch", AddressOf SearchHelp, AddressOf SearchHelp)
 
-    Private bgwSearch As List(Of mivoNor.HelpArticle)
+    Private searchResults As List(Of mivoNor.HelpArticle)
 
     Private Sub SearchHelp()
         ' Reads SearchText at the moment the search runs, so text typed after the trigger is the
         ' text searched.
-        bgwSearch = mivoNor.arbHelp.HelpSearch(Settings.LicenseKey, Me.SearchText)
+        searchResults = mivoNor.arbHelp.HelpSearch(Settings.LicenseKey, Me.SearchText)
 
     End Sub
 
     Private Sub SearchHelp(ex As Exception)
         EH.Log(ex)
-        Me.Articles = bgwSearch
+        Me.Articles = searchResults
 
     End Sub
 

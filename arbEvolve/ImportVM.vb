@@ -411,7 +411,7 @@ Public Class ImportVM
 
         ' PEAR direct import - no manipulation required
         Dim dt = ImportFile(fileName)
-        Dim Error_Count As Integer
+        Dim importedCount As Integer
 
         ' Autoconversion to csv converts all columns to strings.  Need to handle this option
         Dim convertToString = False
@@ -611,14 +611,13 @@ Public Class ImportVM
 
                     If Not MainControllerVM.ViewModel.CurrentSurvey.Trees.Contains(newTree) Then MainControllerVM.ViewModel.CurrentSurvey.Trees.Add(newTree)
                     MainControllerVM.ViewModel.CurrentSurvey.DataImportedSavePending = True
-                    ' Error_Count counts imported trees and is reported as the imported total.
-                    Error_Count += 1
+                    importedCount += 1
                 End If
             End If
             i += 1
         Next
 
-        si.OutputExceptions(Error_Count)
+        si.OutputExceptions(importedCount)
 
     End Sub
 
@@ -723,7 +722,7 @@ Public Class ImportVM
                     Me.tree.Species.Add(New TreeSpecies(Me.tree) With {.Species = s})
                 End If
             Catch ex As Exception
-                ImportColumn(ex, rowNo, "Species", speciesName & "/" & commonName)
+                LogImportFailure(ex, rowNo, "Species", speciesName & "/" & commonName)
             End Try
         End Sub
 
@@ -761,7 +760,7 @@ Public Class ImportVM
                         End If
                 End Select
             Catch ex As Exception
-                ImportColumn(ex, rowNo, target, NzString(row(column)))
+                LogImportFailure(ex, rowNo, target, NzString(row(column)))
             End Try
         End Sub
 
@@ -789,7 +788,7 @@ Public Class ImportVM
                 Me.tree.CurrentTreeSurvey.Heights.Clear()
                 Me.tree.CurrentTreeSurvey.Heights.Add(New TreeHeight(tree.CurrentTreeSurvey) With {.Height = NzDouble(s)})
             Catch ex As Exception
-                ImportColumn(ex, rowNo, "Height", NzString(row(column)))
+                LogImportFailure(ex, rowNo, "Height", NzString(row(column)))
                 Return
             End Try
         End Sub
@@ -811,7 +810,7 @@ Public Class ImportVM
                 tree.Locations.Add(New TreeLocation(tree) With {.LocationX = NzDouble(dataEasting), .LocationY = NzDouble(dataNorthing)})
 
             Catch ex As Exception
-                ImportColumn(ex, rowNo, "Location EN", NzString(row(columnEasting)))
+                LogImportFailure(ex, rowNo, "Location EN", NzString(row(columnEasting)))
                 Return
             End Try
         End Sub
@@ -837,7 +836,7 @@ Public Class ImportVM
                 tree.Locations.Add(New TreeLocation(tree) With {.LocationX = en.East, .LocationY = en.North})
 
             Catch ex As Exception
-                ImportColumn(ex, rowNo, "Location LatLon", NzString(row(columnLatitude)) & "/" & NzString(row(columnLongitude)))
+                LogImportFailure(ex, rowNo, "Location LatLon", NzString(row(columnLatitude)) & "/" & NzString(row(columnLongitude)))
                 Return
             End Try
         End Sub
@@ -977,7 +976,7 @@ Public Class ImportVM
                             End If
                         Next
                         If Not found Then
-                            ImportColumn(New ValidationException("Could not match DBH height " & height), rowNo, "Trunk", NzString(row(column)))
+                            LogImportFailure(New ValidationException("Could not match DBH height " & height), rowNo, "Trunk", NzString(row(column)))
                         End If
                         tb = tb.Replace(height, "")
                     End If
@@ -1014,7 +1013,7 @@ Public Class ImportVM
                 Next
 
             Catch ex As Exception
-                ImportColumn(ex, rowNo, "Trunk", NzString(row(column)))
+                LogImportFailure(ex, rowNo, "Trunk", NzString(row(column)))
                 Return
             End Try
         End Sub
@@ -1034,7 +1033,7 @@ Public Class ImportVM
                     Me.tree.TreeWorks.Add(New TreeWork(tree.CurrentTreeSurvey) With {.Survey = tree.Survey, .WorksComments = s})
                 End If
             Catch ex As Exception
-                ImportColumn(ex, rowNo, "Work", NzString(row(column)))
+                LogImportFailure(ex, rowNo, "Work", NzString(row(column)))
                 Return
             End Try
         End Sub
@@ -1075,7 +1074,7 @@ Public Class ImportVM
                     i.WorkPurpose = wp
                 Next
             Catch ex As Exception
-                ImportColumn(ex, rowNo, "WorkPurpose", NzString(row(column)))
+                LogImportFailure(ex, rowNo, "WorkPurpose", NzString(row(column)))
                 Return
             End Try
         End Sub
@@ -1113,7 +1112,7 @@ Public Class ImportVM
                     i.WorkPriority = wp
                 Next
             Catch ex As Exception
-                ImportColumn(ex, rowNo, "WorkPriority", NzString(row(column)))
+                LogImportFailure(ex, rowNo, "WorkPriority", NzString(row(column)))
                 Return
             End Try
         End Sub
@@ -1145,7 +1144,7 @@ Public Class ImportVM
                 End If
                 Return True
             Catch ex As Exception
-                ImportColumn(ex, rowNo, targetProperty, NzString(row(column)))
+                LogImportFailure(ex, rowNo, targetProperty, NzString(row(column)))
                 Return False
             End Try
         End Function
@@ -1192,7 +1191,7 @@ Public Class ImportVM
                     If Not DoNotAdd.ContainsKey(targetProperty) Then DoNotAdd.Add(targetProperty, New List(Of String))
                     DoNotAdd(targetProperty).Add(data.ToLower)
 
-                    ImportColumn(ex, rowNo, targetProperty, NzString(row(column)))
+                    LogImportFailure(ex, rowNo, targetProperty, NzString(row(column)))
                 End If
             End Try
         End Sub
@@ -1307,7 +1306,7 @@ Public Class ImportVM
         ''' Only the last segment of a dotted property name is reported, turned into its English
         ''' column name; rowNo is the sheet row.
         ''' </summary>
-        Public Sub ImportColumn(ex As Exception, rowNo As Integer, targetProperty As String, dataValue As String)
+        Public Sub LogImportFailure(ex As Exception, rowNo As Integer, targetProperty As String, dataValue As String)
 
             If targetProperty.Contains(".") Then targetProperty = targetProperty.Substring(targetProperty.LastIndexOf(".") + 1)
 
@@ -1315,12 +1314,11 @@ Public Class ImportVM
         End Sub
 
         ''' <summary>
-        ''' The parameter carries the imported-tree count. Failures are written to a temporary .txt
-        ''' file opened with the default program.
+        ''' Failures are written to a temporary .txt file opened with the default program.
         ''' </summary>
-        Public Sub OutputExceptions(rowNo As Integer)
+        Public Sub OutputExceptions(importedCount As Integer)
             If importExceptions.Count = 0 Then
-                EH.MsgBox(rowNo.ToString & " trees have been imported", MessageBoxImage.Information)
+                EH.MsgBox(importedCount.ToString & " trees have been imported", MessageBoxImage.Information)
             Else
                 Dim sb As New Text.StringBuilder
                 For Each ex In importExceptions
@@ -1329,7 +1327,7 @@ Public Class ImportVM
                 Dim fn = Path.GetTempFileName.Replace(".tmp", ".txt")
                 File.WriteAllText(fn, sb.ToString)
                 Process.Start(fn)
-                EH.MsgBox((rowNo - 2).ToString & " trees have been imported", MessageBoxImage.Information)
+                EH.MsgBox((importedCount - 2).ToString & " trees have been imported", MessageBoxImage.Information)
             End If
         End Sub
 

@@ -342,13 +342,13 @@ Partial Public Class MainControllerVM
             SetView()
 
             If View <> Views.SurveyList AndAlso value IsNot Nothing AndAlso Not Surveys.Contains(value) AndAlso Not value.IsConflictedCopy Then
-                Dim bConflictedCopy As Boolean = False
-                For Each oArchive In Surveys
-                    For Each ois In oArchive.Site.Surveys
-                        If ReferenceEquals(ois, value) Then bConflictedCopy = True
+                Dim isInSiteSurveys As Boolean = False
+                For Each listedSurvey In Surveys
+                    For Each siteSurvey In listedSurvey.Site.Surveys
+                        If ReferenceEquals(siteSurvey, value) Then isInSiteSurveys = True
                     Next
                 Next
-                If Not bConflictedCopy Then
+                If Not isInSiteSurveys Then
                     System.Windows.Application.Current.Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Background, Sub() SurveysList.View.Refresh())
                 End If
             End If

@@ -633,12 +633,12 @@ Partial Public Class MainControllerVM
 	End Property
 
 	Private _ucPhoto As TreePhotoUI
-	Private _ucPhotoToBig As Boolean
+	Private _photoUIFailed As Boolean
 	Public ReadOnly Property PhotoUI As UserControl
 		Get
 			' After one failed build the photo control is never retried and this always returns
 			' Nothing.
-			If _ucPhotoToBig Then Return Nothing
+			If _photoUIFailed Then Return Nothing
 			Try
 				If _ucPhoto Is Nothing Then
 					_ucPhoto = New TreePhotoUI
@@ -649,7 +649,7 @@ Partial Public Class MainControllerVM
 					_ucPhoto.SetBinding(TreePhotoUI.DataContextProperty, myBinding)
 				End If
 			Catch ex As Exception
-				_ucPhotoToBig = True
+				_photoUIFailed = True
 				EH.Log(ex)
 			End Try
 			Return _ucPhoto

@@ -118,26 +118,26 @@ Partial Public Class MainControllerVM
         Dim s As New Survey.Collection
         LoadSurveys(s, XmlDataFile.SurveyFolder, _surveys, _surveyBackups)
 
-        Dim scr As New SortedDictionary(Of String, Survey)
+        Dim sortedSurveys As New SortedDictionary(Of String, Survey)
         Dim cc As Survey
         For Each sk As Survey In s
             cc = sk
             ' The full path after the tab keeps keys unique across folders. Without it, two files
-            ' with the same name would make scr.Add throw on a duplicate key.
-            Dim fk As String = Path.GetFileNameWithoutExtension(sk.SurveyFile) & vbTab & sk.SurveyFile
+            ' with the same name would make sortedSurveys.Add throw on a duplicate key.
+            Dim sortKey As String = Path.GetFileNameWithoutExtension(sk.SurveyFile) & vbTab & sk.SurveyFile
             ' A leading 8-digit prefix such as "12345678_Oak" is cut to "Oak". Substring(9)
             ' assumes one separator character at position 8. The key always contains the full
             ' path, so it is longer than 8 characters.
-            If IsNumeric(fk.Substring(0, 8)) Then
+            If IsNumeric(sortKey.Substring(0, 8)) Then
                 'remove YYYYMMDD_  - THE DATE STRING IF IT EXISTS - TO ALLOW THE  SORT TO USE THE FILENAMES
-                fk = fk.Substring(9)
+                sortKey = sortKey.Substring(9)
             End If
             ' Underscore-led names would otherwise sort ahead of all others.
-            fk = fk.TrimStart("_"c)
-            scr.Add(fk, cc)
+            sortKey = sortKey.TrimStart("_"c)
+            sortedSurveys.Add(sortKey, cc)
         Next
         'ordered on TRIMMED FILENAMES
-        For Each x In scr.Values
+        For Each x In sortedSurveys.Values
             _surveys.Add(x)
         Next
         If General.DynamicProperty("ValidateAllSurveyData") = "1" Then

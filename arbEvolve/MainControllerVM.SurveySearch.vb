@@ -394,7 +394,7 @@ Partial Public Class MainControllerVM
 #End Region
 
 #Region " Sort Surveys "
-    Dim _sortBy As DateTime
+    Dim _lastSortTime As DateTime
     Dim _SortField As String
     Dim _SortDirection As System.ComponentModel.ListSortDirection
     ''' <summary>
@@ -406,7 +406,7 @@ Partial Public Class MainControllerVM
     Private Sub SortSurveys(ByVal sortField As String)
         ' This local shadows the field. The stored direction is read through Me.
         Dim _SortDirection As System.ComponentModel.ListSortDirection = ComponentModel.ListSortDirection.Ascending
-        If _SortField = sortField And _sortBy > Now.AddSeconds(-15) Then
+        If _SortField = sortField And _lastSortTime > Now.AddSeconds(-15) Then
             If Me._SortDirection = ListSortDirection.Ascending Then _SortDirection = ListSortDirection.Descending Else _SortDirection = ListSortDirection.Ascending
         Else
             If sortField = "SortBySaveDate" Then _SortDirection = ListSortDirection.Descending
@@ -418,7 +418,7 @@ Partial Public Class MainControllerVM
         ' Only one sort key is kept at a time.
         SurveysList.SortDescriptions.Clear()
         SurveysList.SortDescriptions.Add(New System.ComponentModel.SortDescription(sortField, _SortDirection))
-        _sortBy = Now
+        _lastSortTime = Now
         _SortField = sortField
         Me._SortDirection = _SortDirection
         ' The chosen field is saved to settings on every sort.

@@ -27,7 +27,7 @@ Partial Public Class MainControllerVM
     ''' </summary>
     Private Shared dispatcher As Dispatcher
     Private tbwEH As TimedBackgroundWorker
-    Private filesStillToUpdate As Integer
+    Private filesFailedToUpdate As Integer
 
     Private _UpdatingCoreFiles As Boolean
     Private _LoadingStatus As String

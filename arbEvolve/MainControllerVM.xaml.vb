@@ -202,28 +202,28 @@ Partial Public Class MainControllerVM
             End If
             LogProgress("Initialise")
             If called = 0 Then
-                Dim x = New Dictionary(Of String, String)
+                Dim configSettings = New Dictionary(Of String, String)
                 Dim configPath = EH.AppPath & "\arbEvolve.exe.Config"
                 If System.IO.File.Exists(configPath) Then
                     Try
-                        Dim ff As New System.Xml.XmlDocument
-                        ff.Load(configPath)
-                        Dim settingNodes = ff.GetElementsByTagName("applicationSettings")
+                        Dim configXml As New System.Xml.XmlDocument
+                        configXml.Load(configPath)
+                        Dim settingNodes = configXml.GetElementsByTagName("applicationSettings")
                         ' If the file has no applicationSettings element this is Nothing and the
                         ' loop throws; the error is swallowed and the dictionary stays empty.
                         Dim r As System.Xml.XmlNode = settingNodes.Item(0)
                         For Each y As System.Xml.XmlNode In r
                             For Each s As System.Xml.XmlNode In y.ChildNodes
                                 Try
-                                    Dim t = XmlDataFile.GetAttribute(s, "name")
+                                    Dim settingName = XmlDataFile.GetAttribute(s, "name")
                                     For Each h As System.Xml.XmlNode In s.ChildNodes
-                                        Dim w = h.InnerText
+                                        Dim settingValue = h.InnerText
                                         ' For a name that appears more than once, the first value
                                         ' read is kept.
-                                        If Not x.ContainsKey(t) Then
-                                            x.Add(t, w)
+                                        If Not configSettings.ContainsKey(settingName) Then
+                                            configSettings.Add(settingName, settingValue)
                                         End If
-                                        Debug.WriteLine(t & ":" & w)
+                                        Debug.WriteLine(settingName & ":" & settingValue)
                                     Next
 
                                 Catch ex As Exception
@@ -239,7 +239,7 @@ Partial Public Class MainControllerVM
                 End If
                 ' Assigned even when the file is missing or unreadable, in which case the
                 ' dictionary is empty.
-                BaseVM.arbEvolveSettings.appExeConfigSettings = x
+                BaseVM.arbEvolveSettings.appExeConfigSettings = configSettings
 
                 arbDBStatic.Initialise(Settings)
                 MainWindow_Lock.DataContext = Me
@@ -292,7 +292,7 @@ Partial Public Class MainControllerVM
 
     Private Sub FileUpdated(file As CheckFileDetail)
         EH.DebugLog("FileUpdated_Main " & file.FileName)
-        If file.FileStatus = CheckFileDetail.FileStatuses.UpdateFailed Then filesStillToUpdate += 1
+        If file.FileStatus = CheckFileDetail.FileStatuses.UpdateFailed Then filesFailedToUpdate += 1
         OnPropertyChanged("UpdatingText")
 
     End Sub
@@ -353,8 +353,8 @@ Partial Public Class MainControllerVM
     End Property
 
     Private Sub UpdateFiles(ex As Exception)
-        If filesStillToUpdate > 0 Then
-            EH.Log(New ApplicationException("There are " & filesStillToUpdate & " files that could not be updated. Please Try again. If the problem persists please contact arbEvolve."))
+        If filesFailedToUpdate > 0 Then
+            EH.Log(New ApplicationException("There are " & filesFailedToUpdate & " files that could not be updated. Please Try again. If the problem persists please contact arbEvolve."))
         End If
         Initialise()
         If SurveyFolderNeedsSetting Then

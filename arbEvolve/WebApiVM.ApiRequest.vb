@@ -75,10 +75,10 @@ Partial Public Class WebApiVM
 #End Region
 #Region "Post"
 
-    Private Async Function ApiPostSurvey(api As WebApiSite) As Task(Of WebApiSite)
+    Private Async Function ApiPostSurvey(siteModel As WebApiSite) As Task(Of WebApiSite)
         ' ignoreError is True, so a rejected upload returns the reply instead of throwing. An
         ' unlinked account or a non-success HTTP status still throws.
-        Return Await ApiRequest("/api/inspection/", api, "upload survey", True)
+        Return Await ApiRequest("/api/inspection/", siteModel, "upload survey", True)
     End Function
 
     Private Async Function ApiRunReport(report As mivoNor.Report) As Task(Of DataSet)

@@ -237,11 +237,11 @@ Partial Public Class WebApiVM
             ' Survey types are chosen by IsActivated alone, not by the deleted/ID test used by
             ' most other lists.
             If obj.IsActivated Then
-                Dim postst = obj.GetAPIModel
-                loadData.surveyTypes.Add(postst)
+                Dim apiSurveyType = obj.GetAPIModel
+                loadData.surveyTypes.Add(apiSurveyType)
                 ' This replaces whatever collection the model carried, so only the fields matched
                 ' below are sent for this survey type.
-                postst.surveyTypeFields = New mivoNor.webApi.SurveyTypeField.Collection
+                apiSurveyType.surveyTypeFields = New mivoNor.webApi.SurveyTypeField.Collection
                 For Each stf In ArbStaticData.SurveyTypeFields
                     ' Fields keyed "SurveyType" and "LastSurveyDate" are never sent as survey type
                     ' fields.
@@ -254,7 +254,7 @@ Partial Public Class WebApiVM
                         ' fieldKey is set after GetAPIModel, so it overrides any value the model
                         ' already held.
                         apiField.fieldKey = stf.Field.FieldKey
-                        postst.surveyTypeFields.Add(apiField)
+                        apiSurveyType.surveyTypeFields.Add(apiField)
                     End If
                 Next
             End If
@@ -377,18 +377,18 @@ Partial Public Class WebApiVM
         Next
 
         'post
-        Dim postData = Await ApiPostReferenceData(loadData)
+        Dim reply = Await ApiPostReferenceData(loadData)
 
         ' A null reply is reported separately from a server-reported error, with a generic retry
         ' message, so the merge below never runs on a missing reply.
-        If postData Is Nothing Then Throw New ApplicationException("Failed to synchronise reference data. Try again. If the error continues please contact support.")
+        If reply Is Nothing Then Throw New ApplicationException("Failed to synchronise reference data. Try again. If the error continues please contact support.")
 
         ' Any value of success above zero is treated as a server-side failure, and the server's
         ' errorMessage is raised. Zero or below counts as success and leads to the merge.
-        If postData.respone.success > 0 Then
-            Throw New ReferenceDataSynchronisationException(postData.respone.errorMessage)
+        If reply.respone.success > 0 Then
+            Throw New ReferenceDataSynchronisationException(reply.respone.errorMessage)
         Else
-            MergeReferenceData(postData.full, True)
+            MergeReferenceData(reply.full, True)
             Return dbStatic
         End If
 

@@ -313,8 +313,8 @@ Partial Public Class WebApiVM
                             DirectCast(AddressOf tree.Locations.AddNew, dfSetApiModel(Of TreeLocation, webApi.TreeLocation)))
             PostPostSurvey(tree.TreeAttributes, treeModel.treeAttributes,
                            Function(treeItem, apiItem) IQItem.CompareGUID(treeItem.TreeAttributeGUID, apiItem.treeAttributeGUID) = 0,
-                           Sub(api, location)
-                             DBC_TreeAttribute.SetAPIModel(api, location)
+                           Sub(apiAttribute, attribute)
+                             DBC_TreeAttribute.SetAPIModel(apiAttribute, attribute)
                            End Sub,
                            DirectCast(AddressOf tree.TreeAttributes.AddNew, dfSetApiModel(Of TreeAttribute, webApi.TreeAttribute)))
             For Each treeSurvey In tree.TreeSurveys

@@ -95,10 +95,10 @@ Partial Public Class WebApiVM : Inherits BaseVM
 
             ' This runs after the Fields merge, so fieldID is looked up against the merged IDs.
             For Each axApi In apiRef.surveyTypeFields
-                Dim ass As Field = aEStatic.ArbStaticData.Fields.ItemByID(axApi.fieldID)
+                Dim fieldByID As Field = aEStatic.ArbStaticData.Fields.ItemByID(axApi.fieldID)
                 ' An unknown fieldID skips the entry. Stop pauses execution only when
                 ' EH.IsAccordPC is True; elsewhere the skip is silent.
-                If ass Is Nothing Then
+                If fieldByID Is Nothing Then
                     If EH.IsAccordPC Then Stop
                 Else
                     ' The field is resolved again through its key, and a Nothing result is
@@ -162,11 +162,11 @@ Partial Public Class WebApiVM : Inherits BaseVM
             If deleteMissingLocalRecords Then aEStatic.ArbStaticData.Works.MergeDelete()
 
             If staticDeleted Then
-                Dim backupFolder As String = aEStatic.ArbStaticData.ArbStaticFile & "." & Today.ToString("yyyyMMdd")
+                Dim backupFile As String = aEStatic.ArbStaticData.ArbStaticFile & "." & Today.ToString("yyyyMMdd")
                 ' The first backup of the day is kept and later runs that day do not overwrite it.
                 ' The copy is taken before SaveStatic, so it holds the file as it was on disk
                 ' before this merge.
-                If Not IO.File.Exists(backupFolder) Then IO.File.Copy(aEStatic.ArbStaticData.ArbStaticFile, backupFolder)
+                If Not IO.File.Exists(backupFile) Then IO.File.Copy(aEStatic.ArbStaticData.ArbStaticFile, backupFile)
                 ' staticDeleted is cleared only here, so it stays True until a run reaches this
                 ' point with it set.
                 staticDeleted = False
