@@ -52,15 +52,15 @@ Public Class ArbColourPalette
         iInd = 0
         ' Risk ratings are taken in whatever order View yields, with no sort, and coloured by the
         ' same first/second/rest rule.
-        For Each inspct As RiskRating In arbDBStatic.Ref.RiskRatings.View
-            If inspct.IsDeleted Then Continue For
+        For Each rating As RiskRating In arbDBStatic.Ref.RiskRatings.View
+            If rating.IsDeleted Then Continue For
             Select Case iInd
                 Case 0
-                    Inspections.Add(inspct, Red)
+                    Inspections.Add(rating, Red)
                 Case 1
-                    Inspections.Add(inspct, Amber)
+                    Inspections.Add(rating, Amber)
                 Case Else
-                    Inspections.Add(inspct, Yellow)
+                    Inspections.Add(rating, Yellow)
             End Select
             iInd += 1
         Next

@@ -40,7 +40,7 @@ Public Class GPSReceiver
     GPSVerboseLog(e.EventType.ToString)
   End Sub
 
-  Private cu As String
+  Private nmeaBuffer As String
   ''' <summary>
   ''' A chunk that starts with "$" begins a new buffer, and any other chunk is appended to it. Each
   ''' chunk queues the whole buffer built so far, so text before the latest chunk is queued again.
@@ -50,11 +50,11 @@ Public Class GPSReceiver
     DataIn = comport.ReadExisting
     If DataIn Is Nothing Then Exit Sub
     If DataIn.StartsWith("$") Then
-      cu = DataIn
+      nmeaBuffer = DataIn
     Else
-      cu = cu & DataIn
+      nmeaBuffer = nmeaBuffer & DataIn
     End If
-    receivedGpsData.Add(New GPSData With {.Data = cu})
+    receivedGpsData.Add(New GPSData With {.Data = nmeaBuffer})
     ' The timer starts on the first data received. AutoReset then keeps it firing every 100 ms.
     If Not tmrReceivedGpsData.Enabled Then tmrReceivedGpsData.Enabled = True
   End Sub

@@ -12,7 +12,7 @@ Partial Public Class Tree
   Implements IDataErrorInfo, IDisposable
 #Region "Fields"
   Private _ImageIndex As Integer
-  Private fi As Boolean
+  Private isApplyingTreeType As Boolean
 #End Region
 #Region "Properties"
   ''' <summary>
@@ -50,14 +50,14 @@ Partial Public Class Tree
     End Get
     Set(value As String)
       If value Is Nothing Then
-        ' fi is True only while a matching type is being applied below, so a Nothing set during
-        ' that window is ignored instead of clearing TreeType.
-        If fi Then Return
+        ' isApplyingTreeType is True only while a matching type is being applied below, so a Nothing
+        ' set during that window is ignored instead of clearing TreeType.
+        If isApplyingTreeType Then Return
         TreeType = Nothing
       Else
         For Each tt In aEStatic.ArbStaticData.TreeTypes
           If tt.Key.ToUpper = value.ToUpper Then
-            fi = True
+            isApplyingTreeType = True
             Try
               ' Switching a multi-location group (not a range) to "T" can give each location its
               ' own consecutive number. For example, TreeNo 5 with 3 locations gets TreeNo2 7 and
@@ -77,7 +77,7 @@ Partial Public Class Tree
               TreeType = tt
             Finally
               ' The flag is cleared even if the prompt or the assignment throws.
-              fi = False
+              isApplyingTreeType = False
             End Try
             Exit For
           End If

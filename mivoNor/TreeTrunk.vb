@@ -254,7 +254,7 @@ Public Class TreeTrunk
         ''' Refreshes the collection summaries when any trunk property changes, except the key and
         ''' the tree-number lists, which already raise them.
         ''' </summary>
-        Private Sub mu(s1 As Object, e1 As System.ComponentModel.PropertyChangedEventArgs)
+        Private Sub Trunk_PropertyChanged(s1 As Object, e1 As System.ComponentModel.PropertyChangedEventArgs)
             Select Case e1.PropertyName
                 Case NameOf(TreeTrunkGUID)
                     Return 'Skip DBKey
@@ -370,7 +370,7 @@ Public Class TreeTrunk
                         End If
                     Next
                 Else
-                    Dim loop1 As Integer = 0
+                    Dim stemCount As Integer = 0
                     Dim diameters As Double()
                     Dim totalArea As Double
                     Dim averageDiameter As Double
@@ -378,14 +378,14 @@ Public Class TreeTrunk
                     Dim midPointDiameter As Double = 0 'bodge
                     ' The min trunk is skipped unless it is the only trunk. The loop stops at the
                     ' max trunk, or after the first trunk whose height description contains
-                    ' "base". loop1 counts stems, not trunks.
+                    ' "base".
                     For Each trunk In Me
                         If trunk.IsMin And Count > 1 Then
                         Else
                             If trunk.IsMax Then
-                                loop1 = 0
+                                stemCount = 0
                             End If
-                            ReDim Preserve diameters(loop1)
+                            ReDim Preserve diameters(stemCount)
                             If trunk.DbHHeight IsNot Nothing AndAlso trunk.DbHHeight.Description.ToLower.Contains("base") Then
                                 usedBasedDiameter = True
                             End If
@@ -394,12 +394,12 @@ Public Class TreeTrunk
                             Dim noOfStems = trunk.NoOfStems
                             If noOfStems < 1 Then noOfStems = 1
                             averageDiameter += dia * noOfStems
-                            diameters(loop1) = dia
+                            diameters(stemCount) = dia
                             ' Area is summed from radii, (d/2)² per stem, so it can be turned back
                             ' into one diameter of the same cross-section below. Each diameter is
                             ' first capped at 1250 mm and each trunk counts at least one stem.
                             totalArea += ((dia / 2) ^ 2 * noOfStems)
-                            loop1 += noOfStems
+                            stemCount += noOfStems
                             If trunk.IsMax Then
                                 Exit For
                             End If
@@ -408,19 +408,19 @@ Public Class TreeTrunk
                             End If
                         End If
                     Next
-                    If loop1 = 1 Then
+                    If stemCount = 1 Then
                         ' Up to five stems, the result is the single diameter with the same total
                         ' area, 2·√area. Example: trunks of 200 and 300 mm give area 10000 + 22500
                         ' = 32500, √ = 180.3, so 360.6 mm.
                         midPointDiameter = (totalArea ^ 0.5) * 2
                     Else
-                        If loop1 <= 5 Then
+                        If stemCount <= 5 Then
                             midPointDiameter = (totalArea ^ 0.5) * 2
-                        ElseIf loop1 > 5 Then
+                        ElseIf stemCount > 5 Then
                             ' Above five stems this is the mean diameter times √stems. Example:
                             ' six 100 mm stems give 100 × √6 = 244.9 mm. When no trunk is counted,
-                            ' loop1 is 0 and the result is 0.
-                            midPointDiameter = (((averageDiameter / loop1) ^ 2 * loop1) ^ 0.5)
+                            ' stemCount is 0 and the result is 0.
+                            midPointDiameter = (((averageDiameter / stemCount) ^ 2 * stemCount) ^ 0.5)
                         End If
                     End If
                     collRadius.Add(New RPACalculation(0, midPointDiameter))
@@ -572,14 +572,14 @@ Public Class TreeTrunk
         Private Sub Collection_CollectionChanged(sender As Object, e As Specialized.NotifyCollectionChangedEventArgs) Handles MyBase.CollectionChanged
             If e.OldItems IsNot Nothing Then
                 For Each oldItem As TreeTrunk In e.OldItems
-                    RemoveHandler oldItem.PropertyChanged, AddressOf mu
+                    RemoveHandler oldItem.PropertyChanged, AddressOf Trunk_PropertyChanged
                 Next
             End If
             If e.NewItems IsNot Nothing Then
                 For Each newItem As TreeTrunk In e.NewItems
                     ' Trunks added to the list are hooked so that their edits refresh TrunkSummary
                     ' and RPASummary.
-                    AddHandler newItem.PropertyChanged, AddressOf mu
+                    AddHandler newItem.PropertyChanged, AddressOf Trunk_PropertyChanged
                 Next
             End If
             OnPropertyChanged(NameOf(TrunkSummary))

@@ -204,16 +204,16 @@ Partial Public Class XmlDataFile
         XmlDataFile.LoadStatic(Of LandscapeValue)([ref], myXML, [ref].LandscapeValues)
 
         XmlDataFile.LoadStatic(Of Organisation)([ref], myXML, [ref].Organisations)
-        Dim zeroCount As Integer = 0
+        Dim organisationPosition As Integer = 0
         For Each thisOrganisation As Organisation In [ref].Organisations
-            zeroCount += 1
+            organisationPosition += 1
             If thisOrganisation.Key = "" AndAlso thisOrganisation.ID <> 1 AndAlso Not thisOrganisation.Description = "-" Then
                 ' The generated key is Prefix, then the organisation's position in the list as
                 ' three digits, then the current millisecond. For example, prefix "ORG", the third
                 ' organisation and millisecond 457 give "ORG003457". The position counts every
                 ' organisation, not only those with blank keys. Organisations with ID 1 or
                 ' description "-" keep a blank key.
-                thisOrganisation.Key = thisOrganisation.Prefix & zeroCount.ToString("000") & Now.Millisecond.ToString
+                thisOrganisation.Key = thisOrganisation.Prefix & organisationPosition.ToString("000") & Now.Millisecond.ToString
             End If
         Next
         LoadStatic(Of ResponsibleTeam)([ref], myXML, [ref].ResponsibleTeams)

@@ -396,35 +396,35 @@ Partial Public Class XmlDataFile
         ' Without "=", Mid starts at position 1, so the whole entry is read as fields. The fields
         ' are positional: distance~direction~from~E~N~estimated~refs~GPS offset. Missing trailing
         ' fields keep their defaults.
-        Dim dvd() As String = Split(Mid(s, InStr(s, "=") + 1), "~")
-        If IsNumeric(dvd(0)) Then
-          dataItem.Distance = CDbl(dvd(0))
+        Dim parts() As String = Split(Mid(s, InStr(s, "=") + 1), "~")
+        If IsNumeric(parts(0)) Then
+          dataItem.Distance = CDbl(parts(0))
         End If
-        If dvd.GetUpperBound(0) > 0 Then
-          dataItem.Direction = dvd(1)
+        If parts.GetUpperBound(0) > 0 Then
+          dataItem.Direction = parts(1)
         End If
-        If dvd.GetUpperBound(0) > 1 Then
-          dataItem.DirectionFrom = dvd(2)
+        If parts.GetUpperBound(0) > 1 Then
+          dataItem.DirectionFrom = parts(2)
         End If
-        If dvd.GetUpperBound(0) > 2 Then
-          If dvd(3) > "" AndAlso Not Double.IsNaN(dvd(3)) Then
-            dataItem.LocationX = CDbl(dvd(3))
+        If parts.GetUpperBound(0) > 2 Then
+          If parts(3) > "" AndAlso Not Double.IsNaN(parts(3)) Then
+            dataItem.LocationX = CDbl(parts(3))
           End If
         End If
-        If dvd.GetUpperBound(0) > 3 Then
-          If dvd(4) > "" AndAlso Not Double.IsNaN(dvd(4)) Then
-            dataItem.LocationY = CDbl(dvd(4))
+        If parts.GetUpperBound(0) > 3 Then
+          If parts(4) > "" AndAlso Not Double.IsNaN(parts(4)) Then
+            dataItem.LocationY = CDbl(parts(4))
           End If
         End If
-        If dvd.GetUpperBound(0) > 4 AndAlso dvd(5) = "#" Then
+        If parts.GetUpperBound(0) > 4 AndAlso parts(5) = "#" Then
           dataItem.IsEstimated = True
         End If
-        If dvd.GetUpperBound(0) > 5 Then
-          dataItem.LocationReferences = dvd(6)
+        If parts.GetUpperBound(0) > 5 Then
+          dataItem.LocationReferences = parts(6)
         End If
 
-        If dvd.GetUpperBound(0) > 6 AndAlso dvd(7) > "" Then
-          dataItem.GPSOffset = CDbl(dvd(7))
+        If parts.GetUpperBound(0) > 6 AndAlso parts(7) > "" Then
+          dataItem.GPSOffset = CDbl(parts(7))
         End If
 
         ' Duplicates are dropped, and the False result tells the caller that at least one was
@@ -478,13 +478,13 @@ Partial Public Class XmlDataFile
       If InStr(s, "=") > 0 Then
         itm = GetTreeNo(tree.TreeNoPrefix, Left(s, InStr(s, "=") - 1))
       End If
-      Dim dvd() As String = Split(Mid(s, InStr(s, "=") + 1), "~")
-      If dvd.Length = 2 Then
+      Dim parts() As String = Split(Mid(s, InStr(s, "=") + 1), "~")
+      If parts.Length = 2 Then
         ' An entry whose two fields fail conversion, or whose Add throws, is skipped silently. A
         ' (0,0) offset is never stored.
         Try
-          Dim x As Double = CDbl(dvd(0))
-          Dim y As Double = CDbl(dvd(1))
+          Dim x As Double = CDbl(parts(0))
+          Dim y As Double = CDbl(parts(1))
           If x <> 0 Or y <> 0 Then
             tree.Locations.TextOffsets.Add(itm, New System.Windows.Point(x, y))
           End If

@@ -23,8 +23,8 @@ Public Class Search
     Dim xXMLDoc As XmlDocument = New XmlDocument
     xXMLDoc.LoadXml(Me.Search)
     ' Each child of the root element becomes one criterion, appended to any already in the list.
-    For Each xokNode As XmlNode In xXMLDoc.DocumentElement.ChildNodes
-      _SearchCriterian.Add(XmlDataFile.LoadSearchCriteria(arbDBStatic.Ref, xokNode))
+    For Each criteriaNode As XmlNode In xXMLDoc.DocumentElement.ChildNodes
+      _SearchCriterian.Add(XmlDataFile.LoadSearchCriteria(arbDBStatic.Ref, criteriaNode))
     Next
   End Sub
   Public Sub SaveCriteria()
