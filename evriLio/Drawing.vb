@@ -233,13 +233,13 @@ Partial Public Class aEDrawing
         End Function
         Private Function DrawTrunkAndHatch(radius As Double, layer As String, hatchLayer As String) As Circle
             If String.IsNullOrEmpty(layer) Then Return Nothing
-            ' hr is reset only when a trunk is drawn. After the public call it holds the hatch of
+            ' TrunkHatch is reset only when a trunk is drawn. After the public call it holds the hatch of
             ' the last trunk drawn.
-            hr = Nothing
+            TrunkHatch = Nothing
             If String.IsNullOrEmpty(layer) Then Return Nothing
             Dim c = New Circle(drawingPlane, drawingPlane.Origin, radius)
             aE.AddEntity(tree, plot.TreeNo, c, layer, False)
-            hr = aE.AddHatching(c, Plane.XY, tree, plot, aE.Settings.CADHatchTrunkName, hatchLayer)
+            TrunkHatch = aE.AddHatching(c, Plane.XY, tree, plot, aE.Settings.CADHatchTrunkName, hatchLayer)
             Return c
 
         End Function
@@ -255,12 +255,12 @@ Partial Public Class aEDrawing
                 DrawText(textPoint, text, fontHeight, layer.WorksDueLayer(tree))
                 DrawText(textPoint, text, fontHeight, layer.WorksInspectionsDueLayer(tree))
             End If
-            Dim layerK As String = layer.SchemeLayer(tree, False)
+            Dim textLayer As String = layer.SchemeLayer(tree, False)
             ' Deleted trees put their text only on Layer_Deleted.
             If tree.IsDeleted Then
-                layerK = aE.Layer_Deleted
+                textLayer = aE.Layer_Deleted
             End If
-            DrawText(textPoint, text, fontHeight, layerK)
+            DrawText(textPoint, text, fontHeight, textLayer)
         End Sub
         Public Sub DrawText(textPoint As Point3D, text As String, fontHeight As Double, layer As LayerTranslator.LayerOutput)
             If layer.DoNotOutput Then
@@ -276,7 +276,7 @@ Partial Public Class aEDrawing
 
         End Sub
 
-        Public Property hr As Hatch
+        Public Property TrunkHatch As Hatch
     End Class
 
     Private Class TreePlotException

@@ -54,7 +54,7 @@ Public Class KeyboardUI
     Private Show As KeyboardStyles = KeyboardStyles.Hide
     Private Sub OnShowKeyboard(sender As Object, e As KeyboardEventArgs) Handles Me.DoShowKeyboard
         ' True when the keyboard was already showing before this request.
-        Dim oldVal As Boolean = Show <> KeyboardStyles.Hide
+        Dim wasShowing As Boolean = Show <> KeyboardStyles.Hide
 
         Show = e.Show
         If e.Show <> KeyboardStyles.Hide Then
@@ -93,7 +93,7 @@ Public Class KeyboardUI
             ' Case is reset to upper only when the keyboard was hidden before and the new style is
             ' Comments or Address, so the first letter is a capital. Moving between inputs while
             ' the keyboard is shown keeps the current case.
-            If oldVal Then
+            If wasShowing Then
                 'no need to reset case...
             ElseIf (e.Show = KeyboardStyles.Comments) Or (e.Show = KeyboardStyles.Address) Then
                 IsUpperCase = True

@@ -32,16 +32,16 @@ Public Class SetupGridUI
     End Property
 
     ''' <summary>
-    ''' The change callback is named DataChanged, but it is registered on ShowScore, not Data.
+    ''' The change callback ShowScoreChanged is registered on ShowScore.
     ''' WPF does not run it for the default False, only when the value changes.
     ''' </summary>
-    Public Shared ReadOnly ShowScoreProperty As DependencyProperty = DependencyProperty.Register("ShowScore", GetType(Boolean), GetType(SetupGridUI), New PropertyMetadata(False, AddressOf DataChanged))
+    Public Shared ReadOnly ShowScoreProperty As DependencyProperty = DependencyProperty.Register("ShowScore", GetType(Boolean), GetType(SetupGridUI), New PropertyMetadata(False, AddressOf ShowScoreChanged))
 
     ''' <summary>
     ''' Any exception from the column lookup or update is caught and discarded, so a failed
     ''' toggle leaves the Score column as it was.
     ''' </summary>
-    Private Shared Sub DataChanged(ByVal obj As DependencyObject, ByVal e As DependencyPropertyChangedEventArgs)
+    Private Shared Sub ShowScoreChanged(ByVal obj As DependencyObject, ByVal e As DependencyPropertyChangedEventArgs)
         Try
 
             ' SetupGrid exists here because InitializeComponent runs in the constructor,

@@ -10,13 +10,13 @@ Imports mivoNor
 ''' </summary>
 Public Class TreeComboBoxInput
     Inherits TreeInput
-    Public Property ItemsSourceProperty As String
+    Public Property ItemsSourceBindingPath As String
     ''' <summary>
     ''' itemsSourcePath is a binding path, resolved against the control's DataContext.
     ''' </summary>
     Public Sub New(dataProperty As String, requiredName As FieldKeys, itemsSourcePath As String)
         MyBase.New(dataProperty, requiredName)
-        ItemsSourceProperty = itemsSourcePath
+        ItemsSourceBindingPath = itemsSourcePath
         IsComboContainer = True
     End Sub
 
@@ -33,7 +33,7 @@ Public Class TreeComboBoxInput
             .Path = New PropertyPath(DataProperty)
         })
         combo.SetBinding(ItemsControl.ItemsSourceProperty, New Binding() With {
-            .Path = New PropertyPath(ItemsSourceProperty)
+            .Path = New PropertyPath(ItemsSourceBindingPath)
         })
         SetAutoTab(combo)
 

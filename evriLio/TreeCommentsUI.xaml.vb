@@ -11,7 +11,7 @@ Public Class TreeCommentsUI
     ''' The search box handlers trigger this worker to scroll the comments grid into view, instead
     ''' of calling BringCommentsIntoView directly.
     ''' </summary>
-    Private tbwBintoV As New mivoNor.TimedBackgroundWorker("tbwBintoV", Nothing, Sub()
+    Private tbwBringIntoView As New mivoNor.TimedBackgroundWorker("tbwBringIntoView", Nothing, Sub()
                                                                                              BringCommentsIntoView()
                                                                                          End Sub)
 
@@ -86,15 +86,15 @@ Public Class TreeCommentsUI
     End Function
 
     Private Sub SearchTextBox_GotFocus(sender As Object, e As RoutedEventArgs)
-        tbwBintoV.TriggerWork()
+        tbwBringIntoView.TriggerWork()
     End Sub
 
     Private Sub SearchTextBox_KeyUp(sender As Object, e As Input.KeyEventArgs)
-        tbwBintoV.TriggerWork()
+        tbwBringIntoView.TriggerWork()
     End Sub
 
     Private Sub SearchTextBox_TextChanged(sender As Object, e As TextChangedEventArgs)
-        If CType(sender, TextBox).Text > "" Then tbwBintoV.TriggerWork()
+        If CType(sender, TextBox).Text > "" Then tbwBringIntoView.TriggerWork()
     End Sub
 
     ''' <summary>

@@ -105,11 +105,11 @@ Partial Public Class TreeListUI
         Dim fViewTrees As Boolean
         ' If DataContext has no Map property, or Map is Nothing, fViewTrees stays False and the
         ' full column set is built.
-        Dim miMap As Reflection.PropertyInfo = DataContext.GetType.GetProperty("Map")
+        Dim mapProperty As Reflection.PropertyInfo = DataContext.GetType.GetProperty("Map")
         Dim frozen As Integer
 
-        If miMap IsNot Nothing Then
-            Dim map As Object = miMap.GetValue(DataContext)
+        If mapProperty IsNot Nothing Then
+            Dim map As Object = mapProperty.GetValue(DataContext)
             If map IsNot Nothing Then
                 Dim piViewTrees As Reflection.PropertyInfo = map.GetType().GetProperty("ShowItems")
                 fViewTrees = piViewTrees.GetValue(map)
@@ -257,15 +257,15 @@ Partial Public Class TreeListUI
             ' FilteredTrees is optional on DataContext. When present, it gets a new array of the
             ' rows left after filtering, on every filter change. A non-Tree item throws and is
             ' only logged.
-            Dim siMap As Reflection.PropertyInfo = DataContext.GetType.GetProperty("FilteredTrees")
-            If siMap IsNot Nothing Then
+            Dim filteredTreesProperty As Reflection.PropertyInfo = DataContext.GetType.GetProperty("FilteredTrees")
+            If filteredTreesProperty IsNot Nothing Then
 
                 Dim trees As New List(Of Tree)
                 For Each tree As Tree In mainGrid.Items
                     trees.Add(tree)
                 Next
 
-                siMap.SetValue(DataContext, trees.ToArray)
+                filteredTreesProperty.SetValue(DataContext, trees.ToArray)
 
             End If
 

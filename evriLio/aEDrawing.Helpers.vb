@@ -322,22 +322,22 @@ Partial Public Class aEDrawing
     ''' The hatch is added with isPreOffset True, so its boundary must already include OriginOffset.
     ''' The hatch is returned even when adding it failed, so it may not be in the model.
     ''' </summary>
-    Private Function AddHatching(hr As Hatch, tree As Tree, plot As Tree.TreePlot, layer As String) As Hatch
+    Private Function AddHatching(hatch As Hatch, tree As Tree, plot As Tree.TreePlot, layer As String) As Hatch
         Try
-            hr.PatternAngle = Settings.CADHatchAngle
+            hatch.PatternAngle = Settings.CADHatchAngle
             ' In millimetre drawings the scale is multiplied by 1000, e.g. a setting of 0.5
             ' becomes 500.
             If IsMillimetres Then
-                hr.PatternScale = Settings.CADHatchScaleM * 1000
+                hatch.PatternScale = Settings.CADHatchScaleM * 1000
             Else
-                hr.PatternScale = Settings.CADHatchScaleM
+                hatch.PatternScale = Settings.CADHatchScaleM
             End If
             Try
-                AddEntity(tree, plot.TreeNo, hr, layer, True)
+                AddEntity(tree, plot.TreeNo, hatch, layer, True)
             Catch ex As devDept.Eyeshot.EyeshotException
                 ' Treat the cause as a missing hatch: add the pattern name to a list of known missing hatches and reload all hatches
                 If missingHatching Is Nothing Then missingHatching = New List(Of String)
-                If Not missingHatching.Contains(hr.PatternName) Then missingHatching.Add(hr.PatternName)
+                If Not missingHatching.Contains(hatch.PatternName) Then missingHatching.Add(hatch.PatternName)
                 ' Now lets load hatching
                 If Not loadingHatching Then
                     loadingHatching = True
@@ -350,7 +350,7 @@ Partial Public Class aEDrawing
         Catch ex As Exception
             EH.Log(New TreePlotException("Unable to draw canopy hatch for tree " & tree.TreeNoPrefix & tree.TreeNo.ToString, ex))
         End Try
-        Return hr
+        Return hatch
     End Function
 
     Private Sub AddText(tree As Tree, treeNo As Double, layer As String, textPoint As Point3D, text As String, fontHeight As Double, styleName As String)

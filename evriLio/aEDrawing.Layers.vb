@@ -25,7 +25,7 @@ Partial Public Class aEDrawing
 
             ' Layer 0 is forced visible while the temporary region sits on it. Its previous
             ' visibility is saved here and put back after the region is removed.
-            Dim lry0 As Boolean = esModel.Layers(0).Visible
+            Dim layer0Visible As Boolean = esModel.Layers(0).Visible
             ' A temporary ellipse is drawn across the view area, centred on its midpoint, and
             ' selected. ZoomFit(True) then fits only the selected entities, so the zoom covers the
             ' survey area rather than every entity in the model.
@@ -37,7 +37,7 @@ Partial Public Class aEDrawing
                 ' The region is taken out of the model before the Using block disposes it.
                 esModel.Entities.Remove(reg)
             End Using
-            esModel.Layers(0).Visible = lry0
+            esModel.Layers(0).Visible = layer0Visible
         Else
             esModel.ZoomFit()
         End If
@@ -113,8 +113,8 @@ Partial Public Class aEDrawing
             If esModel.DataContext IsNot Nothing Then
                 ' The DataContext only needs a ViewLayers property. Without one, the layer list is
                 ' not built.
-                Dim constraintProperty As System.Reflection.PropertyInfo = esModel.DataContext.GetType.GetProperty("ViewLayers")
-                If constraintProperty IsNot Nothing Then
+                Dim viewLayersProperty As System.Reflection.PropertyInfo = esModel.DataContext.GetType.GetProperty("ViewLayers")
+                If viewLayersProperty IsNot Nothing Then
                     ' The SortedList orders the checkbox list alphabetically by layer name.
                     Dim LayerList As New SortedList(Of String, Layer)
                     LayerList.Clear()
@@ -148,7 +148,7 @@ Partial Public Class aEDrawing
                     Next
                     ' The whole list is replaced on each call, so earlier Layer objects are no
                     ' longer bound.
-                    constraintProperty.SetValue(esModel.DataContext, newList)
+                    viewLayersProperty.SetValue(esModel.DataContext, newList)
                 End If
             End If
         Catch ex As Exception
@@ -331,14 +331,14 @@ Partial Public Class aEDrawing
                 If lyr.Color.R = 255 And lyr.Color.G = 255 And lyr.Color.B = 255 Then lyr.Color = defaultLayerColour
 
                 'Add the layer to the Custom Layers list for display customisation
-                Dim tLayers As Boolean = False
+                Dim alreadyListed As Boolean = False
                 For Each cLayer As CustomLayer In Me.CustomLayers
                     If cLayer.LayerName = name Then
-                        tLayers = True
+                        alreadyListed = True
                         Exit For
                     End If
                 Next
-                If tLayers = False Then
+                If alreadyListed = False Then
                     CustomLayers.Add(New CustomLayer With {.LayerName = name})
                 End If
                 Return name

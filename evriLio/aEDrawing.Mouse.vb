@@ -21,20 +21,20 @@ Partial Public Class aEDrawing
                 Case RePlotEventArgs.PlotArgs.RePlot
                     Dim sw As Stopwatch = New Stopwatch
                     sw.Start()
-                    Dim e2 As Tree = TryCast(sender, Tree)
-                    PlotTree(e2)
-                    RegenAllCurved(e2.Entities)
+                    Dim changedTree As Tree = TryCast(sender, Tree)
+                    PlotTree(changedTree)
+                    RegenAllCurved(changedTree.Entities)
                     Invalidate()
                     sw.Stop()
-                    DebugPrint(e2.TreeNo, "Replotting took " & sw.ElapsedMilliseconds.ToString & " ms")
+                    DebugPrint(changedTree.TreeNo, "Replotting took " & sw.ElapsedMilliseconds.ToString & " ms")
                 Case RePlotEventArgs.PlotArgs.RePlotOnly
                     Dim sw As Stopwatch = New Stopwatch
                     sw.Start()
-                    Dim e2 As Tree = TryCast(sender, Tree)
-                    PlotTree(e2)
-                    RegenAllCurved(e2.Entities)
+                    Dim changedTree As Tree = TryCast(sender, Tree)
+                    PlotTree(changedTree)
+                    RegenAllCurved(changedTree.Entities)
                     sw.Stop()
-                    DebugPrint(e2.TreeNo, "Replotting took " & sw.ElapsedMilliseconds.ToString & " ms")
+                    DebugPrint(changedTree.TreeNo, "Replotting took " & sw.ElapsedMilliseconds.ToString & " ms")
                 Case RePlotEventArgs.PlotArgs.PlotSelected
                     Dim changedTree As Tree = CType(sender, Tree)
                     For Each eyeshotentity As Tree.EyeShotEntity In changedTree.Entities
@@ -76,9 +76,9 @@ Partial Public Class aEDrawing
                     Dim CirclePlane As Plane = New Plane(plotPoint, XAxis, YAxis)
                     ' The temporary circle has a radius of 20 m, or 20000 in millimetre drawings,
                     ' so ZoomFit frames roughly a 40 m square around the tree.
-                    Dim c1 As Double = 20
-                    If IsMillimetres Then c1 = c1 * 1000
-                    Dim zoomTo As Circle = New Circle(CirclePlane, CirclePlane.Origin, c1)
+                    Dim zoomRadius As Double = 20
+                    If IsMillimetres Then zoomRadius = zoomRadius * 1000
+                    Dim zoomTo As Circle = New Circle(CirclePlane, CirclePlane.Origin, zoomRadius)
                     ' Layer 0 is made visible only while the circle is fitted, then restored. The
                     ' circle is removed from the model before its layer visibility is put back.
                     Dim layer0Visible As Boolean = esModel.Layers(0).Visible
@@ -239,8 +239,8 @@ Partial Public Class aEDrawing
                 If Not Settings.CADAllowMoveObjects Then
                     Try
                         If movingTree IsNot Nothing And esModel.ActionMode = actionType.None Then
-                            Dim TestPlot As PropertyInfo = CType(CType(esModel, FrameworkElement).DataContext, Object).GetType.GetProperty("IsPlotting")
-                            If Not CBool(TestPlot.GetValue(CType(esModel, FrameworkElement).DataContext)) Then
+                            Dim isPlottingProperty As PropertyInfo = CType(CType(esModel, FrameworkElement).DataContext, Object).GetType.GetProperty("IsPlotting")
+                            If Not CBool(isPlottingProperty.GetValue(CType(esModel, FrameworkElement).DataContext)) Then
                                 movingTree.Survey.CurrentTree = movingTree
                                 movingTree.IsSelected = True
                             End If
@@ -394,26 +394,26 @@ Partial Public Class aEDrawing
                         ' ties the first entity found wins.
                         Dim dist As Double = 1
                         If IsMillimetres Then dist = 1000
-                        For Each entitycolour As Entity In EntityColours.Keys
+                        For Each candidate As Entity In EntityColours.Keys
                             ' Cheap bounding-box rejection with a fixed margin of 1 drawing unit,
                             ' whatever the units.
-                            If current.X < entitycolour.BoxMin.X - 1 Then Continue For
-                            If current.Y < entitycolour.BoxMin.Y - 1 Then Continue For
-                            If current.X > entitycolour.BoxMax.X + 1 Then Continue For
-                            If current.Y > entitycolour.BoxMax.Y + 1 Then Continue For
-                            If TypeOf entitycolour Is Text Then Continue For
-                            If TypeOf entitycolour Is MultilineText Then Continue For
-                            If Not esModel.Layers(entitycolour.LayerName).Visible Then Continue For
-                            If TypeOf entitycolour Is Circle Then
-                                Dim c As Circle = TryCast(entitycolour, Circle)
+                            If current.X < candidate.BoxMin.X - 1 Then Continue For
+                            If current.Y < candidate.BoxMin.Y - 1 Then Continue For
+                            If current.X > candidate.BoxMax.X + 1 Then Continue For
+                            If current.Y > candidate.BoxMax.Y + 1 Then Continue For
+                            If TypeOf candidate Is Text Then Continue For
+                            If TypeOf candidate Is MultilineText Then Continue For
+                            If Not esModel.Layers(candidate.LayerName).Visible Then Continue For
+                            If TypeOf candidate Is Circle Then
+                                Dim c As Circle = TryCast(candidate, Circle)
                                 Dim d As Double = ((c.Center.X - current.X) ^ 2 + (c.Center.Y - current.Y) ^ 2) ^ 0.5
                                 If d < dist Then
                                     dist = d
                                     closest = c.Center
                                 End If
-                            ElseIf TypeOf entitycolour Is BlockReference Then
-                                Dim b As BlockReference = TryCast(entitycolour, BlockReference)
-                                Dim center As Point3D = New Point3D((entitycolour.BoxMin.X + entitycolour.BoxMax.X) / 2.0F, (entitycolour.BoxMin.Y + entitycolour.BoxMax.Y) / 2.0F)
+                            ElseIf TypeOf candidate Is BlockReference Then
+                                Dim b As BlockReference = TryCast(candidate, BlockReference)
+                                Dim center As Point3D = New Point3D((candidate.BoxMin.X + candidate.BoxMax.X) / 2.0F, (candidate.BoxMin.Y + candidate.BoxMax.Y) / 2.0F)
                                 ' A block snaps to its insertion point when it has one, otherwise
                                 ' to the centre of its bounding box.
                                 If b.InsertionPoint IsNot Nothing Then center = b.InsertionPoint
@@ -424,21 +424,21 @@ Partial Public Class aEDrawing
                                 End If
                             Else
                                 ' For something big, it is too difficult to find the center of the shape and if it is a corner
-                                If entitycolour.BoxSize.X < (ScaleAdjustment / 100.0) * 20 AndAlso entitycolour.BoxSize.Y < (ScaleAdjustment / 100.0) * 20 Then
+                                If candidate.BoxSize.X < (ScaleAdjustment / 100.0) * 20 AndAlso candidate.BoxSize.Y < (ScaleAdjustment / 100.0) * 20 Then
                                     Continue For
                                 End If
-                                If entitycolour.BoxSize.X > ScaleAdjustment * 25 AndAlso entitycolour.BoxSize.Y > ScaleAdjustment * 25 Then
+                                If candidate.BoxSize.X > ScaleAdjustment * 25 AndAlso candidate.BoxSize.Y > ScaleAdjustment * 25 Then
                                     Continue For
                                 End If
-                                If entitycolour.BoxSize.X < ScaleAdjustment * 2 AndAlso entitycolour.BoxSize.Y < ScaleAdjustment * 2 Then
-                                    Dim center As Point3D = New Point3D((entitycolour.BoxMin.X + entitycolour.BoxMax.X) / 2.0F, (entitycolour.BoxMin.Y + entitycolour.BoxMax.Y) / 2.0F)
+                                If candidate.BoxSize.X < ScaleAdjustment * 2 AndAlso candidate.BoxSize.Y < ScaleAdjustment * 2 Then
+                                    Dim center As Point3D = New Point3D((candidate.BoxMin.X + candidate.BoxMax.X) / 2.0F, (candidate.BoxMin.Y + candidate.BoxMax.Y) / 2.0F)
                                     Dim d As Double = ((center.X - current.X) ^ 2 + (center.Y - current.Y) ^ 2) ^ 0.5
                                     If d < dist Then
                                         dist = d
                                         closest = center
                                     End If
-                                ElseIf Not entitycolour.Vertices Is Nothing Then
-                                    For Each corner As Point3D In entitycolour.Vertices
+                                ElseIf Not candidate.Vertices Is Nothing Then
+                                    For Each corner As Point3D In candidate.Vertices
                                         Dim d As Double = ((corner.X - current.X) ^ 2 + (corner.Y - current.Y) ^ 2) ^ 0.5
                                         If d < dist Then
                                             dist = d

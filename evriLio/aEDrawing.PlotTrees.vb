@@ -470,7 +470,7 @@ Partial Public Class aEDrawing
                             For Each treeAttribute In tree.TreeAttributes
                                 If treeAttribute.Attribute.Display Then
                                     AddEntity(tree, plot.TreeNo, circle, treeAttribute.Attribute.LayerName, True)
-                                    If Not drawingUtility.hr Is Nothing Then AddEntity(tree, plot.TreeNo, drawingUtility.hr, treeAttribute.Attribute.LayerName, True)
+                                    If Not drawingUtility.TrunkHatch Is Nothing Then AddEntity(tree, plot.TreeNo, drawingUtility.TrunkHatch, treeAttribute.Attribute.LayerName, True)
                                 End If
                             Next
                         End If

@@ -219,31 +219,31 @@ Partial Public Class aEDrawing
         If pi Is Nothing Then Exit Sub
 
         ' Only the X1, Y1, X2 and Y2 end points of this Shapes.Line are read.
-        Dim cl = DirectCast(pi.GetValue(ViewModel), System.Windows.Shapes.Line)
-        If cl Is Nothing Then
+        Dim referenceLine = DirectCast(pi.GetValue(ViewModel), System.Windows.Shapes.Line)
+        If referenceLine Is Nothing Then
             Invalidate()
             Exit Sub
         End If
 
         ' Equal end points give only the "point A" label, with no line, length or ticks.
-        Dim isLine As Boolean = cl.X1 <> cl.X2 OrElse cl.Y1 <> cl.Y2
+        Dim isLine As Boolean = referenceLine.X1 <> referenceLine.X2 OrElse referenceLine.Y1 <> referenceLine.Y2
 
         Dim pText1 As New Point3D
-        pText1 = New Point3D(cl.X1 + 0.5, cl.Y1 + 0.5)
+        pText1 = New Point3D(referenceLine.X1 + 0.5, referenceLine.Y1 + 0.5)
         text1 = New Entities.Text(pText1, "point A", 0.5 * ScaleAdjustment)
         AddEntity(text1, Layer_ReferenceCircles, False)
 
         If isLine Then
 
-            Dim l1 As New Entities.Line(cl.X1, cl.Y1, cl.X2, cl.Y2)
+            Dim l1 As New Entities.Line(referenceLine.X1, referenceLine.Y1, referenceLine.X2, referenceLine.Y2)
             AddEntity(l1, Layer_ReferenceCircles, False)
             lineRulers.Add(l1)
 
-            Dim pText2 As New Point3D(cl.X2 + 0.5, cl.Y2 + 0.5)
+            Dim pText2 As New Point3D(referenceLine.X2 + 0.5, referenceLine.Y2 + 0.5)
             text2 = New Entities.Text(pText2, "point B", 0.5 * ScaleAdjustment)
             AddEntity(text2, Layer_ReferenceCircles, False)
 
-            Dim pTextR As New Point3D((cl.X1 + cl.X2) / 2 + 0.5, (cl.Y1 + cl.Y2) / 2 + 0.5)
+            Dim pTextR As New Point3D((referenceLine.X1 + referenceLine.X2) / 2 + 0.5, (referenceLine.Y1 + referenceLine.Y2) / 2 + 0.5)
             If IsMillimetres Then
                 ' Millimetres show whole numbers with thousands separators (2500 gives "2,500mm").
                 ' Metres show two decimals (12.3 gives "12.30m").
@@ -254,8 +254,8 @@ Partial Public Class aEDrawing
 
             AddEntity(textRuler, Layer_ReferenceCircles, False)
 
-            Dim p1 As New Point3D(cl.X1, cl.Y1)
-            Dim p2 As New Point3D(cl.X2, cl.Y2)
+            Dim p1 As New Point3D(referenceLine.X1, referenceLine.Y1)
+            Dim p2 As New Point3D(referenceLine.X2, referenceLine.Y2)
 
 
             ' Unit direction of the line; isLine guarantees the length is not zero here.
@@ -264,14 +264,14 @@ Partial Public Class aEDrawing
 
             For i As Double = 0 To Int(l1.Length) Step 0.5 * ScaleAdjustment
                 Dim pAt As New Point3D(p1.X + dx * i, p1.Y + dy * i)
-                Dim idX As Double = 0.5 * ScaleAdjustment
+                Dim tickLength As Double = 0.5 * ScaleAdjustment
                 If i / ScaleAdjustment <> CInt(i / ScaleAdjustment) Then
-                    idX = 0.25 * ScaleAdjustment
+                    tickLength = 0.25 * ScaleAdjustment
                 End If
                 ' (dy, -dx) is perpendicular to the line, so every tick stands on the right-hand
                 ' side going from point A to point B.
-                Dim p1i As New Point3D(pAt.X + dy * idX, pAt.Y - dx * idX)
-                Dim ln As New Entities.Line(pAt, p1i)
+                Dim tickEnd As New Point3D(pAt.X + dy * tickLength, pAt.Y - dx * tickLength)
+                Dim ln As New Entities.Line(pAt, tickEnd)
                 AddEntity(ln, Layer_ReferenceCircles, False)
                 lineRulers.Add(ln)
             Next
