@@ -418,8 +418,7 @@ Public Class TreeTrunk
                             midPointDiameter = (totalArea ^ 0.5) * 2
                         ElseIf stemCount > 5 Then
                             ' Above five stems this is the mean diameter times √stems. Example:
-                            ' six 100 mm stems give 100 × √6 = 244.9 mm. When no trunk is counted,
-                            ' stemCount is 0 and the result is 0.
+                            ' six 100 mm stems give 100 × √6 = 244.9 mm.
                             midPointDiameter = (((averageDiameter / stemCount) ^ 2 * stemCount) ^ 0.5)
                         End If
                     End If
