@@ -102,10 +102,8 @@ Public Class ACExcel
     Public Shared Function ImportHistoric(ByVal fileName As String) As DataTable
         Dim wkst As ACWorksheet = Nothing
         Dim iRowNum As Integer
-        Dim dt As DataTable
         Try
-            dt = ACWorksheet.ReadWorksheet("DataImport", fileName)
-            Return dt
+            Return ACWorksheet.ReadWorksheet("DataImport", fileName)
         Catch ex As Exception
             Throw New ApplicationException("Failed to import file '" & fileName & "' error occurred in row " & iRowNum, ex)
         Finally
@@ -972,9 +970,7 @@ Public Class ACExcel
 
         ' The format callback receives the last used row: 1 for the header plus one per data row.
         If Not dsFormat Is Nothing Then dsFormat(wkst, nrow)
-        Dim endTime As Date = Now
-        Dim duration As TimeSpan = endTime.Subtract(startTime)
-        Debug.WriteLine(duration)
+        Debug.WriteLine(Now.Subtract(startTime))
     End Sub
 #End Region
     ''' <summary>

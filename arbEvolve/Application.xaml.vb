@@ -33,8 +33,7 @@ Public Class Application
             Next
             ' Wrapping keeps the original exception and its stack as InnerException in the log.
             RecentErrors.Add(New RecentError With {.Exception = e.Exception})
-            Dim ex As New ApplicationException("Unhandled exception", e.Exception)
-            EH.Log(ex)
+            EH.Log(New ApplicationException("Unhandled exception", e.Exception))
             e.Handled = True
         Catch ex As Exception
             ' A failure inside this handler is logged, and e.Handled stays False.

@@ -245,7 +245,7 @@ Public Class BaseVM
         ''' </summary>
         Private Function InitialiseSetting(key As String) As Boolean
             If Not mivoNor.aEStatic.ArbStaticData.OurSettings.ContainsKey(key) Then Return True
-            If String.IsNullOrEmpty(CType(mivoNor.aEStatic.ArbStaticData.OurSettings(key), mivoNor.DBClasses.DBC_ArbEvolveSetting).SettingValue) Then Return True
+            If String.IsNullOrEmpty(mivoNor.aEStatic.ArbStaticData.OurSettings(key).SettingValue) Then Return True
             Return False
         End Function
 

@@ -645,8 +645,7 @@ Partial Public Class MainControllerVM
 					_ucPhoto.Initialise()
 					' The path is resolved against the inherited data context, so the photo
 					' control's DataContext follows the current tree.
-					Dim myBinding As New Binding("CurrentSurvey.CurrentTree")
-					_ucPhoto.SetBinding(TreePhotoUI.DataContextProperty, myBinding)
+					_ucPhoto.SetBinding(TreePhotoUI.DataContextProperty, New Binding("CurrentSurvey.CurrentTree"))
 				End If
 			Catch ex As Exception
 				_photoUIFailed = True
@@ -728,8 +727,7 @@ Partial Public Class MainControllerVM
 
 	Public Property ShowSetup As Boolean
 		Get
-			Dim v As Boolean = View = Views.SetUp
-			Return v
+			Return View = Views.SetUp
 		End Get
 		Set(value As Boolean)
 			If ShowSetup = value Then Exit Property

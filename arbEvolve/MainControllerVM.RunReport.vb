@@ -13,8 +13,7 @@ Partial Public Class MainControllerVM
     Private Async Sub LoadChartDataAsync()
         If Me.Reports IsNot Nothing Then
             Dim vm As New WebApiVM
-            Dim rpt As Report = Me.Reports.ItemByKey("DASHCHARTS")
-            Dim ds As DataSet = Await vm.RunReport(rpt)
+            Dim ds As DataSet = Await vm.RunReport(Me.Reports.ItemByKey("DASHCHARTS"))
             _ChartData = acCharting.Initialise(ds)
             _IsLoadingChartData = False
             OnPropertyChanged("ChartData")

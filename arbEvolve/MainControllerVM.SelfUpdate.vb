@@ -26,8 +26,7 @@ Partial Public Class MainControllerVM
             If Not File.Exists(e.FullPath) Then Exit Sub
             ' Names starting with "~" are Office lock or temporary files, not templates.
             If Path.GetFileName(e.FullPath).StartsWith("~") Then Exit Sub
-            Dim filename As String = e.FullPath
-            Select Case Path.GetExtension(filename).ToLower
+            Select Case Path.GetExtension(e.FullPath).ToLower
                 Case ".doc", ".docx", ".dot", ".dotx", ".xls", ".xlsx", ".xlt", ".xltx", ".xlsm", ".xltm"
                     ' AllSurveyReports is rebuilt from the template folder on each read.
                     AllSurveyReportsReset()

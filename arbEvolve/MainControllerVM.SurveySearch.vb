@@ -87,10 +87,6 @@ Partial Public Class MainControllerVM
             ret = False
             If s Is Nothing Then Return False
 
-            Dim c As Survey = s
-
-            If c Is Nothing Then Return False
-
             If s.FileName.ToLower.Contains(SearchSurveys.ToLower) Then ret = True
             If s.JobNo.ToLower.Contains(SearchSurveys.ToLower) Then ret = True
 
@@ -544,7 +540,7 @@ Partial Public Class MainControllerVM
             ' every binding on WebSurveys and is reassigned on each read.
             Dim res As ICollectionView = System.Windows.Data.CollectionViewSource.GetDefaultView(_WebSurveys)
             ' Filter out deleted sites.
-            res.Filter = Function(item) CType(CType(item, Site), Site).IsDeleted = False
+            res.Filter = Function(item) CType(item, Site).IsDeleted = False
             Return res
         End Get
     End Property

@@ -189,12 +189,11 @@ Public Class MainWindow
     Private Function HandleTouch(ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Boolean
         Dim retFlag As Boolean = False
         ' The contact count is the low 16 bits of wParam.
-        Dim hiWord As Integer = wParam.ToInt32() And &HFFFF
-        Dim contactCount As Integer = hiWord
+        Dim contactCount As Integer = wParam.ToInt32() And &HFFFF
         ' Allocate storage and interrogate touch frame.
         Dim touchInputs As devDept.Eyeshot.MultiTouch.Interop.TOUCHINPUT() = New devDept.Eyeshot.MultiTouch.Interop.TOUCHINPUT(contactCount - 1) {}
         ' cbSize must be the size of one TOUCHINPUT structure, not of the whole array.
-        If GetTouchInputInfo(lParam, CInt(contactCount), touchInputs, Runtime.InteropServices.Marshal.SizeOf(touchInputs(0))) Then
+        If GetTouchInputInfo(lParam, contactCount, touchInputs, Runtime.InteropServices.Marshal.SizeOf(touchInputs(0))) Then
             For i As Integer = 0 To contactCount - 1
                 Dim input As devDept.Eyeshot.MultiTouch.Interop.TOUCHINPUT = touchInputs(i)
                 ' TOUCHINPUT coordinates are in hundredths of a screen pixel, so a raw x of 51200

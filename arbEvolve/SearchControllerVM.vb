@@ -128,8 +128,7 @@ Public Class SearchControllerVM
 
     Private Sub Excel()
         Try
-            Dim t As DataTable = CurrentSurvey.Trees.ToTable(False, False)
-            ACExcel.ExportTableToExcel(New DataTable() {t}, True, Nothing)
+            ACExcel.ExportTableToExcel(New DataTable() {CurrentSurvey.Trees.ToTable(False, False)}, True, Nothing)
         Catch ex As Exception
             EH.Log(ex)
         End Try

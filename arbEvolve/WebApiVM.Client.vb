@@ -70,9 +70,7 @@ Partial Public Class WebApiVM
                 .organisationKey = Settings.OrganisationKey
                 .userName = userID
                 If userGuid Is Nothing Then
-                    Dim currentIdentity As System.Security.Principal.WindowsIdentity
-                    currentIdentity = System.Security.Principal.WindowsIdentity.GetCurrent()
-                    .userSid = currentIdentity.User.Value
+                    .userSid = System.Security.Principal.WindowsIdentity.GetCurrent().User.Value
                 Else
                     .userGuid = userGuid
                 End If
@@ -133,10 +131,10 @@ Partial Public Class WebApiVM
 #Region "Post Create Tree Comment"
     Private Function ConvertToInspectionComment(comment As TreeComment) As webApi.TreeSurveyInspectionComment
         Dim apiComment As New webApi.TreeSurveyInspectionComment
-        With DirectCast(comment, DBC_TreeComment).GetAPIModel
+        With comment.GetAPIModel
             apiComment.id = .id
             ' The GUID comes from the local comment, not from the API model.
-            apiComment.treeSurveyInspectionCommentGUID = DirectCast(comment, DBC_TreeComment).TreeCommentGUID
+            apiComment.treeSurveyInspectionCommentGUID = comment.TreeCommentGUID
             apiComment.treeSurveyID = .treeSurveyID
             apiComment.treeNo = .treeNo
             apiComment.commentID = .commentID
@@ -148,9 +146,9 @@ Partial Public Class WebApiVM
 
     Private Function ConvertToRiskComment(comment As TreeComment) As webApi.TreeSurveyRiskComment
         Dim apiComment As New webApi.TreeSurveyRiskComment
-        With DirectCast(comment, DBC_TreeComment).GetAPIModel
+        With comment.GetAPIModel
             apiComment.id = .id
-            apiComment.treeSurveyRiskCommentGUID = DirectCast(comment, DBC_TreeComment).TreeCommentGUID
+            apiComment.treeSurveyRiskCommentGUID = comment.TreeCommentGUID
             apiComment.treeSurveyID = .treeSurveyID
             apiComment.treeNo = .treeNo
             apiComment.commentID = .commentID
@@ -162,9 +160,9 @@ Partial Public Class WebApiVM
 
     Private Function ConvertToWorkComment(comment As TreeComment) As webApi.TreeWorkComment
         Dim apiComment As New webApi.TreeWorkComment
-        With DirectCast(comment, DBC_TreeComment).GetAPIModel
+        With comment.GetAPIModel
             apiComment.id = .id
-            apiComment.treeWorkCommentGUID = DirectCast(comment, DBC_TreeComment).TreeCommentGUID
+            apiComment.treeWorkCommentGUID = comment.TreeCommentGUID
             ' For work comments the shared TreeSurveyID field carries the work ID;
             ' ConvertToComment maps it back the same way.
             apiComment.treeWorkID = .treeSurveyID
@@ -181,13 +179,13 @@ Partial Public Class WebApiVM
     Private Function ConvertToComment(apiComment As webApi.TreeSurveyInspectionComment, treeSurvey As TreeSurvey) As TreeComment
         Dim comment As New TreeComment(treeSurvey) With {.Area = mivoNor.Comment.CommentAreas.Inspection}
         With DBC_TreeSurveyInspectionComment.SetAPIModel(apiComment, treeSurvey)
-            DirectCast(comment, DBC_TreeComment).ID = .ID
-            DirectCast(comment, DBC_TreeComment).TreeCommentGUID = .TreeSurveyInspectionCommentGUID
-            DirectCast(comment, DBC_TreeComment).TreeSurveyID = .TreeSurveyID
-            DirectCast(comment, DBC_TreeComment).TreeNo = .TreeNo
-            DirectCast(comment, DBC_TreeComment).CommentID = .CommentID
-            DirectCast(comment, DBC_TreeComment).Comment = .Comment
-            DirectCast(comment, DBC_TreeComment).CommentTypeID = .CommentTypeID
+            comment.ID = .ID
+            comment.TreeCommentGUID = .TreeSurveyInspectionCommentGUID
+            comment.TreeSurveyID = .TreeSurveyID
+            comment.TreeNo = .TreeNo
+            comment.CommentID = .CommentID
+            comment.Comment = .Comment
+            comment.CommentTypeID = .CommentTypeID
         End With
 
         Return comment
@@ -196,13 +194,13 @@ Partial Public Class WebApiVM
     Private Function ConvertToComment(apiComment As webApi.TreeSurveyRiskComment, treeSurvey As TreeSurvey) As TreeComment
         Dim comment As New TreeComment(treeSurvey) With {.Area = mivoNor.Comment.CommentAreas.Risk}
         With DBC_TreeSurveyRiskComment.SetAPIModel(apiComment, treeSurvey)
-            DirectCast(comment, DBC_TreeComment).ID = .ID
-            DirectCast(comment, DBC_TreeComment).TreeCommentGUID = .TreeSurveyRiskCommentGUID
-            DirectCast(comment, DBC_TreeComment).TreeSurveyID = .TreeSurveyID
-            DirectCast(comment, DBC_TreeComment).TreeNo = .TreeNo
-            DirectCast(comment, DBC_TreeComment).CommentID = .CommentID
-            DirectCast(comment, DBC_TreeComment).Comment = .Comment
-            DirectCast(comment, DBC_TreeComment).CommentTypeID = .CommentTypeID
+            comment.ID = .ID
+            comment.TreeCommentGUID = .TreeSurveyRiskCommentGUID
+            comment.TreeSurveyID = .TreeSurveyID
+            comment.TreeNo = .TreeNo
+            comment.CommentID = .CommentID
+            comment.Comment = .Comment
+            comment.CommentTypeID = .CommentTypeID
         End With
         Return comment
     End Function
@@ -212,13 +210,13 @@ Partial Public Class WebApiVM
         ' Work comments are attached to the survey that owns the work.
         Dim comment As New TreeComment(treeWork.TreeSurvey) With {.Area = mivoNor.Comment.CommentAreas.Works}
         With DBC_TreeWorkComment.SetAPIModel(apiComment, treeWork)
-            DirectCast(comment, DBC_TreeComment).ID = .ID
-            DirectCast(comment, DBC_TreeComment).TreeCommentGUID = .TreeWorkCommentGUID
-            DirectCast(comment, DBC_TreeComment).TreeSurveyID = .TreeWorkID
-            DirectCast(comment, DBC_TreeComment).TreeNo = .TreeNo
-            DirectCast(comment, DBC_TreeComment).CommentID = .CommentID
-            DirectCast(comment, DBC_TreeComment).Comment = .Comment
-            DirectCast(comment, DBC_TreeComment).CommentTypeID = .CommentTypeID
+            comment.ID = .ID
+            comment.TreeCommentGUID = .TreeWorkCommentGUID
+            comment.TreeSurveyID = .TreeWorkID
+            comment.TreeNo = .TreeNo
+            comment.CommentID = .CommentID
+            comment.Comment = .Comment
+            comment.CommentTypeID = .CommentTypeID
         End With
         Return comment
     End Function

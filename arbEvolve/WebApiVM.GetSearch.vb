@@ -41,8 +41,7 @@ Partial Public Class WebApiVM
     End Function
 
     Private Async Function ApiPostReferenceData(ref As webApi.AllReferenceData) As Task(Of webApi.DataGet)
-        Dim rs = Await ApiRequest(Of webApi.DataGet)("/api/referencedata", New webApi.DataGet With {.id = webApi.eLoadSpecificationDataItem._full, .full = ref}, "upload reference data", True)
-        Return rs
+        Return Await ApiRequest(Of webApi.DataGet)("/api/referencedata", New webApi.DataGet With {.id = webApi.eLoadSpecificationDataItem._full, .full = ref}, "upload reference data", True)
     End Function
 
 

@@ -49,7 +49,7 @@ Partial Public Class WebApiVM
                 Dim treeSurvey As TreeSurvey = DBC_TreeSurvey.SetAPIModel(iTreeSurvey, tree)
                 ' If the survey ID is not in site.Surveys, this uses whatever ItemByID returns for
                 ' a missing ID.
-                treeSurvey.Survey = site.Surveys.ItemByID(CType(treeSurvey, DBC_TreeSurvey).SurveyID) 'this has to be done before A???? CODE BECAUSE THE TREE fUNCTION ON THE SURVEY USES ARGUMENTS NOT VARIABLS
+                treeSurvey.Survey = site.Surveys.ItemByID(treeSurvey.SurveyID) 'this has to be done before A???? CODE BECAUSE THE TREE fUNCTION ON THE SURVEY USES ARGUMENTS NOT VARIABLS
                 tree.TreeSurveys.Add(treeSurvey) ' add the treesurvey to the tree
                 'trees.treeSurveys.heights
                 For Each iHeight As webApi.TreeHeight In iTreeSurvey.heights

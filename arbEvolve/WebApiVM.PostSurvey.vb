@@ -133,8 +133,7 @@ Partial Public Class WebApiVM
         Next
         For Each treeWork In tree.TreeWorks
           If treeWork.TreeWorkGUID.GetValueOrDefault = Guid.Empty Then treeWork.TreeWorkGUID = Guid.NewGuid
-          Dim x = treeWork.TreeSurveyGUID.GetValueOrDefault = Guid.Empty
-          If treeWork.SurveyGUID <> Guid.Empty AndAlso x Then
+          If treeWork.SurveyGUID <> Guid.Empty AndAlso treeWork.TreeSurveyGUID.GetValueOrDefault = Guid.Empty Then
             For Each ts In tree.TreeSurveys
               If ts.SurveyGUID = treeWork.SurveyGUID Then
                 treeWork.TreeSurveyGUID = ts.TreeSurveyGUID

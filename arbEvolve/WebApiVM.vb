@@ -83,7 +83,7 @@ Partial Public Class WebApiVM : Inherits BaseVM
                 ' with no match keep ID 0.
                 If af.ID = 0 Then
                     For Each rf In apiRef.fields
-                        If rf.fieldKey.ToUpper = CType(af, DBC_Field).FieldKey.ToUpper Then
+                        If rf.fieldKey.ToUpper = af.FieldKey.ToUpper Then
                             af.ID = rf.id
                             Exit For
                         End If
@@ -106,7 +106,7 @@ Partial Public Class WebApiVM : Inherits BaseVM
                     Dim field = aEStatic.ArbStaticData.Fields.ItemByKey(aEStatic.ArbStaticData.Fields.ItemByID(axApi.fieldID).Key)
                     If EH.IsAccordPC AndAlso field Is Nothing Then Stop
                     ' Only RequiredFieldID is written on the survey-type link for this field.
-                    If field IsNot Nothing Then CType(field.SurveyTypeField(aEStatic.ArbStaticData.SurveyTypes.ItemByID(axApi.surveyTypeID)), DBC_SurveyTypeField).RequiredFieldID = axApi.requiredFieldID
+                    If field IsNot Nothing Then field.SurveyTypeField(aEStatic.ArbStaticData.SurveyTypes.ItemByID(axApi.surveyTypeID)).RequiredFieldID = axApi.requiredFieldID
                 End If
             Next
 
