@@ -29,9 +29,7 @@ Partial Public Class ArbExcel
         End Try
 
 
-        Dim wkbk = app.Workbooks.Open(templateFilename)
-
-        Dim doc = wkbk
+        Dim doc = app.Workbooks.Open(templateFilename)
         Dim wb As New ArbEvolveExcelOutput
         wb.InitialiseSheet(doc)
         wb.Workbook = doc

@@ -77,7 +77,7 @@ Public Class CommentTypeArea
             ' Edits to the returned collection are copied to the shared list. Added comments join
             ' it once and are forced into this area, and removed comments leave it. Changes to the
             ' shared list do not flow back into a collection already returned.
-            AddHandler CType(retVal, Comment.Collection).CollectionChanged,
+            AddHandler retVal.CollectionChanged,
                 Sub(sender As Object, e As Specialized.NotifyCollectionChangedEventArgs)
                     If e.NewItems IsNot Nothing Then
                         For Each cmt As Comment In e.NewItems

@@ -282,8 +282,8 @@ Partial Public Class Tree
     Dim l As New TreeNumber.Collection(TreeNo, TreeNo2, TreeNoPrefix)
     ' Woodland and hedge entries are always Min (-1), Max (-2), then the tree's own number.
     If IsWoodlandOrHedge Then
-      l.Add(New TreeNumber(-1))
-      l.Add(New TreeNumber(-2))
+      l.Add(New TreeNumber(TREE_NO_MIN))
+      l.Add(New TreeNumber(TREE_NO_MAX))
       l.Add(New TreeNumber(TreeNo, TreeNoPrefix))
       Return l
     End If
@@ -295,8 +295,8 @@ Partial Public Class Tree
     For i = CInt(TreeNo) To CInt(TreeNo2)
       l.Add(New TreeNumber(i))
     Next
-    If TreeNo2 = 0 And forDiameter Then l.Add(New TreeNumber(-1))
-    If TreeNo2 = 0 And forDiameter Then l.Add(New TreeNumber(-2))
+    If TreeNo2 = 0 And forDiameter Then l.Add(New TreeNumber(TREE_NO_MIN))
+    If TreeNo2 = 0 And forDiameter Then l.Add(New TreeNumber(TREE_NO_MAX))
     Return l
   End Function
   Public ReadOnly Property TreeNoLabel As String
@@ -321,8 +321,8 @@ Partial Public Class Tree
       Return ""
     End If
     Select Case treeNo
-      Case -2 : Return "Max"
-      Case -1 : Return "Min"
+      Case TREE_NO_MAX : Return "Max"
+      Case TREE_NO_MIN : Return "Min"
       Case 0
         If prefix > "" AndAlso prefix <> "T" Then Return "Avg"
         Return ""
@@ -338,8 +338,8 @@ Partial Public Class Tree
   Public Shared Function TreeIDFromString(value As String) As Integer
     If value Is Nothing Then Return 0
     Select Case value.Trim
-      Case "Max" : Return -2
-      Case "Min" : Return -1
+      Case "Max" : Return TREE_NO_MAX
+      Case "Min" : Return TREE_NO_MIN
       Case "Avg" : Return 0
       Case "" : Return 0
     End Select
@@ -359,19 +359,19 @@ Partial Public Class Tree
   ''' </summary>
   Friend Function AddNextTreeNo(Of T As TreeNumberItem)(treeNo As Integer, measurements As TreeItemCollection(Of T)) As Integer
     If treeNo = 0 Then Return 0
-    If treeNo = -2 Then 'Max value required
+    If treeNo = TREE_NO_MAX Then 'Max value required
       Dim hasMin As Boolean
       'Check if there is not already a min or max value
       For Each item As T In measurements
-        If item.TreeNo = -1 Then hasMin = True
+        If item.TreeNo = TREE_NO_MIN Then hasMin = True
       Next
-      If Not hasMin Then Return -1 'Add the min value first
+      If Not hasMin Then Return TREE_NO_MIN 'Add the min value first
     End If
     Dim nextIsIt As Boolean
     For Each tn In TreeNos
       Dim tNo = CInt(tn.TreeNo)
-      If tNo = -1 Then Continue For
-      If tNo = -2 And treeNo = -1 Then Return tNo 'Have added a max but now need a min
+      If tNo = TREE_NO_MIN Then Continue For
+      If tNo = TREE_NO_MAX And treeNo = TREE_NO_MIN Then Return tNo 'Have added a max but now need a min
       If nextIsIt Then Return tNo
       If treeNo = tNo Then nextIsIt = True
     Next
@@ -404,8 +404,8 @@ Partial Public Class Tree
       For Each item As T In measurements
         If item Is newTree Then Continue For
         If item.TreeNo = newTree.TreeNo Then
-          If item.TreeNo = -1 Then Return "This tree already has a minimum " & description
-          If item.TreeNo = -2 Then Return "This tree already has a maximum " & description
+          If item.TreeNo = TREE_NO_MIN Then Return "This tree already has a minimum " & description
+          If item.TreeNo = TREE_NO_MAX Then Return "This tree already has a maximum " & description
           If minMaxOnly Then Continue For
           'Allow both min and max, but not two max or min etc. - should not be possible - but just in case, stop it here.
           Return "This tree already has a " & description

@@ -953,8 +953,7 @@ Partial Public Class Tree
             ' when no spread or no positive height exists.
             If aveHeight <= 0 Then Return Nothing
 
-            Dim size = aveHeight * radius
-            Return size
+            Return aveHeight * radius
         End Get
     End Property
 

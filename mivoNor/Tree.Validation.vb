@@ -54,7 +54,7 @@ Partial Public Class Tree
 
                     Try
 
-                        objNewData = DirectCast(Me, IDataErrorInfo)
+                        objNewData = Me
 
                         'If a Children exist for this Tree then check against them
                         If GroupGUID <> Guid.Empty Then Continue For

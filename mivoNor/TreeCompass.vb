@@ -771,8 +771,7 @@ Public Class TreeCompass
         End If
         If invertX Then x = -x
         If invertY Then y = -y
-        Dim Point = New Point(x, -y)
-        Return Point
+        Return New Point(x, -y)
     End Function
 
     ''' <summary>

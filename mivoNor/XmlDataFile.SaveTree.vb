@@ -264,8 +264,7 @@ Partial Public Class XmlDataFile
             itm.RPAIncursions = GetAttribute(node, XML_TREE_RPA_INCURSIONS)
 
             itm.ReInspectionDate = GetAttributeDateNullable(node, "ReInspectionDate")
-            Dim sStart = GetAttributeDate(node, "SurveyDateTime")
-            itm.SurveyedDateTime = sStart
+            itm.SurveyedDateTime = GetAttributeDate(node, "SurveyDateTime")
 
             LoadHeights(ref, itm, itm.Heights, GetAttribute(node, XML_TREE_HEIGHT))
             LoadTrunks(ref, itm, itm.Trunks, GetAttribute(node, XML_TREE_TRUNK))

@@ -532,7 +532,7 @@ Partial Public Class XmlDataFile
 
     Private Shared Sub SaveStatic(Of T As {IQStaticItem, New})(ByVal doc As XmlDocument, ByVal col As IQStaticItem.Collection(Of T), ByVal saveRoutine As dsSaveStatic(Of T))
 
-        Dim nodeName = CType(New T, T).XMLGroupName
+        Dim nodeName = (New T).XMLGroupName
 
         'setup group
         Dim elExisting As New List(Of XmlNode)
@@ -548,8 +548,7 @@ Partial Public Class XmlDataFile
             col.Remove(v)
         Next
 
-        Dim itmTest = (Activator.CreateInstance(Of T)())
-        If TypeOf itmTest Is IUniqueKey Then
+        If TypeOf New T Is IUniqueKey Then
             SaveStatic(Of T)(col, tmpListForDeleting)
         End If
 
@@ -561,7 +560,7 @@ Partial Public Class XmlDataFile
 
             groupNode.AppendChild(itmNode)
 
-            saveRoutine(itmNode, CType(itm, T), col)
+            saveRoutine(itmNode, itm, col)
             ' The item points to the new node only after the save routine has run.
             itm.xmlNode = itmNode
         Next

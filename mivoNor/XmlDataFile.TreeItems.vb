@@ -40,12 +40,12 @@ Partial Public Class XmlDataFile
         treeNo = treeNo.Replace("G", "")
 
         'There maybe be a special treecode for Min or Max which is handled specially and not synchronised
-        If treeNo = "Min" Then Return -1
-        If treeNo = "Max" Then Return -2
+        If treeNo = "Min" Then Return Tree.TREE_NO_MIN
+        If treeNo = "Max" Then Return Tree.TREE_NO_MAX
 
         'Or just use as is
-        If treeNo = (-1).ToString Then Return -1
-        If treeNo = (-2).ToString Then Return -2
+        If treeNo = Tree.TREE_NO_MIN.ToString Then Return Tree.TREE_NO_MIN
+        If treeNo = Tree.TREE_NO_MAX.ToString Then Return Tree.TREE_NO_MAX
 
         'Select lead no before a dash
         If treeNo.Contains("-") Then treeNo = treeNo.Substring(0, treeNo.IndexOf("-"))
