@@ -160,8 +160,7 @@ Partial Public Class aEDrawing
                     For i = 0 To pts.Length - 2
                         Dim p1 = pts(i)
                         Dim p2 = pts(i + 1)
-                        Dim c2 = New Arc(Plane.XY, (p1 + p2) / 2, p2, p1)
-                        subCurves.Add(c2)
+                        subCurves.Add(New Arc(Plane.XY, (p1 + p2) / 2, p2, p1))
 
                     Next
                     Dim composite = New CompositeCurve(subCurves)

@@ -170,8 +170,8 @@ Partial Public Class TreeListUI
             AddColumn(FieldKeys.TPO, "TPO", "TPO", 60)
             AddColumn(FieldKeys.TagNo, "Tag No", "TagNo", 60)
 
-            AddColumn(0, "Errors", "HasErrors", 60)
-            AddColumn(0, "Missing Data", "ValidationErrorsIncInspection", 200)
+            AddColumn(FieldKeys.Unknown, "Errors", "HasErrors", 60)
+            AddColumn(FieldKeys.Unknown, "Missing Data", "ValidationErrorsIncInspection", 200)
 
         End If
 
@@ -232,7 +232,7 @@ Partial Public Class TreeListUI
 
         Dim fields As FieldKeyDictionary = Field.AllKeys
 
-        If thisField = 0 OrElse Not fields(thisField).IsVisible Then
+        If thisField = FieldKeys.Unknown OrElse Not fields(thisField).IsVisible Then
             Return Nothing
         End If
         Dim col As New Telerik.Windows.Controls.GridViewDataColumn()

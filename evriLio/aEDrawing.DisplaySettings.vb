@@ -189,9 +189,7 @@ Partial Public Class aEDrawing
 
     Private Sub ApplyMapDisplayTreeNo()
 
-        Dim o = Settings.MapDisplayTreeNo
-
-        Layer_TreeNo.DisplayCustomLayer(Settings.MapDisplayStyle, o)
+        Layer_TreeNo.DisplayCustomLayer(Settings.MapDisplayStyle, Settings.MapDisplayTreeNo)
 
 
     End Sub
@@ -215,14 +213,12 @@ Partial Public Class aEDrawing
     End Sub
 
     Private Sub ApplyMapDisplaySpecies()
-        Dim o = Settings.MapDisplaySpecies
-        Layer_Species.DisplayCustomLayer(Settings.MapDisplayStyle, o)
+        Layer_Species.DisplayCustomLayer(Settings.MapDisplayStyle, Settings.MapDisplaySpecies)
 
     End Sub
 
     Private Sub ApplyMapDisplayShadow()
-        Dim o = Settings.MapDisplayShadow
-        Layer_Shadow.DisplayCustomLayer(Settings.MapDisplayStyle, o)
+        Layer_Shadow.DisplayCustomLayer(Settings.MapDisplayStyle, Settings.MapDisplayShadow)
     End Sub
     Private Sub ApplyMapDisplayGrid()
 
@@ -301,9 +297,7 @@ Partial Public Class aEDrawing
             ' If highlighting was never turned on there is nothing to hide, so turning it off does
             ' nothing.
             If lstDisplayPoints IsNot Nothing Then
-                Dim l As String = Layer_Points
-
-                DisplayCustomLayer(l, o)
+                DisplayCustomLayer(Layer_Points, o)
             End If
 
 
@@ -312,9 +306,7 @@ Partial Public Class aEDrawing
     End Sub
 
     Private Sub ApplyMapDisplayRPA()
-        Dim o As Boolean = Settings.MapDisplayRPA
-
-        Layer_RPA.DisplayCustomLayer(Settings.MapDisplayStyle, o)
+        Layer_RPA.DisplayCustomLayer(Settings.MapDisplayStyle, Settings.MapDisplayRPA)
     End Sub
 
     Private Sub ApplyMapDisplayCanopy()
@@ -335,9 +327,7 @@ Partial Public Class aEDrawing
 
     Private Sub ApplyMapDisplayHatching()
 
-        Dim o As Boolean = Settings.MapDisplayHatching
-
-        Layer_CanopyHatch.DisplayCustomLayer(Settings.MapDisplayStyle, o)
+        Layer_CanopyHatch.DisplayCustomLayer(Settings.MapDisplayStyle, Settings.MapDisplayHatching)
         ' Group hatching follows MapDisplayHatchingGroup, independent of MapDisplayHatching.
         Layer_CanopyHatchGroup.DisplayCustomLayer(Settings.MapDisplayStyle, Settings.MapDisplayHatchingGroup)
 
@@ -354,8 +344,7 @@ Partial Public Class aEDrawing
 
     Private Sub ApplyMapDisplayCategory()
 
-        Dim o = Settings.MapDisplayCategory
-        Layer_Category.DisplayCustomLayer(Settings.MapDisplayStyle, o)
+        Layer_Category.DisplayCustomLayer(Settings.MapDisplayStyle, Settings.MapDisplayCategory)
 
 
     End Sub

@@ -68,8 +68,7 @@ Partial Public Class aEDrawing
         Friend Property Line2Point2 As devDept.Geometry.Point3D
 
         Private Function Point3DToPoint(point As devDept.Geometry.Point3D) As System.Windows.Point
-            Dim ls As New System.Windows.Point(point.X, point.Y)
-            Return ls
+            Return New System.Windows.Point(point.X, point.Y)
         End Function
 
         Public ReadOnly Property Line1P1 As System.Windows.Point

@@ -187,16 +187,13 @@ Partial Public Class aEDrawing
             MiniMap = (maxX.Value - minX.Value).ToString("#,##0.0") & "m by " & (maxY.Value - minY.Value).ToString("#,##0.0") & "m"
         End If
 
-        Dim vf As Integer = 1
-        If IsMillimetres Then vf = 1000
-
         Dim ToNeighbour As String
-        ' vf converts millimetres to metres before the km/m choice. Example: 1,500,000 mm becomes
-        ' 1,500 m and is shown as "1.5km".
-        If CurrentIsland.DistanceToNearest / vf > 1000 Then
-            ToNeighbour = (CurrentIsland.DistanceToNearest / vf / 1000).ToString("#,##0.0") & "km"
+        ' ScaleAdjustment converts millimetres to metres before the km/m choice. Example:
+        ' 1,500,000 mm becomes 1,500 m and is shown as "1.5km".
+        If CurrentIsland.DistanceToNearest / ScaleAdjustment > 1000 Then
+            ToNeighbour = (CurrentIsland.DistanceToNearest / ScaleAdjustment / 1000).ToString("#,##0.0") & "km"
         Else
-            ToNeighbour = (CurrentIsland.DistanceToNearest / vf).ToString("#,##0.0") & "m"
+            ToNeighbour = (CurrentIsland.DistanceToNearest / ScaleAdjustment).ToString("#,##0.0") & "m"
         End If
 
         EH.MsgBox(CurrentIsland.Count.ToString("#,##0") & " objects spread over " & MiniMap & " area" & vbCrLf &
@@ -239,8 +236,8 @@ Partial Public Class aEDrawing
                 If Not Settings.CADAllowMoveObjects Then
                     Try
                         If movingTree IsNot Nothing And esModel.ActionMode = actionType.None Then
-                            Dim isPlottingProperty As PropertyInfo = CType(CType(esModel, FrameworkElement).DataContext, Object).GetType.GetProperty("IsPlotting")
-                            If Not CBool(isPlottingProperty.GetValue(CType(esModel, FrameworkElement).DataContext)) Then
+                            Dim isPlottingProperty As PropertyInfo = esModel.DataContext.GetType.GetProperty("IsPlotting")
+                            If Not CBool(isPlottingProperty.GetValue(esModel.DataContext)) Then
                                 movingTree.Survey.CurrentTree = movingTree
                                 movingTree.IsSelected = True
                             End If
@@ -304,7 +301,7 @@ Partial Public Class aEDrawing
         esModel.ScreenToPlane(RenderContextUtility.ConvertPoint(esModel.GetMousePosition(e)), Plane.XY, current)
         ' The view model gets the cursor position minus OriginOffset, so coordinates are shown
         ' relative to the site origin and not in raw drawing units.
-        If piCurrentMousePoint IsNot Nothing Then piCurrentMousePoint.SetValue(ViewModel, New System.Windows.Point(current.X - CDbl(OriginOffset.X), current.Y - CDbl(OriginOffset.Y)))
+        If piCurrentMousePoint IsNot Nothing Then piCurrentMousePoint.SetValue(ViewModel, New System.Windows.Point(current.X - OriginOffset.X, current.Y - OriginOffset.Y))
 
         If e.LeftButton = Input.MouseButtonState.Pressed AndAlso esModel.ActionMode = actionType.None Then
             If esModel.ActiveViewport.ToolBar.Contains(RenderContextUtility.ConvertPoint(esModel.GetMousePosition(e))) Then Exit Sub
@@ -330,8 +327,7 @@ Partial Public Class aEDrawing
                     End If
                 Else
                     If movingGroupCanopy IsNot Nothing Then
-                        Dim n As Date = Now
-                        Debug.Print(n.ToString("HH:mm:ss"))
+                        Debug.Print(Now.ToString("HH:mm:ss"))
                         movingTree.OffsetTree(movingGroupCanopy, delta.X, delta.Y)
                     Else
                         movingTree.OffsetTree(movingTreeNo, delta.X, delta.Y)

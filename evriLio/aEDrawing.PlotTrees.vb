@@ -378,7 +378,7 @@ Partial Public Class aEDrawing
                                 Dim canopyAsCurve As Curve = drawingUtility.DrawCanopyAndHatch(locations, True, False)
                                 If Not canopyAsCurve Is Nothing AndAlso canopyRadius <> 0 AndAlso Settings.ShowGroupRPA Then
                                     'Normally small distances and not 3d.   False is default for third mandatory argument
-                                    AddEntity(tree, plot.TreeNo, DirectCast(canopyAsCurve.Clone, Curve).Offset(canopyRadius, New Vector3D(0, 0, 1)), layer, True)
+                                    AddEntity(tree, plot.TreeNo, DirectCast(canopyAsCurve.Clone, Curve).Offset(canopyRadius, Vector3D.AxisZ), layer, True)
                                 End If
 
                             End If

@@ -361,8 +361,7 @@ Partial Public Class aEDrawing
     Private Sub RegenAllCurved(entities As EntityList)
         ' The tolerance follows the drawing units: a setting of 0.01 becomes 10 in millimetre
         ' drawings. The angle limit is π/6, which is 30 degrees.
-        Dim cad_tolerance = Settings.CADCurveTolerance * Me.ScaleAdjustment
-        entities.RegenAllCurved(cad_tolerance, Math.PI / 6, Nothing)
+        entities.RegenAllCurved(Settings.CADCurveTolerance * Me.ScaleAdjustment, Math.PI / 6, Nothing)
     End Sub
 
 #End Region
