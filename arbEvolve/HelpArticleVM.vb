@@ -88,8 +88,8 @@ Public Class HelpArticleVM
     End Sub
 
     ''' <summary>
-    ''' SearchHelp() stores its results in searchResults. Articles is assigned from searchResults only in
-    ''' SearchHelp(ex).
+    ''' SearchHelp() stores its results in searchResults. Articles is assigned from searchResults
+    ''' only in SearchHelp(ex).
     ''' </summary>
     Private tbwSearch As TimedBackgroundWorker = New TimedBackgroundWorker("HelpArticleVM.tbwSearch", AddressOf SearchHelp, AddressOf SearchHelp)
 

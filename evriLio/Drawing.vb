@@ -232,8 +232,8 @@ Partial Public Class aEDrawing
         End Function
         Private Function DrawTrunkAndHatch(radius As Double, layer As String, hatchLayer As String) As Circle
             If String.IsNullOrEmpty(layer) Then Return Nothing
-            ' TrunkHatch is reset only when a trunk is drawn. After the public call it holds the hatch of
-            ' the last trunk drawn.
+            ' TrunkHatch is reset only when a trunk is drawn. After the public call it holds the
+            ' hatch of the last trunk drawn.
             TrunkHatch = Nothing
             If String.IsNullOrEmpty(layer) Then Return Nothing
             Dim c = New Circle(drawingPlane, drawingPlane.Origin, radius)
