@@ -938,9 +938,9 @@ Public Class Survey
     Private Sub DeleteSurvey()
         Try
             If EH.MsgBox("Do you want to delete this survey?", MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then Exit Sub
+            Dim backupsPath As String = Path.GetDirectoryName(SurveyFile) & "\Backups"
             ' Backups are kept when a conflicted copy is deleted.
             If Not IsConflictedCopy Then
-                Dim backupsPath As String = Path.GetDirectoryName(SurveyFile) & "\Backups"
                 If IO.Directory.Exists(backupsPath) Then
                     For Each backupFile As String In IO.Directory.GetFiles(backupsPath, "*.20*")
                         File.Delete(backupFile)
@@ -951,10 +951,9 @@ Public Class Survey
                 File.Delete(SurveyFile)
                 ' After the file is deleted, the Backups folder and then the survey folder are
                 ' removed if they are left empty.
-                Dim folderName As String = Path.GetDirectoryName(SurveyFile) & "\Backups"
-                If IO.Directory.Exists(folderName) Then
-                    If IO.Directory.GetFiles(folderName, "*.*").Length = 0 Then
-                        IO.Directory.Delete(folderName)
+                If IO.Directory.Exists(backupsPath) Then
+                    If IO.Directory.GetFiles(backupsPath, "*.*").Length = 0 Then
+                        IO.Directory.Delete(backupsPath)
                     End If
                 End If
                 Dim dirName As String = Path.GetDirectoryName(SurveyFile)
