@@ -45,6 +45,8 @@ Public Class ImportVM
                 ' arb survey
                 dt = ImportFile(fileName)
             End If
+            ' Nothing when the user cancels the sheet choice.
+            If dt Is Nothing Then Exit Sub
             ' Check for OTIS survey
             If dt.Columns.Count > 10 Then
                 ' More than 10 columns with "Recommendations" first is taken as an OTIS layout.
@@ -120,6 +122,7 @@ Public Class ImportVM
                                         si.tree.Survey = Nothing
                                         ' Swap the new tree with the existing tree
                                         si.tree = tr
+                                        done.Add(tr)
                                         ' Set overwrite flag
                                         overwrite = True
                                         Exit For
@@ -139,6 +142,7 @@ Public Class ImportVM
                             If .Site.Address1 = "" Then .Site.Address1 = si.ImportColumnToString({"Address1"})
                         End If
                         Dim inspectedDate = si.ImportColumnToDate({"Inspected"})
+                        Dim movedToSurvey = False
                         If inspectedDate IsNot Nothing Then
                             If .SurveyDate Is Nothing Then .SurveyDate = inspectedDate
                             ' An inspected date more than 7 days from the survey date moves the
@@ -153,6 +157,7 @@ Public Class ImportVM
                                     If Math.Abs((inspectedDate.Value - ts.SurveyDate.Value).Days) < 7 Then
                                         ' Set survey to new appropriate survey
                                         si.tree.CurrentTreeSurvey = New TreeSurvey(si.tree) With {.Survey = ts}
+                                        movedToSurvey = True
                                         Exit For
                                     End If
                                 Next
@@ -167,7 +172,7 @@ Public Class ImportVM
 
                         ' Attach tree to Survey if this is a new tree
                         If si.tree.CurrentTreeSurvey Is Nothing Then si.tree.CurrentTreeSurvey = New TreeSurvey(si.tree) With {.Survey = MainControllerVM.ViewModel.CurrentSurvey}
-                        If si.tree.CurrentTreeSurvey.SurveyDate <> .SurveyDate Then si.tree.CurrentTreeSurvey = New TreeSurvey(si.tree) With {.Survey = MainControllerVM.ViewModel.CurrentSurvey}
+                        If Not movedToSurvey AndAlso si.tree.CurrentTreeSurvey.SurveyDate <> .SurveyDate Then si.tree.CurrentTreeSurvey = New TreeSurvey(si.tree) With {.Survey = MainControllerVM.ViewModel.CurrentSurvey}
                         ' Keeps the tree survey in the tree's history exactly once when an
                         ' existing tree is merged.
                         If Not si.tree.TreeSurveys.Contains(si.tree.CurrentTreeSurvey) Then si.tree.TreeSurveys.Add(si.tree.CurrentTreeSurvey)
@@ -211,7 +216,7 @@ Public Class ImportVM
                             Dim structureValue = si.ImportColumnToString({"Structure"})
                             ' For OTIS, Structure only sets the tree type; any value other than
                             ' "group" is ignored.
-                            Select Case structureValue.ToLower
+                            Select Case structureValue?.ToLower
                                 Case "group"
                                     si.tree.TreeType = ArbStaticData.TreeTypes.ItemByKey("G")
                             End Select
@@ -633,8 +638,9 @@ Public Class ImportVM
             dicFieldTranslations = New Dictionary(Of String, String)
 
             ' Keyed by file-name length, so "_" (key 0) loads first and longer, more specific
-            ' names load later. Two candidates with names of the same length make Add throw.
-            Dim ordered As New SortedDictionary(Of Integer, String)
+            ' names load later. Equal lengths never compare equal, so candidates with names of the
+            ' same length are all kept, in the order found.
+            Dim ordered As New SortedDictionary(Of Integer, String)(Comparer(Of Integer).Create(Function(a, b) If(a < b, -1, 1)))
 
             For Each strFileName In Directory.GetFiles(Path.GetDirectoryName(fileName), "*.xml")
                 If Path.GetFileNameWithoutExtension(fileName.ToLower).StartsWith(Path.GetFileNameWithoutExtension(strFileName.ToLower)) Then
@@ -671,9 +677,8 @@ Public Class ImportVM
                     For Each fieldTranslation As Xml.XmlNode In translations.ChildNodes
                         Dim source = fieldTranslation.Attributes.GetNamedItem("Source").Value
                         Dim target = fieldTranslation.Attributes.GetNamedItem("Target").Value
-                        ' Field translations use Add, so a Source repeated within or across the
-                        ' loaded files throws and ends loading.
-                        dicFieldTranslations.Add(source, target)
+                        ' As for value translations below, the first file loaded wins.
+                        If Not dicFieldTranslations.ContainsKey(source) Then dicFieldTranslations.Add(source, target)
                     Next
                 Next
                 For Each valueTranlations As Xml.XmlNode In doc.SelectNodes("Import/ValueTranslations")
@@ -803,8 +808,8 @@ Public Class ImportVM
                 If columnNorthing Is Nothing Then Exit Sub
                 Dim dataEasting = TranslateValue("Easting", columnEasting)
                 Dim dataNorthing = TranslateValue("Northing", columnNorthing)
-                If IsDBNull(dataEasting) Then Exit Sub
-                If IsDBNull(dataNorthing) Then Exit Sub
+                If dataEasting = "" Then Exit Sub
+                If dataNorthing = "" Then Exit Sub
 
                 tree.Locations.Clear()
                 tree.Locations.Add(New TreeLocation(tree) With {.LocationX = NzDouble(dataEasting), .LocationY = NzDouble(dataNorthing)})
@@ -825,8 +830,8 @@ Public Class ImportVM
                 If columnLatitude Is Nothing Then Exit Sub
                 Dim dataLongitude = TranslateValue("Longitude", columnLongitude)
                 Dim dataLatitude = TranslateValue("Latitude", columnLatitude)
-                If IsDBNull(dataLongitude) Then Exit Sub
-                If IsDBNull(dataLatitude) Then Exit Sub
+                If dataLongitude = "" Then Exit Sub
+                If dataLatitude = "" Then Exit Sub
                 Dim N2O As New NMEA2OSG
                 ' Latitude and longitude are converted to OSGB easting and northing, latitude
                 ' first, height 0.
@@ -1272,7 +1277,7 @@ Public Class ImportVM
                     ' The header side also drops "#", which the Jet/ACE drivers put in place of
                     ' "." in column names, so a header "Trunk Dia." read back as "Trunk Dia#"
                     ' still matches "Trunk Dia".
-                    Dim sColName = dc.ColumnName.Trim.Replace(vbCr, " ").Replace(vbLf, " ").Replace("#", "").Replace("-_", "").Replace(".", " ").Replace("_", " ").Replace("  ", " ").Replace("  ", " ").Trim
+                    Dim sColName = dc.ColumnName.Trim.Replace(vbCr, " ").Replace(vbLf, " ").Replace("#", "").Replace("-_", "").Replace("-", " ").Replace(".", " ").Replace("_", " ").Replace("  ", " ").Replace("  ", " ").Trim
                     If dicFieldTranslations.ContainsKey(sColName) Then
                         sColName = dicFieldTranslations(sColName)
                     End If
