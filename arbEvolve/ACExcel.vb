@@ -279,11 +279,8 @@ Public Class ACExcel
                         .Destination = 1
                         .Execute(Pause:=False)
 
-                        If Not doc Is Nothing Then
-                            doc.Close(saveWordTemplateAfterExport)
-                        End If
-                        doc = Nothing
-                        doc = wordApp.ActiveDocument
+                        ' A print merge makes no result document, so doc stays the main document:
+                        ' it takes the save-as name, or the Finally below closes it.
                         If saveAsFileName > "" And My.Computer.Name <> "devpc.example" Then
                             Try
                                 doc.SaveAs(saveAsFileName)
