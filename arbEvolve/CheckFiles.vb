@@ -215,7 +215,9 @@ Public Class CheckFileDetail
                                 If IO.File.Exists(LocalFile) Then IO.File.Delete(LocalFile)
                             End If
                         Catch ex As Exception
-                            My.Computer.FileSystem.RenameFile(LocalFileName, zipFileName & "." & Now.ToString("yyyyMMddHHmmss"))
+                            ' A locked target is renamed out of the way, and the entry takes its name.
+                            extractTarget = If(entryTarget, LocalFile)
+                            My.Computer.FileSystem.RenameFile(extractTarget, Path.GetFileName(extractTarget) & "." & Now.ToString("yyyyMMddHHmmss"))
                         End Try
                     Catch ex As Exception
                         Throw New ApplicationException("Could not delete or rename file '" & LocalFile & "'" & vbCrLf &
