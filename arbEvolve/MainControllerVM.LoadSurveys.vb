@@ -380,7 +380,9 @@ Partial Public Class MainControllerVM
             End If
 #If REPORTOFF = False Then
             For Each r In x
+                RemoveHandler r.Run, AddressOf RunReport
                 AddHandler r.Run, AddressOf RunReport
+                RemoveHandler r.Edit, AddressOf EditReport
                 AddHandler r.Edit, AddressOf EditReport
             Next
 #End If
