@@ -530,10 +530,10 @@ Public Class KeyboardUI
     DependencyProperty.RegisterAttached(
     "UseKeyboard", GetType(Boolean), GetType(KeyboardUI), New UIPropertyMetadata(True))
 
-    Public Shared Function GetUseKeyboard(obj As DependencyObject) As KeyboardStyles
+    Public Shared Function GetUseKeyboard(obj As DependencyObject) As Boolean
         Return obj.GetValue(UseKeyboardProperty)
     End Function
-    Public Shared Sub SetUseKeyboard(obj As DependencyObject, value As KeyboardStyles)
+    Public Shared Sub SetUseKeyboard(obj As DependencyObject, value As Boolean)
         obj.SetValue(UseKeyboardProperty, value)
     End Sub
 
