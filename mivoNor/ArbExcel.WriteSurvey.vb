@@ -8,8 +8,8 @@ Partial Public Class ArbExcel
 #Region "Write Survey data to Workbook"
 
     Public Sub WriteSurveyFields(ByVal outputTarget As Object, ByVal outputMethod As dsOutput, ByVal survey As Survey)
-      WriteSurveyToWorkbook(Columns.Organisation, outputTarget, survey.Site.Organisation, outputMethod)
-      WriteSurveyToWorkbook(Columns.Client, outputTarget, survey.Site.Organisation, outputMethod)
+      WriteSurveyToWorkbook(Columns.Organisation, outputTarget, survey.Site?.Organisation, outputMethod)
+      WriteSurveyToWorkbook(Columns.Client, outputTarget, survey.Site?.Organisation, outputMethod)
       WriteSurveyToWorkbook(Columns.JobNo, outputTarget, survey.JobNo, outputMethod)
       WriteSurveyToWorkbook(Columns.Weather, outputTarget, survey.Weather, outputMethod)
       WriteSurveyToWorkbook(Columns.Leaf, outputTarget, survey.LeafType, outputMethod)

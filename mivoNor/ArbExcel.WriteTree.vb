@@ -653,7 +653,7 @@ Partial Public Class ArbExcel
                     Columns.Leaf.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing, tree.CurrentTreeSurvey.Survey.LeafType.Description, ""))
                 End If
                 If Columns.SurveyDate.Exists AndAlso Columns.SurveyDate.IsNotSingleOutput Then
-                    Columns.SurveyDate.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing, tree.CurrentTreeSurvey.Survey.SurveyDate, CDate("")))
+                    Columns.SurveyDate.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing, tree.CurrentTreeSurvey.Survey.SurveyDate, Nothing))
                 End If
                 If Columns.SurveyType.Exists AndAlso Columns.SurveyType.IsNotSingleOutput Then
                     Columns.SurveyType.SetValue(row, Function() If(tree.CurrentTreeSurvey.Survey IsNot Nothing, tree.CurrentTreeSurvey.Survey.SurveyType.Description, ""))
