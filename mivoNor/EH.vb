@@ -183,7 +183,7 @@ Public Class EH
         Dim s As String
 
         Try
-            For Each s In Directory.GetFiles(LogPath, "*.log")
+            For Each s In Directory.GetFiles(LogPath, "*.log").Select(AddressOf Path.GetFileName)
                 If Not IsNumeric(Mid(s, Len(AppEXEName() & "_") + 1, 8)) Then
                 ElseIf FileDateTime(LogPath & s) < Now.AddDays(-nDaysOld) Then
                     File.Delete(LogPath & s)
