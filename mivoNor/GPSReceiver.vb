@@ -54,7 +54,9 @@ Public Class GPSReceiver
     Else
       nmeaBuffer = nmeaBuffer & DataIn
     End If
-    receivedGpsData.Add(New GPSData With {.Data = nmeaBuffer})
+    SyncLock receivedGpsData
+      receivedGpsData.Add(New GPSData With {.Data = nmeaBuffer})
+    End SyncLock
     ' The timer starts on the first data received. AutoReset then keeps it firing every 100 ms.
     If Not tmrReceivedGpsData.Enabled Then tmrReceivedGpsData.Enabled = True
   End Sub
@@ -66,6 +68,8 @@ Public Class GPSReceiver
 
 
   Private Sub ProcessGPSData() Handles tmrReceivedGpsData.Elapsed
+    ' The serial and timer threads share the queue, so each pass holds its lock.
+    SyncLock receivedGpsData
     While receivedGpsData.Count > 0
       Dim gpsItem = receivedGpsData(0)
       Try
@@ -84,6 +88,7 @@ Public Class GPSReceiver
         If gps.Parse(s) Then GPSLog(s)
       Next
     End While
+    End SyncLock
   End Sub
 
   Private Class GPSData
@@ -203,8 +208,8 @@ Public Class GPSReceiver
       Exit Sub
     End If
     ' GPSOpenPort holds the setting text, not the port name. It is recorded after success or
-    ' failure, so a repeat call with unchanged settings returns here either way.
-    If GPSOpenPort = gpsComPort And GPSOpenBaudRate = baudRate Then Exit Sub
+    ' failure, so it counts only while the port is still open.
+    If comport.IsOpen AndAlso GPSOpenPort = gpsComPort And GPSOpenBaudRate = baudRate Then Exit Sub
 
     GPSStatus = "Trying to connect"
 
