@@ -134,7 +134,7 @@ Public Class RiskAssessment
             ' whenever the link resolves to a different item.
             If parent IsNot VisibilityParent Then VisibilityParent = parent
             If VisibilityParent Is Nothing Then Return True
-            Return VisibilityParent.IsChecked.Value
+            Return VisibilityParent.IsChecked.GetValueOrDefault
         End Get
     End Property
 
