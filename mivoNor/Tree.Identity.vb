@@ -402,7 +402,7 @@ Partial Public Class Tree
         Get
             If Me.Species.Count = 0 Then Return ""
             If Me.Species(0).Species.WaterDemandID > 0 Then
-                Return Me.Species(0).Species.WaterDemandID & "m"
+                Return aEStatic.ArbStaticData.WaterDemands.ItemByID(Me.Species(0).Species.WaterDemandID.Value)?.ToString
             Else
                 Return ""
             End If
