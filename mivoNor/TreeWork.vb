@@ -31,6 +31,8 @@ Public Class TreeWork
 		AddLink(New StackFrame, "WorkDistance", "Summary", "Details")
 		AddLink(New StackFrame, "Comments", "Summary", "Details", "IsOutstanding")
 		AddLink(New StackFrame, "WorkCompletedDate", "Summary", "Details", "IsOutstanding", "Status", "RAG")
+		AddLink(New StackFrame, "WorkRequiredByDate", "Summary", "Details", "Status", "RAG")
+		AddLink(New StackFrame, "WorksComments", "Summary", "Details")
 
 		' Basic Status depends on Completion
 		AddLink(New StackFrame, "Status", "RAG")
@@ -226,6 +228,9 @@ Public Class TreeWork
 				' every set. With Nothing, WorkOption reads Nothing and its setter does nothing.
 				_workOption = New IQItem.ReferenceValue(Of WorkOption)(Me, Work.Options, "WorkOptionID")
 			End If
+			' The sub-option lookups belonged to the old work's option; WorkOption rebuilds them.
+			_subOption1 = Nothing
+			_subOption2 = Nothing
 			OnPropertyChanged("WorkOption")
 
 			OnPropertyChanged("HasOptions")
@@ -251,10 +256,13 @@ Public Class TreeWork
 			If _workOption Is Nothing Then Exit Property ' Shouldn't happen - if we have a work there should be an option (or at least not be null)
 			Call _workOption.SetValue(Value, "WorkOption")
 			If Value IsNot Nothing Then
-				' Sub-option lookups are rebuilt only for a non-null option. Clearing the option
-				' leaves the previous sub-option lookups in place.
+				' Sub-option lookups are rebuilt for a non-null option, and dropped when the option
+				' is cleared.
 				_subOption1 = New IQItem.ReferenceValue(Of WorkSubOption)(Me, WorkOption.SubOptions1, "WorkSubOption1ID")
 				_subOption2 = New IQItem.ReferenceValue(Of WorkSubOption)(Me, WorkOption.SubOptions2, "WorkSubOption2ID")
+			Else
+				_subOption1 = Nothing
+				_subOption2 = Nothing
 			End If
 			OnPropertyChanged("SubOption1")
 			OnPropertyChanged("SubOption2")
