@@ -2,6 +2,9 @@ Imports System.IO
 Imports System.Net.Http
 Imports System.Net.Sockets
 
+' The tests run one at a time: under Mono, a parallel run crashed the test host once in CI.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Starts the stand-in services (stubs/Services) on the port that the program's settings name,
 ''' with a data folder of its own, for the tests of the outside services.
